@@ -11,7 +11,7 @@ Imports System.Xml
 Partial Public Class clsSWFunc
     Public objDatabase As cwDatabase.clsLibrary = cwDatabase.clsLibrary.Instance()
     Protected swExecutible As String = ""
-    Protected objHook As New LocalWindowsHook(HookType.WH_KEYBOARD)
+    Protected WithEvents objHook As New LocalWindowsHook(HookType.WH_KEYBOARD)
 
     Public AttIdentifier As String = "CWX_Ident"
     Private AttRefDesName As String = "CWX_Refdes"
@@ -42,7 +42,7 @@ Partial Public Class clsSWFunc
     Public RefDesList As New List(Of RefDesData)
     Public IndexerList As New List(Of RefDesIndexer)
     Public swRev As Integer
-    Public objExpWizard As New ctlExportWizard
+    Public WithEvents objExpWizard As New ctlExportWizard
     Public TaskPaneAdded As Boolean = False
     Public CombinedBoardExtrusionsToSingle As Boolean = False
     Public currentBoardAlignment As cwUDTDEF.clsBoard.Alignment = 0

@@ -57,7 +57,7 @@ Partial Public Class clsSWFunc
                 'Set the current feature to the first feature in the Assy component
                 swFeat = objCurrentComponent.FirstFeature()
 
-                ComponentName = StripSuffix(objCurrentComponent.Name, "-")
+                ComponentName = StripSuffix(objCurrentComponent.Name, "-", "")
             Else
                 'Set the current feature to the first feature in the Part Document
                 swFeat = objSWModel.FirstFeature()

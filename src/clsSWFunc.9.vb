@@ -173,7 +173,7 @@ Partial Public Class clsSWFunc
         If (testPartTrialDone = False) Then
 
             Try
-                WriteLogFileData$("Inside Try block of UploadTestPartToPlatform()")
+                WriteLogFileData("Inside Try block of UploadTestPartToPlatform()")
                 If cwOPTDEF.clsOptions.Instance.PartTemplatePath = "" Then
                     objSWTestModel = objSWApp.NewPart()
                 Else
@@ -191,9 +191,9 @@ Partial Public Class clsSWFunc
                 If swModelDocExt IsNot Nothing Then
 
                     stSaveTo3DExperienceOptions.FileName = "Test.sldprt"
-                    WriteLogFileData$("Calling SaveTo3DExperience() from Try block of UploadTestPartToPlatform()")
+                    WriteLogFileData("Calling SaveTo3DExperience() from Try block of UploadTestPartToPlatform()")
                     swModelDocExt.SaveTo3DExperience(stSaveTo3DExperienceOptions, errFromUpload, warnFromUpload)
-                    WriteLogFileData$("SaveTo3DExperience() call successful from Try block of UploadTestPartToPlatform()")
+                    WriteLogFileData("SaveTo3DExperience() call successful from Try block of UploadTestPartToPlatform()")
                     Dim strPLMID As String = swModelDocExt.GetPLMID()
                     ' The test part is closed before its PLM ID is checked, so the hidden document
                     ' does not stay open on failure.
@@ -206,7 +206,7 @@ Partial Public Class clsSWFunc
                         Throw New Exception
                     Else
                         DeleteLatestCacheDir()
-                        WriteLogFileData$("Successfully got plm ID from Try block of UploadTestPartToPlatform()")
+                        WriteLogFileData("Successfully got plm ID from Try block of UploadTestPartToPlatform()")
                     End If
                 End If
 
@@ -214,7 +214,7 @@ Partial Public Class clsSWFunc
                 methodAFailing = True
                 testPartTrialDone = True
                 DeleteLatestCacheDir()
-                WriteLogFileData$("Inside Catch block of UploadTestPartToPlatform(), this function failed.")
+                WriteLogFileData("Inside Catch block of UploadTestPartToPlatform(), this function failed.")
             End Try
 
         End If

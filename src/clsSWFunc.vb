@@ -28,7 +28,6 @@ Partial Public Class clsSWFunc
     Private WithEvents objSWTestModel As ModelDoc2
     Private WithEvents objSWBoardModel As ModelDoc2
     Private WithEvents objSWAssy As AssemblyDoc
-    Private WithEvents objHook As WinHooks.LocalWindowsHook
     Private WithEvents AssyEventHandler As AssemblyEventHandler
     Private WithEvents PartDocEventHandler As PartEventHandler
 
@@ -62,7 +61,6 @@ Partial Public Class clsSWFunc
     Private swTaskPane As TaskpaneView
 
 
-    Private WithEvents objExpWizard As ctlExportWizard
 
     'Board variables
     Private objBoardComponent As Component2

@@ -12,8 +12,6 @@ Partial Public Class ctlExportWizard
 #End Region
 
 #Region "Properties"
-    Private Property objSWApp As SolidWorks.Interop.sldworks.SldWorks
-    Private Property objSWModel As SolidWorks.Interop.sldworks.ModelDoc2
 #End Region
 
 #Region "Functions"

@@ -22,8 +22,6 @@ Partial Public Class ctlExportWizard
 
 #Region " Private Variables "
 
-    Private Property objSWApp As SldWorks
-    Private Property objSWModel As ModelDoc2
 
 #End Region
 
