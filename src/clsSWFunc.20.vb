@@ -69,9 +69,8 @@ Partial Public Class clsSWFunc
         StripSuffix(strName, "/", strName)
       End If
 
-      ' Here the board path replaces the whole feature walk. If BoardOnly and Lightweight are both
-      ' set, every case below is skipped and the result is Nothing.
-      If BoardOnly And Not Lightweight Then
+      ' Here the board path replaces the whole feature walk.
+      If BoardOnly Then
         SetBoardExtrusionToSingle(objCurrentComponent, objFeature, IsAssy)
         CptGeo = GetGeometriesForBoardEntities(objCurrentComponent, objFeature, IsAssy, Lightweight, zMin, zMax, UserDefinedOffset)
       Else
@@ -105,7 +104,7 @@ Partial Public Class clsSWFunc
                   ' xOrigin and yOrigin are set only by SketchtoGlobalCoords in the profile case.
                   ' They stay 0 until a profile feature has run; after that they hold the origin
                   ' of the last profile sketch.
-                  If cptType = clsBaseComponent.ComponentType.ComponentTop Or cptType = clsBaseComponent.ComponentType.ComponentBottom Then
+                  If cptType = clsBaseComponent.ComponentType.Component Or cptType = clsBaseComponent.ComponentType.Mechanical Then
                     For iSeg As Integer = 0 To UBound(LineSegs)
                       LineSegs(iSeg).x1 = LineSegs(iSeg).x1 - xOrigin
                       LineSegs(iSeg).x2 = LineSegs(iSeg).x2 - xOrigin
@@ -149,7 +148,7 @@ Partial Public Class clsSWFunc
                   LineSegs = GetLineSegmentsFromPattens(CptGeo, objFeature, objCurrentComponent, IsAssy, bPatternClosed)
                   If LineSegs Is Nothing Then Exit Select
 
-                  If cptType = clsBaseComponent.ComponentType.ComponentTop Or cptType = clsBaseComponent.ComponentType.ComponentBottom Then
+                  If cptType = clsBaseComponent.ComponentType.Component Or cptType = clsBaseComponent.ComponentType.Mechanical Then
                     For iSeg As Integer = 0 To UBound(LineSegs)
                       LineSegs(iSeg).x1 = LineSegs(iSeg).x1 - xOrigin
                       LineSegs(iSeg).x2 = LineSegs(iSeg).x2 - xOrigin
@@ -197,12 +196,12 @@ Partial Public Class clsSWFunc
                     objSketch = objFeature.GetSpecificFeature2()
                   End If
 
-                  ReDim Preserve CptGeo(nCpt)
+                  ReDim Preserve CptGeo(nCpt) : LineSegs = Nothing : nBlockSegments = 0
                   CptGeo(nCpt) = New clsBaseComponent
                   CptGeo(nCpt).Type = cptType
                   CptGeo(nCpt).Shape.Source = clsBaseGeometry.SourceType.Feature
 
-                  If cptType = clsBaseComponent.ComponentType.ComponentTop Or cptType = clsBaseComponent.ComponentType.ComponentBottom Then
+                  If cptType = clsBaseComponent.ComponentType.Component Or cptType = clsBaseComponent.ComponentType.Mechanical Then
                     GetZRange(objCurrentComponent, objFeature, cptType, IsAssy, zMax, zMin, 0, 0)
                   Else
                     GetZRange(objCurrentComponent, objFeature, cptType, IsAssy, zMax, zMin, CptOrientation, 0)
@@ -258,7 +257,7 @@ Partial Public Class clsSWFunc
                       End If
                     End If
 
-                    If cptType = clsBaseComponent.ComponentType.ComponentTop Or cptType = clsBaseComponent.ComponentType.ComponentBottom Then
+                    If cptType = clsBaseComponent.ComponentType.Component Or cptType = clsBaseComponent.ComponentType.Mechanical Then
                       ' Top and bottom outlines are stored relative to the sketch origin, and the
                       ' origin itself goes into Xpos and Ypos. For example, x = 0.015 with an
                       ' origin of 0.010 becomes 0.005, and Xpos becomes 0.01.
@@ -301,7 +300,7 @@ Partial Public Class clsSWFunc
                       If zMin < BoardZMin Then BoardZMin = zMin
                       If zMax > BoardZMax Then BoardZMax = zMax
                       CptGeo(nCpt).Name = objFeature.Name
-                    Case clsBaseComponent.ComponentType.ComponentTop, clsBaseComponent.ComponentType.ComponentBottom
+                    Case clsBaseComponent.ComponentType.Component, clsBaseComponent.ComponentType.Mechanical
                       CptGeo(nCpt).Shape.RotateExtrusions(-dRotation)
                     Case Else
                       CptGeo(nCpt).Name = objFeature.Name

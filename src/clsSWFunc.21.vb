@@ -56,7 +56,7 @@ Partial Public Class clsSWFunc
                     AddHolesForBoard = True
                 End If
             Else
-                ComponentType = clsBaseComponent.ComponentType.Part
+                ComponentType = clsBaseComponent.ComponentType.Component
             End If
 
             Dim Upperbound As Integer

@@ -542,7 +542,7 @@ Partial Public Class clsSWFunc
                     ' A lone arc is a simple round hole: its centre plus the geometry's Xpos and
                     ' Ypos becomes the hole position, and the added segment is centred on the
                     ' hole's origin.
-                    If objGeometryIn.Shape.Extrusions(extrusionindex).nLineSegments = 1 And objGeometryIn.Shape.Extrusions(extrusionindex).LineSegments(0).segType = cwUDTDEF.clsLineSegment.enumsegType.ARC Then
+                    If objGeometryIn.Shape.Extrusions(extrusionindex).nLineSegments = 1 And objGeometryIn.Shape.Extrusions(extrusionindex).LineSegments(0).segType = cwUDTDEF.clsLineSegment.enumsegType.Circle Then
                         'If Single simple circle is not at origin. Then move the instance to that location and move the hole to origin.
                         objHole.Xpos = objGeometryIn.Shape.Extrusions(extrusionindex).LineSegments(0).x1 + objGeometryIn.Shape.Xpos
                         objHole.Ypos = objGeometryIn.Shape.Extrusions(extrusionindex).LineSegments(0).y1 + objGeometryIn.Shape.Ypos

@@ -1,0 +1,185 @@
+Imports System.IO
+Imports Xunit
+Imports swCADFunc
+Imports cwOPTDEF
+Imports cwUDTDEF
+Imports SolidWorks.Interop.sldworks
+Imports CT = cwUDTDEF.clsBaseComponent.ComponentType
+Imports ST = cwUDTDEF.clsLineSegment.enumsegType
+
+''' <summary>
+''' The assembly of the export and update tests: a board part built by the library's build jobs
+''' (outline 100 x 80 x 1.6 mm, two plated holes and one unplated, one keep-out on top) and two
+''' component parts (R1 at 20,30 on top, U1 at 60,40), all placed by the host stand-in.
+''' </summary>
+Public Class ExportStand
+    Public ReadOnly App As New SldWorks()
+    Public ReadOnly Func As clsSWFunc
+    Public ReadOnly Dir As String = Path.Combine(Path.GetTempPath(), Path.GetRandomFileName())
+    Public ReadOnly Feedback As New List(Of String)
+    Public Assy As ModelDoc2
+    Public BoardPath As String
+
+    Public Sub New()
+        Directory.CreateDirectory(Dir)
+        clsOptions.OptionsFolder = Dir
+        Func = clsSWFunc.CreateInstance(App)
+        AddHandler Func.SendFeedback, Sub(m, i) Feedback.Add(m)
+    End Sub
+
+    Public Shared Function Rect(x1 As Double, y1 As Double, x2 As Double, y2 As Double, zMin As Double, zMax As Double, Optional ext As clsExtrusion = Nothing) As clsExtrusion
+        If ext Is Nothing Then ext = New clsExtrusion
+        Dim p = {x1, y1, x2, y1, x2, y2, x1, y2}
+        For i = 0 To 3
+            ext.AddExistingLineSegment(New clsLineSegment With {.x1 = p(2 * i), .y1 = p(2 * i + 1), .x2 = p((2 * i + 2) Mod 8), .y2 = p((2 * i + 3) Mod 8), .segType = ST.Line})
+        Next
+        ext.zMin = zMin : ext.zMax = zMax : ext.ClosedProfile = True
+        Return ext
+    End Function
+
+    Public Shared Function Geometry(type As CT, ParamArray exts() As clsExtrusion) As clsBaseComponent
+        Dim g As clsBaseComponent = If(type = CT.Hole Or type = CT.NonPlatedHole, New clsHole With {.ID = "H" & CInt(type)}, New clsBaseComponent)
+        g.Type = type
+        For Each e In exts
+            g.Shape.AddExistingExtrusion(e)
+        Next
+        Return g
+    End Function
+
+    Public Shared Function Circle(x As Double, y As Double, d As Double) As clsExtrusion
+        Dim e As New clsExtrusion With {.zMin = 0, .zMax = 1.6, .ExtrudeType = clsExtrusion.enmExtrudeType.etNegative, .ClosedProfile = True}
+        e.AddExistingLineSegment(New clsLineSegment With {.x1 = x, .y1 = y, .segType = ST.Circle, .Diameter = d, .IncludeAngle = 360})
+        Return e
+    End Function
+
+    ''' <summary>Builds and saves a part by the library's jobs; named features from (geometry, name).</summary>
+    Public Function BuildPart(name As String, board As Boolean, ParamArray feats() As Tuple(Of clsBaseComponent, String)) As String
+        Assert.True(Func.CreateCADPart())
+        Dim ph As String = "", uh As String = ""
+        For Each f In feats
+            Assert.True(Func.ModelGeometry(f.Item1, 1, 1, f.Item2, 0, 128, 0, 0, False, ph, uh), f.Item2)
+        Next
+        If board Then CType(App.ActiveDoc, ModelDoc2).AddCustomInfo3("", "CW_Board", 11, "Yes")
+        Dim p As String = Path.Combine(Dir, name & ".SLDPRT")
+        Assert.True(Func.SaveActivePartDoc(p, True, ""))
+        Return p
+    End Function
+
+    Public Function BuildBoard(Optional named As Boolean = True) As String
+        Return BuildPart("PCB", True,
+            Tuple.Create(Geometry(CT.Board, Rect(0, 0, 100, 80, 0, 1.6)), If(named, "Board", "Boss")),
+            Tuple.Create(Geometry(CT.Hole, Circle(10, 10, 3), Circle(90, 10, 3)), "Holes"),
+            Tuple.Create(Geometry(CT.NonPlatedHole, Circle(50, 70, 4)), "UnplatedHoles"),
+            Tuple.Create(Geometry(CT.ecadKO, Rect(40, 20, 60, 40, 1.6, 6.6)), "Keepout"))
+    End Function
+
+    ''' <summary>The assembly: the board, and one part per (name, refdes, x, y, named) at those mm.</summary>
+    Public Function BuildAssembly(board As String, ParamArray comps() As Tuple(Of String, String, Double, Double, Boolean)) As ModelDoc2
+        Dim paths As New List(Of String) From {board}
+        Dim xf As New List(Of Double)(Identity(0, 0))
+        For Each c In comps
+            paths.Add(BuildPart(c.Item1, False, Tuple.Create(Geometry(CT.Component, Rect(-1, -0.5, 1, 0.5, 1.6, 2.1)), If(c.Item5, "IC", "Boss"))))
+            xf.AddRange(If(c.Item2.StartsWith("U"), {1, 0, 0, 0, -1, 0, 0, 0, -1, c.Item3 / 1000, c.Item4 / 1000, 0.0016, 1, 0, 0, 0}, Identity(c.Item3, c.Item4)))
+        Next
+        Assert.True(Func.CreateCADAssembly("Assy"))
+        Assy = App.ActiveDoc
+        Dim placed As Object() = CType(Assy, AssemblyDoc).AddComponents3(paths.ToArray(), xf.ToArray(), Nothing)
+        Assy.AddCustomInfo3("", "CW_Orientation", 30, "1")
+        Dim def As AttributeDef = App.DefineAttribute("2010_CWX_data")
+        For Each p In {"CWX_Refdes", "CWX_PartNo", "CWX_PartName", "CWX_Ident"}
+            def.AddParameter(p, 3, 0, 0)
+        Next
+        def.Register()
+        For i = 0 To comps.Length - 1
+            If comps(i).Item2 = "" Then Continue For
+            Dim att As Attribute = def.CreateInstance5(Assy, placed(i + 1), "CWX_" & i, 0, 0)
+            CType(att.GetParameter("CWX_Refdes"), Parameter).SetStringValue2(comps(i).Item2, 1, "")
+        Next
+        BoardPath = board
+        Func.SetActiveDoc(Assy)
+        Return Assy
+    End Function
+
+    Private Shared Function Identity(x As Double, y As Double) As Double()
+        Return {1, 0, 0, 0, 1, 0, 0, 0, 1, x / 1000, y / 1000, 0, 1, 0, 0, 0}
+    End Function
+
+    Public Shared Function Comp(name As String, refDes As String, x As Double, y As Double, Optional named As Boolean = True) As Tuple(Of String, String, Double, Double, Boolean)
+        Return Tuple.Create(name, refDes, x, y, named)
+    End Function
+End Class
+
+<Collection("host")>
+Public Class ExportTests
+
+    Private Shared Function Export(s As ExportStand, lightweight As Boolean) As clsBoard
+        Dim ok As Boolean
+        Dim rev As clsECADRevisions = s.Func.ExportAssembly(ok, lightweight)
+        Assert.True(ok, String.Join(vbLf, s.Feedback))
+        Return rev.objECAD.Boards(0)
+    End Function
+
+    Friend Shared Function Instances(b As clsBoard) As List(Of Tuple(Of clsComponent, clsInstance))
+        Return b.Components.Take(b.nComponents).SelectMany(Function(c) c.Instances.Take(c.nInstances).Select(Function(i) Tuple.Create(c, i))).ToList()
+    End Function
+
+    ''' <summary>The board built by the library's jobs comes back as it went in: outline, holes, keep-out, instances.</summary>
+    <Theory>
+    <InlineData(False)>
+    <InlineData(True)>
+    Public Sub ExportGivesBoardHolesKeepoutAndInstances(lightweight As Boolean)
+        Dim s As New ExportStand()
+        s.BuildAssembly(s.BuildBoard(), ExportStand.Comp("R0603", "R1", 20, 30), ExportStand.Comp("SOIC8", "U1", 60, 40))
+        Dim b As clsBoard = Export(s, lightweight)
+
+        Assert.Equal(1, b.Shape.nExtrusions)
+        Dim outline = b.Shape.Extrusions(0)
+        Assert.Equal({0.0, 1.6}, {outline.zMin, outline.zMax})
+        Assert.Equal("0,0 100,0 100,80 0,80", String.Join(" ", outline.LineSegments.Take(outline.nLineSegments).Select(Function(l) $"{l.x1},{l.y1}")))
+        Assert.Equal({"10,10 d3", "90,10 d3"}, b.PlatedHoles.Take(b.nPlatedHoles).Select(Function(h) $"{h.Xpos},{h.Ypos} d{h.Shape.Extrusions(0).LineSegments(0).Diameter}"))
+        Assert.Equal({"50,70 d4"}, b.NonPlatedHoles.Take(b.nNonPlatedHoles).Select(Function(h) $"{h.Xpos},{h.Ypos} d{h.Shape.Extrusions(0).LineSegments(0).Diameter}"))
+        Assert.Equal(1, b.nRouteKeepOuts)
+        Dim ko = b.RouteKeepOuts(0)
+        Assert.True(ko.OnTop)
+        Assert.Equal({1.6, 6.6}, {ko.Shape.Extrusions(0).zMin, ko.Shape.Extrusions(0).zMax})
+        Assert.Equal({"R0603 R1 20,30 top", "SOIC8 U1 60,40 bottom"}, Instances(b).Select(Function(t) $"{t.Item1.Name} {t.Item2.RefDes} {t.Item2.Xpos},{t.Item2.Ypos} {If(t.Item2.OnTop, "top", "bottom")}"))
+    End Sub
+
+    ''' <summary>
+    ''' A component without a designator gets the next free one of its prefix, or is dropped with
+    ''' IgnoreWithoutRefDes.
+    ''' </summary>
+    <Fact>
+    Public Sub ComponentWithoutRefDesGetsOneOrIsDropped()
+        Dim s As New ExportStand()
+        s.BuildAssembly(s.BuildBoard(), ExportStand.Comp("R0603", "R1", 20, 30), ExportStand.Comp("R0805", "", 40, 30))
+        Assert.Equal({"R1", "R2"}, Instances(Export(s, True)).Select(Function(t) t.Item2.RefDes))
+        clsOptions.Instance.IgnoreWithoutRefDes = True
+        Try
+            Assert.Equal({"R1"}, Instances(Export(s, True)).Select(Function(t) t.Item2.RefDes))
+        Finally
+            clsOptions.Instance.IgnoreWithoutRefDes = False
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' A part without named features comes back by its silhouette; without an open model the
+    ''' export reports and gives Nothing.
+    ''' </summary>
+    <Fact>
+    Public Sub UnnamedPartFallsBackToSilhouetteAndNoModelGivesNothing()
+        Dim s As New ExportStand()
+        s.BuildAssembly(s.BuildBoard(), ExportStand.Comp("R0603", "R1", 20, 30, False))
+        Dim t = Instances(Export(s, False)).Single()
+        Dim e = t.Item1.Shape.Extrusions(0)
+        Assert.Equal("R1 20,30", $"{t.Item2.RefDes} {t.Item2.Xpos},{t.Item2.Ypos}")
+        Assert.Equal(4, e.nLineSegments)
+
+        Dim empty As New ExportStand()
+        Dim ok As Boolean = True
+        Assert.Null(empty.Func.ExportAssembly(ok, True))
+        Assert.False(ok)
+        Assert.NotEmpty(empty.Feedback)
+    End Sub
+
+End Class
