@@ -154,13 +154,13 @@ NEXT_COMPONENT:
                                 'Set the feature to the parent sketch then delete both
                                 If (CompSketchFeat.GetTypeName = "Extrusion" Or CompSketchFeat.GetTypeName = "Cut" Or CompSketchFeat.GetTypeName = "Boss") Then
                                     ' For an Extrusion, Cut or Boss, the first parent is taken as
-                                    ' its sketch and added to the selection. DeleteParentFeature
+                                    ' its sketch and made the only selection. DeleteParentFeature
                                     ' tells the cases below to delete that sketch as well.
                                     ' ParentFeature keeps its last value when this branch is not
                                     ' taken, so it must only be used while DeleteParentFeature is
                                     ' True.
                                     ParentFeature = CType(CompSketchFeat.GetParents(0), Feature)
-                                    ParentFeature.Select(True)
+                                    ParentFeature.Select(False)
                                     DeleteParentFeature = True
                                 Else
                                     CompSketchFeat.Select(True)
