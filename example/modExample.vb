@@ -38,6 +38,9 @@ Module modExample
             End While
         End If
 
+        Dim boardFile As String = IO.Path.Combine(cwOPTDEF.clsOptions.OptionsFolder, "Board.SLDPRT")
+        If built Then Run("SaveActivePartDoc " & boardFile, Function() f.SaveActivePartDoc(boardFile, False, "", True))
+
         Dim ok As Boolean
         Dim revisions As clsECADRevisions = Nothing
         Run("ExportAssembly", Function()
