@@ -538,7 +538,7 @@ Partial Public Class clsSWFunc
                         If Not Found Then
                             'exit sketch if an extrusion wasn't drawn
                             ExitSketch()
-                            SketchShape = False
+                            Return False
                         End If
                     End If
                 End If
@@ -548,7 +548,7 @@ Partial Public Class clsSWFunc
                 If Not Found Then
                     'exit sketch if an extrusion wasn't drawn
                     ExitSketch()
-                    SketchShape = False
+                    Return False
                 End If
             End If
 
@@ -719,7 +719,7 @@ Partial Public Class clsSWFunc
 
         If Not objSWModel Is Nothing Then
             ' Closes the active sketch. It does nothing when no model is held.
-            CObj(objSWModel.SketchManager).InsertSketch2(True)
+            objSWModel.SketchManager.InsertSketch(True)
         End If
 
 

@@ -411,7 +411,7 @@ Partial Public Class clsSWFunc
                 att = AddSketchAttribute(sketchWithAtt, True)
             End If
 
-            SetSketchIdAttribute(att, platedIdString)
+            AddSketchAttributeIdStrings = SetSketchIdAttribute(att, platedIdString)
         End If
 
         If unplatedIdString <> "" Then
@@ -420,7 +420,7 @@ Partial Public Class clsSWFunc
                 att = AddSketchAttribute(sketchNoAtt, False)
             End If
 
-            SetSketchIdAttribute(att, unplatedIdString)
+            AddSketchAttributeIdStrings = SetSketchIdAttribute(att, unplatedIdString) AndAlso (platedIdString = "" OrElse AddSketchAttributeIdStrings)
         End If
     End Function
 
