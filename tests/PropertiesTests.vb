@@ -3,7 +3,6 @@ Imports System.Windows.Forms
 Imports Xunit
 Imports SolidWorks.Interop.sldworks
 Imports cwOPTDEF
-Imports cwUDTDEF
 Imports swCADFunc
 
 <Collection("host")>
@@ -48,18 +47,20 @@ Public Class PropertiesTests
         Return cad
     End Function
 
-    ' Runs a test on a fresh assembly in a temp folder; message boxes answer OK, the form is closed after.
+    ' Runs a test on a fresh assembly in a temp folder; the form is closed after, and no message box may show.
     Private Shared Sub WithAssembly(test As Action(Of clsSWFunc, ModelDoc2, SldWorks))
         Dim dir As String = Path.Combine(Path.GetTempPath(), Path.GetRandomFileName())
         Directory.CreateDirectory(dir)
         Dim oldFolder = clsOptions.OptionsFolder
         DevComponents.DotNetBar.MessageBoxEx.TestAnswer = DialogResult.OK
+        DevComponents.DotNetBar.MessageBoxEx.LastText = ""
         Try
             Dim asm As ModelDoc2 = Nothing
             Dim app As SldWorks = Nothing
             Dim cad = OpenAssembly(dir, asm, app)
             test(cad, asm, app)
             cad.ClosePropertiesForm()
+            Assert.Equal("", DevComponents.DotNetBar.MessageBoxEx.LastText)
         Finally
             DevComponents.DotNetBar.MessageBoxEx.TestAnswer = DialogResult.None
             clsOptions.OptionsFolder = oldFolder
