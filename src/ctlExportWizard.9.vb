@@ -291,7 +291,7 @@ Partial Public Class ctlExportWizard
                 End If
 
             Case 7 ' Enter part info
-                If currentModelType = clsBaseComponent.ComponentType.Silkscreen Or currentModelType = clsBaseComponent.ComponentType.Stencil Then
+                If currentModelType = clsBaseComponent.ComponentType.Board Or currentModelType = clsBaseComponent.ComponentType.Electrical Then
                     ' Make sure the package name is not empty before allowing the user to move on
                     If txtPackageName.Text = "" Then
                         ' An empty package name keeps the wizard on this page before anything has
