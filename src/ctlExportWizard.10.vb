@@ -27,11 +27,10 @@ Partial Public Class ctlExportWizard
             Return False
         End If
 
-        Dim myConfigNames() As String = objModelDocIn.GetCustomInfoNames2("")
+        Dim myConfigNames() As String = If(objModelDocIn.GetCustomInfoNames2(""), New String() {})
         Dim retVal As Boolean
 
-        ' When the name list comes back as Nothing, no property is written and False is returned.
-        ' The save flag is still set.
+        ' A document without properties gives Nothing for the names, read as an empty list.
         If Not myConfigNames Is Nothing Then
             ' Contains on the name array compares case-sensitively.
             If Not myConfigNames.Contains("CW_Orientation") Then

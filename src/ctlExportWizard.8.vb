@@ -41,7 +41,7 @@ Partial Public Class ctlExportWizard
         'Third, based on the page we are on, add the feature and the type to the Edit Features list.
         Select Case currentPage
             Case 2 'Select Feature Page.  Should be asking the user to select the solid body
-                If currentModelType = clsBaseComponent.ComponentType.ePWB Then
+                If currentModelType = clsBaseComponent.ComponentType.ePWB Or currentModelType = clsBaseComponent.ComponentType.Assembly Then
                     If featureType = "Face" Then
                         'Since we are only working with the solid body we should only allow one.
                         If atFeatures.Nodes.Count = 1 Then atFeatures.Nodes.Clear()

@@ -110,4 +110,46 @@ Public Class WizardTests
         Assert.Equal("", part.GetCustomInfoValue("", "CW_Name"))
     End Sub
 
+    ' An assembly of the board with a keep-out pad: the board face picked on page 2 aligns the assembly, and the
+    ' side chosen for the keep-out on page 6 comes back in the keep-out list and the assembly's properties.
+    <Fact>
+    Public Sub AssemblyAlignmentAndKeepoutSideReachTheExport()
+        Dim part = NewBoardPart()
+        Dim top As Face2 = CType(part.FeatureByName("Boss-Extrude1").GetFaces(), IEnumerable).Cast(Of Face2)().Single(Function(x) CType(x.Normal, Double())(2) > 0.9)
+        top.Select2(False, 0)
+        part.SketchManager.InsertSketch(True)
+        Dim p = {0.05, 0.02, 0.07, 0.02, 0.07, 0.04, 0.05, 0.04, 0.05, 0.02}
+        For i = 0 To 6 Step 2
+            part.SketchManager.CreateLine(p(i), p(i + 1), 0, p(i + 2), p(i + 3), 0)
+        Next
+        CType(part.FeatureManager.FeatureExtrusion2(True, False, False, 0, 0, 0.001, 0, False, False, False, False, 0, 0, False, False, False, False, True, True, True, 0, 0, False), Feature).Name = "RefSurface1"
+        Dim path = IO.Path.Combine(IO.Path.GetTempPath(), IO.Path.GetRandomFileName() & ".SLDPRT")
+        part.SaveAs4(path, 0, 1, 0, 0)
+        Dim asm As ModelDoc2 = swApp.NewAssembly()
+        Dim comp As Component2 = CType(asm, AssemblyDoc).AddComponents3({path}, New Double() {1, 0, 0, 0, 1, 0, 0, 0, 1, 0, 0, 0, 1, 0, 0, 0}, Nothing)(0)
+        Dim completed As Integer = 0
+        AddHandler f.WizardCompleted, Sub() completed += 1
+        Try
+            Assert.True(f.ShowExportWizard(False))
+            Assert.Equal(2, CInt(f.objExpWizard.currentPage))
+            Dim face = CType(comp.GetBodies2(0), IEnumerable).Cast(Of Body2)().SelectMany(Function(b) CType(b.GetFaces(), IEnumerable).Cast(Of Face2)()).First(Function(x) CType(x.Normal, Double())(2) > 0.9)
+            Pick(face, swSelectType_e.swSelFACES)
+            For pg = 2 To 5
+                ClickNext()
+            Next
+            Pick(comp.FeatureByName("RefSurface1"), swSelectType_e.swSelBODYFEATURES)
+            Ctl(Of ComboBox)("cboBoardSide").SelectedIndex = 2
+            ClickNext()
+            ClickNext()
+
+            Assert.Equal(1, completed)
+            Assert.Equal("1", asm.GetCustomInfoValue("", "CW_Orientation"))
+            Dim ko = f.objModifiedKeepoutsList.listModifedKeepouts.Single()
+            Assert.Equal({"RefSurface1", "Bottom"}, {ko.KeepoutName, ko.BoardSide})
+            Assert.Equal("Bottom", asm.GetCustomInfoValue("", "RefSurface1_ExportedName"))
+        Finally
+            IO.File.Delete(path)
+        End Try
+    End Sub
+
 End Class

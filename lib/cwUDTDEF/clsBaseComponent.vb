@@ -117,19 +117,19 @@ Namespace cwUDTDEF
             RefSur = 117
             PlanarKeepoutCW = 118
             SurfaceKeepoutCW = 119
-            ' layers
-            Keepout_Layer = 130
-            All_Top_Layers = 131
-            All_Bottom_Layers = 132
-            All_Mid_Layers = 133
-            Top_Layer = 134
-            Bottom_Layer = 135
-            Mid_Layer = 136
-            MechanicalLayer1 = 137
-            MechanicalLayer2 = 138
-            MechanicalLayer3 = 139
-            MechanicalLayer4 = 140
-            Board_Outline = 141
+            ' keep-out layers of the export wizard's list: the same values as the sketch kinds its feature names give
+            Keepout_Layer = RefSur
+            All_Top_Layers = ThreePointRectangle
+            All_Bottom_Layers = PlaneProfile
+            All_Mid_Layers = Sketch
+            Top_Layer = ThreePointBoxCylinder
+            Bottom_Layer = CornerRectangle
+            Mid_Layer = HoleWizard
+            MechanicalLayer1 = VertexRectangle
+            MechanicalLayer2 = Slot
+            MechanicalLayer3 = RoundedSlot
+            MechanicalLayer4 = Polygon
+            Board_Outline = SketchPoint
             ' routed features
             RoutedConnector = 150
             RoutedClearance = 151
