@@ -44,16 +44,25 @@ Public Class WizardTests
         f.AddSelectionToTaskPane(obj, CLng(selType))
     End Sub
 
-    ' a 100 x 80 mm part, 1.6 mm thick, on the front plane
-    Private Function NewBoardPart() As ModelDoc2
-        Dim part As ModelDoc2 = swApp.NewPart()
-        part.Extension.SelectByID2("Front Plane", "PLANE", 0, 0, 0, False, 0, Nothing, 0)
+    ' a rectangle (metres) sketched on the selected plane or face, extruded by depth
+    Private Function Pad(part As ModelDoc2, x1 As Double, y1 As Double, x2 As Double, y2 As Double, depth As Double) As Feature
         part.SketchManager.InsertSketch(True)
-        Dim p = {0, 0, 0.1, 0, 0.1, 0.08, 0, 0.08, 0, 0}
+        Dim p = {x1, y1, x2, y1, x2, y2, x1, y2, x1, y1}
         For i = 0 To 6 Step 2
             part.SketchManager.CreateLine(p(i), p(i + 1), 0, p(i + 2), p(i + 3), 0)
         Next
-        part.FeatureManager.FeatureExtrusion2(True, False, False, 0, 0, 0.0016, 0, False, False, False, False, 0, 0, False, False, False, False, True, True, True, 0, 0, False)
+        Return part.FeatureManager.FeatureExtrusion2(True, False, False, 0, 0, depth, 0, False, False, False, False, 0, 0, False, False, False, False, True, True, True, 0, 0, False)
+    End Function
+
+    Private Shared Function TopFace(faces As Object) As Face2
+        Return CType(faces, IEnumerable).Cast(Of Face2)().First(Function(x) CType(x.Normal, Double())(2) > 0.9)
+    End Function
+
+    ' a 100 x 80 mm board, 1.6 mm thick, on the front plane
+    Private Function NewBoardPart() As ModelDoc2
+        Dim part As ModelDoc2 = swApp.NewPart()
+        part.Extension.SelectByID2("Front Plane", "PLANE", 0, 0, 0, False, 0, Nothing, 0)
+        Pad(part, 0, 0, 0.1, 0.08, 0.0016)
         Return part
     End Function
 
@@ -64,8 +73,7 @@ Public Class WizardTests
         Ctl(Of RadioButton)("rdBoard").PerformClick()
         ClickNext()
         Dim feat As Feature = part.FeatureByName("Boss-Extrude1")
-        Dim top As Face2 = CType(feat.GetFaces(), IEnumerable).Cast(Of Face2)().Single(Function(x) CType(x.Normal, Double())(2) > 0.9)
-        Pick(top, swSelectType_e.swSelFACES)
+        Pick(TopFace(feat.GetFaces()), swSelectType_e.swSelFACES)
         ClickNext()
         Pick(feat, swSelectType_e.swSelBODYFEATURES)
         Dim node = Ctl(Of DevComponents.AdvTree.AdvTree)("atFeatures").Nodes.Cast(Of DevComponents.AdvTree.Node)().Single()
@@ -83,9 +91,9 @@ Public Class WizardTests
         Dim feat = WalkToPartInfo(part)
         AddHandler f.objExpWizard.WizardCompleted, Sub(proceed) completed.Add(proceed)
         Ctl(Of TextBox)("txtPackageName").Text = "BRD100"
-        ClickNext()
-        ClickNext()
-        ClickNext()
+        ClickNext()     ' part information -> library
+        ClickNext()     ' library -> finish
+        ClickNext()     ' finish
 
         Assert.Equal("Board_Top", feat.Name)
         Assert.Equal("Yes", part.GetCustomInfoValue("", "CW_Board"))
@@ -100,7 +108,7 @@ Public Class WizardTests
     End Sub
 
     <Fact>
-    Public Sub EmptyPackageNameKeepsThePartInformationPage()
+    Public Sub EmptyPackageNameKeepsThePartInformationPageUntilThePaneIsClosed()
         Dim part = NewBoardPart()
         WalkToPartInfo(part)
         Ctl(Of TextBox)("txtPackageName").Text = ""
@@ -108,6 +116,10 @@ Public Class WizardTests
         Assert.Equal(cwLanguage.clsLanguage.langStr(1781), MessageBoxEx.LastText)
         Assert.Equal(7, CInt(f.objExpWizard.currentPage))
         Assert.Equal("", part.GetCustomInfoValue("", "CW_Name"))
+        ' the user gives up: the pane's button closes the wizard
+        swApp.TaskPanes.Single().ClickToolbarButton(0)
+        Assert.Empty(swApp.TaskPanes)
+        Assert.False(f.TaskPaneAdded)
     End Sub
 
     ' An assembly of the board with a keep-out pad: the board face picked on page 2 aligns the assembly, and the
@@ -115,14 +127,8 @@ Public Class WizardTests
     <Fact>
     Public Sub AssemblyAlignmentAndKeepoutSideReachTheExport()
         Dim part = NewBoardPart()
-        Dim top As Face2 = CType(part.FeatureByName("Boss-Extrude1").GetFaces(), IEnumerable).Cast(Of Face2)().Single(Function(x) CType(x.Normal, Double())(2) > 0.9)
-        top.Select2(False, 0)
-        part.SketchManager.InsertSketch(True)
-        Dim p = {0.05, 0.02, 0.07, 0.02, 0.07, 0.04, 0.05, 0.04, 0.05, 0.02}
-        For i = 0 To 6 Step 2
-            part.SketchManager.CreateLine(p(i), p(i + 1), 0, p(i + 2), p(i + 3), 0)
-        Next
-        CType(part.FeatureManager.FeatureExtrusion2(True, False, False, 0, 0, 0.001, 0, False, False, False, False, 0, 0, False, False, False, False, True, True, True, 0, 0, False), Feature).Name = "RefSurface1"
+        TopFace(part.FeatureByName("Boss-Extrude1").GetFaces()).Select2(False, 0)
+        Pad(part, 0.05, 0.02, 0.07, 0.04, 0.001).Name = "RefSurface1"
         Dim path = IO.Path.Combine(IO.Path.GetTempPath(), IO.Path.GetRandomFileName() & ".SLDPRT")
         part.SaveAs4(path, 0, 1, 0, 0)
         Dim asm As ModelDoc2 = swApp.NewAssembly()
@@ -132,8 +138,7 @@ Public Class WizardTests
         Try
             Assert.True(f.ShowExportWizard(False))
             Assert.Equal(2, CInt(f.objExpWizard.currentPage))
-            Dim face = CType(comp.GetBodies2(0), IEnumerable).Cast(Of Body2)().SelectMany(Function(b) CType(b.GetFaces(), IEnumerable).Cast(Of Face2)()).First(Function(x) CType(x.Normal, Double())(2) > 0.9)
-            Pick(face, swSelectType_e.swSelFACES)
+            Pick(TopFace(CType(comp.GetBodies2(0), Object())(0).GetFaces()), swSelectType_e.swSelFACES)
             For pg = 2 To 5
                 ClickNext()
             Next
