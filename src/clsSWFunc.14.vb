@@ -620,7 +620,7 @@ NEXT_COMPONENT:
             ' Without a board feature there is no part to draw into, so nothing is modelled and
             ' the result is False.
             If Not BoardFound Then
-                UpdateBoardEntities = False
+                UpdateBoardEntities = False : If AssyEventHandler IsNot Nothing Then AssyEventHandler.SuspendNotifications = False
                 Exit Function
             End If
 

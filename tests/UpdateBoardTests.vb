@@ -67,4 +67,15 @@ Public Class UpdateBoardTests
         Assert.Equal("outline 100x80x1.6 PTH 10,10 90,10 RK 40", Text(Export(s)))
     End Sub
 
+    ' A board part without a board feature is refused and the assembly's notifications are on again.
+    <Fact>
+    Public Sub BoardWithoutBoardFeatureIsRefusedWithNotificationsOn()
+        Dim s As New ExportStand()
+        s.BuildAssembly(s.BuildBoard(False), ExportStand.Comp("R0603", "R1", 20, 30))
+        Assert.True(s.Func.AttachModelDocEventHandler(s.Assy))
+        Assert.False(s.Func.UpdateBoardEntities(s.Func.GetBoardComponentName(), New clsBoard, New clsBoard, ""))
+        Dim handler = CType(GetType(swCADFunc.clsSWFunc).GetField("_AssyEventHandler", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(s.Func), swCADFunc.AssemblyEventHandler)
+        Assert.False(handler.SuspendNotifications)
+    End Sub
+
 End Class
