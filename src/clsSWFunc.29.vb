@@ -103,6 +103,7 @@ Partial Public Class clsSWFunc
             nPt(2) = ZVal
             vData = nPt
             swPt = swMathUtil.CreatePoint(vData)
+            swPt = swPt.MultiplyTransform(swXform)
             If CptOrientation <> 0 Then
                 bytAlignment = CptOrientation
             End If
@@ -121,7 +122,6 @@ Partial Public Class clsSWFunc
                     dblY = swPt.ArrayData(1) * 1000
                     dblZ = swPt.ArrayData(0) * 1000
             End Select
-            swPt = swPt.MultiplyTransform(swXform)
         Else
             Select Case AssyAlignment
                 Case 1, 4

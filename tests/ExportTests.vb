@@ -138,11 +138,24 @@ Public Class ExportTests
         Assert.Equal("0,0 100,0 100,80 0,80", String.Join(" ", outline.LineSegments.Take(outline.nLineSegments).Select(Function(l) $"{l.x1},{l.y1}")))
         Assert.Equal({"10,10 d3", "90,10 d3"}, b.PlatedHoles.Take(b.nPlatedHoles).Select(Function(h) $"{h.Xpos},{h.Ypos} d{h.Shape.Extrusions(0).LineSegments(0).Diameter}"))
         Assert.Equal({"50,70 d4"}, b.NonPlatedHoles.Take(b.nNonPlatedHoles).Select(Function(h) $"{h.Xpos},{h.Ypos} d{h.Shape.Extrusions(0).LineSegments(0).Diameter}"))
+        Assert.All(b.PlatedHoles.Take(b.nPlatedHoles).Concat(b.NonPlatedHoles.Take(b.nNonPlatedHoles)), Sub(h) Assert.Equal(clsExtrusion.enmExtrudeType.cwExtrusion_Thru_All, h.Shape.Extrusions(0).ExtrudeType))
         Assert.Equal(1, b.nRouteKeepOuts)
         Dim ko = b.RouteKeepOuts(0)
         Assert.True(ko.OnTop)
         Assert.Equal({1.6, 6.6}, {ko.Shape.Extrusions(0).zMin, ko.Shape.Extrusions(0).zMax})
         Assert.Equal({"R0603 R1 20,30 top", "SOIC8 U1 60,40 bottom"}, Instances(b).Select(Function(t) $"{t.Item1.Name} {t.Item2.RefDes} {t.Item2.Xpos},{t.Item2.Ypos} {If(t.Item2.OnTop, "top", "bottom")}"))
+    End Sub
+
+    ''' <summary>A board placed 5 mm above the assembly origin keeps that height, its keep-out on it.</summary>
+    <Fact>
+    Public Sub BoardAboveOriginKeepsItsPlacementHeight()
+        Dim s As New ExportStand()
+        s.BuildAssembly(s.BuildBoard(), ExportStand.Comp("R0603", "R1", 20, 30))
+        Dim boardComp As Component2 = CType(s.Assy, AssemblyDoc).GetComponents(True)(0)
+        boardComp.Transform2 = New MathUtility().CreateTransform(New Double() {1, 0, 0, 0, 1, 0, 0, 0, 1, 0, 0, 0.005, 1, 0, 0, 0})
+        Dim b As clsBoard = Export(s, False)
+        Assert.Equal({5.0, 6.6}, {b.Shape.Extrusions(0).zMin, b.Shape.Extrusions(0).zMax})
+        Assert.Equal({6.6, 11.6}, {b.RouteKeepOuts(0).Shape.Extrusions(0).zMin, b.RouteKeepOuts(0).Shape.Extrusions(0).zMax})
     End Sub
 
     ''' <summary>
