@@ -639,7 +639,7 @@ Partial Public Class clsSWFunc
         ' precedence over geometry and are checked in the order TOP, BOTTOM, BOTH, INNER, ignoring
         ' case. Otherwise a keepout reaching the board's top face is TOP, one ending at or below
         ' its bottom face is BOTTOM, and anything in between is ALL.
-        If objGeometryIn.Type = clsBaseComponent.ComponentType.cwAreaISLE Or objGeometryIn.Type = clsBaseComponent.ComponentType.cwAreaPLACE Or objGeometryIn.Type = clsBaseComponent.ComponentType.cwKeepin Or objGeometryIn.Type = clsBaseComponent.ComponentType.cwAreaFILL Or objGeometryIn.Type = clsBaseComponent.ComponentType.cwAreaROUT Or objGeometryIn.Type = clsBaseComponent.ComponentType.cwAreaTRACE Or objGeometryIn.Type = clsBaseComponent.ComponentType.cwTestPoint Or objGeometryIn.Type = clsBaseComponent.ComponentType.cwAreaDRILL Then
+        If objGeometryIn.Type = clsBaseComponent.ComponentType.cwAreaISLE Or objGeometryIn.Type = clsBaseComponent.ComponentType.cwAreaPLACE Or objGeometryIn.Type = clsBaseComponent.ComponentType.cwKeepin Or objGeometryIn.Type = clsBaseComponent.ComponentType.cwAreaFILL Or objGeometryIn.Type = clsBaseComponent.ComponentType.cwAreaROUT Or objGeometryIn.Type = clsBaseComponent.ComponentType.ecadKO Or objGeometryIn.Type = clsBaseComponent.ComponentType.cwAreaTRACE Or objGeometryIn.Type = clsBaseComponent.ComponentType.cwTestPoint Or objGeometryIn.Type = clsBaseComponent.ComponentType.cwAreaDRILL Then
             If FeatureName.ToUpper.Contains("TOP") Then
                 newkeepout.RoutingLayerType = clsKeepout.RoutingLayers.TOP
             ElseIf FeatureName.ToUpper.Contains("BOTTOM") Then

@@ -141,7 +141,8 @@ Public Class ExportTests
         Assert.All(b.PlatedHoles.Take(b.nPlatedHoles).Concat(b.NonPlatedHoles.Take(b.nNonPlatedHoles)), Sub(h) Assert.Equal(clsExtrusion.enmExtrudeType.cwExtrusion_Thru_All, h.Shape.Extrusions(0).ExtrudeType))
         Assert.Equal(1, b.nRouteKeepOuts)
         Dim ko = b.RouteKeepOuts(0)
-        Assert.True(ko.OnTop)
+        Assert.True(ko.Shape.OnTop)
+        Assert.Equal(clsKeepout.RoutingLayers.TOP, ko.RoutingLayerType)
         Assert.Equal({1.6, 6.6}, {ko.Shape.Extrusions(0).zMin, ko.Shape.Extrusions(0).zMax})
         Assert.Equal({"R0603 R1 20,30 top", "SOIC8 U1 60,40 bottom"}, Instances(b).Select(Function(t) $"{t.Item1.Name} {t.Item2.RefDes} {t.Item2.Xpos},{t.Item2.Ypos} {If(t.Item2.OnTop, "top", "bottom")}"))
     End Sub
