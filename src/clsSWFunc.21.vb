@@ -56,7 +56,7 @@ Partial Public Class clsSWFunc
                     AddHolesForBoard = True
                 End If
             Else
-                ComponentType = clsBaseComponent.ComponentType.Component
+                ComponentType = clsBaseComponent.ComponentType.Mechanical
             End If
 
             Dim Upperbound As Integer

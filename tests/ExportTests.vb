@@ -188,6 +188,7 @@ Public Class ExportTests
         Dim e = t.Item1.Shape.Extrusions(0)
         Assert.Equal("R1 20,30", $"{t.Item2.RefDes} {t.Item2.Xpos},{t.Item2.Ypos}")
         Assert.Equal(4, e.nLineSegments)
+        Assert.Equal(0.5, t.Item1.Shape.Height, 6)
 
         Dim empty As New ExportStand()
         Dim ok As Boolean = True
