@@ -522,9 +522,9 @@ Partial Public Class clsSWFunc
                 'Extract Component Number
                 ComponentNumber = strSuffix
             Case Else   'Features are named Number_Name
-                'Extract Number
-                ComponentNumber = strSuffix
-                'Attach name
+                'Extract Name
+                ComponentName = strSuffix
+                'Attach number
                 ComponentNumber = strTemp
         End Select
 

@@ -176,6 +176,20 @@ Public Class ExportTests
         End Try
     End Sub
 
+    ''' <summary>With Number_Name naming, "0603_RES" gives the part number 0603 and the name RES.</summary>
+    <Fact>
+    Public Sub NumberNameNamingSplitsNumberAndName()
+        Dim s As New ExportStand()
+        s.BuildAssembly(s.BuildBoard(), ExportStand.Comp("0603_RES", "R1", 20, 30))
+        clsOptions.Instance.PrimaryName = 1 : clsOptions.Instance.SecondaryName = 1
+        Try
+            Dim c = Instances(Export(s, False)).Single().Item1
+            Assert.Equal("RES 0603", c.Name & " " & c.PartNumber)
+        Finally
+            clsOptions.Instance.PrimaryName = 0 : clsOptions.Instance.SecondaryName = 0
+        End Try
+    End Sub
+
     ''' <summary>
     ''' A part without named features comes back by its silhouette; without an open model the
     ''' export reports and gives Nothing.
