@@ -94,6 +94,7 @@ Public Class ExportStand
             If comps(i).Item2 = "" Then Continue For
             Dim att As Attribute = def.CreateInstance5(Assy, placed(i + 1), "CWX_" & i, 0, 0)
             CType(att.GetParameter("CWX_Refdes"), Parameter).SetStringValue2(comps(i).Item2, 1, "")
+            CType(placed(i + 1), Component2).ComponentReference = comps(i).Item2
         Next
         BoardPath = board
         Func.SetActiveDoc(Assy)
@@ -174,6 +175,24 @@ Public Class ExportTests
         Finally
             clsOptions.Instance.IgnoreWithoutRefDes = False
         End Try
+    End Sub
+
+    ''' <summary>The assembly's designators, its board component and a feature looked up by name.</summary>
+    <Fact>
+    Public Sub RefDesListBoardNameAndFeatureLookup()
+        Dim s As New ExportStand()
+        s.BuildAssembly(s.BuildBoard(), ExportStand.Comp("R0603", "R1", 20, 30), ExportStand.Comp("SOIC8", "U1", 60, 40))
+        Dim refDes As New List(Of String)
+        s.Func.GetComponentsRefDesList(refDes)
+        Assert.Equal({"R1", "U1"}, refDes)
+        Dim boardComp As Object = Nothing
+        Assert.Equal("PCB-1", s.Func.GetBoardComponentName(boardComp))
+        Assert.Equal(s.BoardPath, CType(boardComp, Component2).GetPathName())
+        Dim found As Boolean
+        s.Func.FindFeatureName("front plane", found)
+        Assert.True(found)
+        s.Func.FindFeatureName("Board", found)
+        Assert.False(found)
     End Sub
 
     ''' <summary>With Number_Name naming, "0603_RES" gives the part number 0603 and the name RES.</summary>
