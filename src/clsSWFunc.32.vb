@@ -173,6 +173,10 @@ Partial Public Class clsSWFunc
             FeatureTypeFromName = cwUDTDEF.clsBaseComponent.ComponentType.ecadCircleCutout
         ElseIf FeatureName.ToUpper.Contains(cwOPTDEF.clsOptions.Instance.GetCADFeatureName(cwUDTDEF.clsBaseComponent.ComponentType.ecadCircleKO).ToUpper) Then
             FeatureTypeFromName = cwUDTDEF.clsBaseComponent.ComponentType.ecadCircleKO
+        ElseIf FeatureName.ToUpper.Contains(cwOPTDEF.clsOptions.Instance.GetCADFeatureName(cwUDTDEF.clsBaseComponent.ComponentType.NonPlatedHole).ToUpper) Then
+            FeatureTypeFromName = cwUDTDEF.clsBaseComponent.ComponentType.NonPlatedHole
+        ElseIf FeatureName.ToUpper.Contains(cwOPTDEF.clsOptions.Instance.GetCADFeatureName(cwUDTDEF.clsBaseComponent.ComponentType.Hole).ToUpper) Then
+            FeatureTypeFromName = cwUDTDEF.clsBaseComponent.ComponentType.Hole
         Else
             FeatureTypeFromName = cwUDTDEF.clsBaseComponent.ComponentType.ecadUnknown
         End If

@@ -247,10 +247,9 @@ Partial Public Class clsSWFunc
                 Dim swLineSeg() As clsLineSegment = Nothing
                 Dim nLineSegIndex As Integer = 1
                 ' VB's And binds tighter than Or, so this reads as (NPTH and not ignored) Or
-                ' (plated and not ignored). A name like "NPTH1" contains "PTH" but starts with
-                ' "N", so only the "P" prefix check keeps non-plated holes out of the plated
-                ' branch.
-                If swCompRef.Name.Contains("NPTH") And Not bIgnoreNPTHs Or (swCompRef.Name.StartsWith("P") And swCompRef.Name.Contains("PTH") And Not bIgnorePTHs) Then
+                ' (plated and not ignored). The kind comes from the configured hole feature
+                ' names, non-plated tested first.
+                If swCompRef.Type = clsBaseComponent.ComponentType.NPTH And Not bIgnoreNPTHs Or (swCompRef.Type = clsBaseComponent.ComponentType.PTH And Not bIgnorePTHs) Then
                     For i = 0 To swCompRef.Shape.nExtrusions - 1
                         Dim nLineSegCount As Integer = swCompRef.Shape.Extrusions(i).nLineSegments
                         swLineSeg = swCompRef.Shape.Extrusions(i).LineSegments

@@ -576,12 +576,11 @@ Partial Public Class ctlExportWizard
                             outerCell.Value = (Me.grdEditFeatureInstances.Rows(x).Cells(0).Value)
 
                             featureName = CStr(Me.grdEditFeatureInstances.Rows(outerRowIndex).Cells(1).Value())
-                            ' "NPTH" must be tested before "PTH", because a name like "NPTH3" also
-                            ' contains "PTH" and would otherwise go to the plated list.
-                            If featureName.Contains("NPTH") Then
+                            ' The feature name's kind picks the non-plated or the plated list.
+                            If FeatureTypeFromName(featureName) = cwBaseComponent.ComponentType.NPTH Then
 
                                 AddToModifiedHolesList(ObjModifiedHolesList.listNonPlatedHoles, ObjHolesList.listNonPlatedHoles, outerRowIndex, False)
-                            ElseIf featureName.Contains("PTH") Then
+                            ElseIf FeatureTypeFromName(featureName) = cwBaseComponent.ComponentType.PTH Then
 
                                 AddToModifiedHolesList(ObjModifiedHolesList.listPlatedHoles, ObjHolesList.listPlatedHoles, outerRowIndex, False)
                             End If
@@ -592,18 +591,18 @@ Partial Public Class ctlExportWizard
                     ' The edited row is recorded again here, so a row that is both edited and
                     ' selected is passed to AddToModifiedHolesList twice.
                     featureName = Me.grdEditFeatureInstances.Rows(x).Cells(1).Value()
-                    If featureName.Contains("NPTH") Then
+                    If FeatureTypeFromName(featureName) = cwBaseComponent.ComponentType.NPTH Then
                         AddToModifiedHolesList(ObjModifiedHolesList.listNonPlatedHoles, ObjHolesList.listNonPlatedHoles, x, False)
-                    ElseIf featureName.Contains("PTH") Then
+                    ElseIf FeatureTypeFromName(featureName) = cwBaseComponent.ComponentType.PTH Then
                         AddToModifiedHolesList(ObjModifiedHolesList.listPlatedHoles, ObjHolesList.listPlatedHoles, x, False)
                     End If
 
                 End If
                 If alIsInEditing Then
                     featureName = Me.grdEditFeatureInstances.Rows(x).Cells(1).Value()
-                    If featureName.Contains("NPTH") Then
+                    If FeatureTypeFromName(featureName) = cwBaseComponent.ComponentType.NPTH Then
                         AddToModifiedHolesList(ObjModifiedHolesList.listNonPlatedHoles, ObjHolesList.listNonPlatedHoles, x, False)
-                    ElseIf featureName.Contains("PTH") Then
+                    ElseIf FeatureTypeFromName(featureName) = cwBaseComponent.ComponentType.PTH Then
                         AddToModifiedHolesList(ObjModifiedHolesList.listPlatedHoles, ObjHolesList.listPlatedHoles, x, False)
                     End If
 

@@ -250,12 +250,12 @@ Partial Public Class ctlExportWizard
                     'Now let's build the rename commands.
                     defaultFeatureName = SWFeature.Name
 
-                    ' Page 4 names the picks as holes, and page 5 names them as cutouts. Both
+                    ' Page 4 names the picks as holes, and page 5 as plated holes. Both
                     ' pages accept the same feature types.
                     If currentPage = 4 Then
                         featureName = cwOPTDEF.clsOptions.Instance.GetCADFeatureName(cwUDTDEF.clsBaseComponent.ComponentType.ePWBHole)
                     Else
-                        featureName = cwOPTDEF.clsOptions.Instance.GetCADFeatureName(cwUDTDEF.clsBaseComponent.ComponentType.ePWBCutout)
+                        featureName = cwOPTDEF.clsOptions.Instance.GetCADFeatureName(cwUDTDEF.clsBaseComponent.ComponentType.PTH)
                     End If
 
                     If defaultFeatureName.ToUpper.Contains(featureName.ToUpper) Then

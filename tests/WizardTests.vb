@@ -122,27 +122,84 @@ Public Class WizardTests
         Assert.False(f.TaskPaneAdded)
     End Sub
 
-    ' An assembly of the board with a keep-out pad: the board face picked on page 2 aligns the assembly, and the
-    ' side chosen for the keep-out on page 6 comes back in the keep-out list and the assembly's properties.
+    ' The board part with a keep-out pad (named as the keep-out page names it) and the given hole cuts (name, x), saved and
+    ' placed in a new assembly; the wizard is shown on its face page with the board's top face picked.
+    Private Function ShowForBoardAssembly(ParamArray holes() As (Name As String, X As Double)) As ModelDoc2
+        Dim part = NewBoardPart()
+        Dim top = TopFace(part.FeatureByName("Boss-Extrude1").GetFaces())
+        For Each h In holes
+            top.Select2(False, 0)
+            part.SketchManager.InsertSketch(True)
+            part.SketchManager.CreateCircleByRadius(h.X, 0.01, 0, 0.0015)
+            part.FeatureManager.FeatureCut(True, False, False, 1, 0, 0.0016, 0, False, False, False, False, 0, 0, False, False, False, False, False, True, True).Name = h.Name
+        Next
+        top.Select2(False, 0)
+        Pad(part, 0.05, 0.02, 0.07, 0.04, 0.001).Name = cwOPTDEF.clsOptions.Instance.GetCADFeatureName(cwUDTDEF.clsBaseComponent.ComponentType.Keepout_Layer) & "1"
+        part.SaveAs4(boardPath, 0, 1, 0, 0)
+        Dim asm As ModelDoc2 = swApp.NewAssembly()
+        Dim comp As Component2 = CType(asm, AssemblyDoc).AddComponents3({boardPath}, New Double() {1, 0, 0, 0, 1, 0, 0, 0, 1, 0, 0, 0, 1, 0, 0, 0}, Nothing)(0)
+        Assert.True(f.ShowExportWizard(False))
+        Assert.Equal(2, CInt(f.objExpWizard.currentPage))
+        Pick(TopFace(CType(comp.GetBodies2(0), Object())(0).GetFaces()), swSelectType_e.swSelFACES)
+        Return asm
+    End Function
+
+    Private ReadOnly boardPath As String = IO.Path.Combine(IO.Path.GetTempPath(), IO.Path.GetRandomFileName() & ".SLDPRT")
+
+    Private Function ListedFeatures() As String()
+        Return Ctl(Of DevComponents.AdvTree.AdvTree)("atFeatures").Nodes.Cast(Of DevComponents.AdvTree.Node)().Select(Function(n) n.Text).ToArray()
+    End Function
+
+    ' the user types a new name for the first hole in the page's hole table (Mono's grid does not mark the cell dirty itself)
+    Private Sub NameFirstHole(name As String)
+        Dim grid = Ctl(Of DataGridView)("grdEditFeatureInstances")
+        grid.CurrentCell = grid.Rows(0).Cells(3)
+        grid.BeginEdit(True)
+        grid.EditingControl.Text = name
+        GetType(DataGridView).GetField("isCurrentCellDirty", BindingFlags.NonPublic Or BindingFlags.Instance).SetValue(grid, True)
+        GetType(DataGridView).GetMethod("OnCurrentCellDirtyStateChanged", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(grid, {EventArgs.Empty})
+        grid.EndEdit()
+    End Sub
+
+    ' The board's non-plated hole is listed on page 4 and its plated hole on page 5, each with its generated hole name; the
+    ' names typed there reach the export's hole list and the assembly's properties.
+    <Fact>
+    Public Sub AssemblyHolePagesListTheBoardHolesAndKeepTheirNewNames()
+        Dim o = cwOPTDEF.clsOptions.Instance
+        Dim plated = o.GetCADFeatureName(cwUDTDEF.clsBaseComponent.ComponentType.Hole), unplated = o.GetCADFeatureName(cwUDTDEF.clsBaseComponent.ComponentType.NonPlatedHole)
+        Dim asm = ShowForBoardAssembly((plated, 0.01), (unplated, 0.09))
+        Try
+            ClickNext() : ClickNext()
+            Assert.Equal(4, CInt(f.objExpWizard.currentPage))
+            Assert.Equal({unplated}, ListedFeatures())
+            NameFirstHole("MH1")
+            ClickNext()
+            Assert.Equal({plated}, ListedFeatures())
+            NameFirstHole("VIA1")
+            ClickNext() : ClickNext() : ClickNext()
+
+            Dim hole = cwLanguage.clsLanguage.langStr(1571) & " 1"
+            Dim h = f.objModifiedHolesList
+            Assert.Equal({unplated, hole, "MH1"}, h.listNonPlatedHoles.Select(Function(x) {x.SWFeatureName, x.CircuitWorksFeatureName, x.userDefinedName}).Single())
+            Assert.Equal({plated, hole, "VIA1"}, h.listPlatedHoles.Select(Function(x) {x.SWFeatureName, x.CircuitWorksFeatureName, x.userDefinedName}).Single())
+            Assert.Equal("VIA1", asm.GetCustomInfoValue("", hole & "_PTH_ExportedName"))
+        Finally
+            IO.File.Delete(boardPath)
+        End Try
+    End Sub
+
+    ' The board face picked on page 2 aligns the assembly; page 6 lists the board's keep-out, and the side chosen for it
+    ' comes back in the keep-out list and the assembly's properties.
     <Fact>
     Public Sub AssemblyAlignmentAndKeepoutSideReachTheExport()
-        Dim part = NewBoardPart()
-        TopFace(part.FeatureByName("Boss-Extrude1").GetFaces()).Select2(False, 0)
-        Pad(part, 0.05, 0.02, 0.07, 0.04, 0.001).Name = "RefSurface1"
-        Dim path = IO.Path.Combine(IO.Path.GetTempPath(), IO.Path.GetRandomFileName() & ".SLDPRT")
-        part.SaveAs4(path, 0, 1, 0, 0)
-        Dim asm As ModelDoc2 = swApp.NewAssembly()
-        Dim comp As Component2 = CType(asm, AssemblyDoc).AddComponents3({path}, New Double() {1, 0, 0, 0, 1, 0, 0, 0, 1, 0, 0, 0, 1, 0, 0, 0}, Nothing)(0)
         Dim completed As Integer = 0
         AddHandler f.WizardCompleted, Sub() completed += 1
+        Dim asm = ShowForBoardAssembly()
         Try
-            Assert.True(f.ShowExportWizard(False))
-            Assert.Equal(2, CInt(f.objExpWizard.currentPage))
-            Pick(TopFace(CType(comp.GetBodies2(0), Object())(0).GetFaces()), swSelectType_e.swSelFACES)
             For pg = 2 To 5
                 ClickNext()
             Next
-            Pick(comp.FeatureByName("RefSurface1"), swSelectType_e.swSelBODYFEATURES)
+            Assert.Equal({"RefSurface1"}, ListedFeatures())
             Ctl(Of ComboBox)("cboBoardSide").SelectedIndex = 2
             ClickNext()
             ClickNext()
@@ -153,7 +210,7 @@ Public Class WizardTests
             Assert.Equal({"RefSurface1", "Bottom"}, {ko.KeepoutName, ko.BoardSide})
             Assert.Equal("Bottom", asm.GetCustomInfoValue("", "RefSurface1_ExportedName"))
         Finally
-            IO.File.Delete(path)
+            IO.File.Delete(boardPath)
         End Try
     End Sub
 

@@ -30,8 +30,9 @@ Namespace cwUDTDEF
             Hole = 21 : Platedhole = 21 : eHolesPlated = 21 : SK_PLATEDHOLE = 21 : PTH = 21 : CWHoles = 21 : ePWBHole = 21
             NonPlatedHole = 22 : eHolesNonPlated = 22 : SK_NONPLATEDHOLE = 22 : NPTH = 22 : CWUnplatedHoles = 22
             Electrical = 23 : ElectricalHardware = 23
-            ElectricalHoles = 24
-            MountingHoles = 25
+            ' the export wizard's hole pages: page 4 takes the non-plated holes, page 5 the plated ones
+            ElectricalHoles = NonPlatedHole
+            MountingHoles = Hole
             Assembly = 26
             Part = 27
             BasePart = 28
@@ -98,7 +99,7 @@ Namespace cwUDTDEF
             ePWBKeepoutBoardInsertGeometry = 98
             ' CAD sketch entities and keep-out geometry
             Arc = 100
-            Circle = 101
+            Circle = NonPlatedHole ' the wizard's name kind of non-plated hole features (tested before the plated one)
             Ellipse = 102
             Rectangle = 103
             Slot = 104
@@ -109,7 +110,7 @@ Namespace cwUDTDEF
             VertexRectangle = 109
             ThreePointBoxCylinder = 110
             RoundedSlot = 111
-            HoleWizard = 112
+            HoleWizard = Hole ' the wizard's name kind of plated hole features
             PlaneProfile = 113
             Sketch = 114
             SketchPoint = 115
@@ -124,7 +125,7 @@ Namespace cwUDTDEF
             All_Mid_Layers = Sketch
             Top_Layer = ThreePointBoxCylinder
             Bottom_Layer = CornerRectangle
-            Mid_Layer = HoleWizard
+            Mid_Layer = Spline
             MechanicalLayer1 = VertexRectangle
             MechanicalLayer2 = Slot
             MechanicalLayer3 = RoundedSlot
@@ -136,7 +137,7 @@ Namespace cwUDTDEF
             RoutedCopper = 152
             RoutedExtendedPad = 153
             RoutedFill = 154
-            RoutedKeepout = 155
+            RoutedKeepout = Keepout_Layer ' the keep-outs the wizard's keep-out page lists are those it names
             RoutedGroundFill = 156
             RoutedCutoutActive = 157
             RoutedCutoutInactive = 158
