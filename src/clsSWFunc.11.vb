@@ -437,7 +437,7 @@ Partial Public Class clsSWFunc
         Dim swFeature As SolidWorks.Interop.sldworks.Feature
         Dim iIndex As Integer = 0
         Dim nIndex As Integer
-        Dim blnIsMirroredIn As Boolean
+        Dim blnIsMirroredIn As Boolean = clsOptions.Instance.IsUndersideRotationClockwise(SystemName)
         Dim LogString As String = ""
         Dim count As Integer = 1
 

@@ -80,6 +80,8 @@ Partial Public Class clsSWFunc
 
                 'Get the current component
                 component = ComponentsIn(i)
+                ' A component whose file is missing is reported and left out, so the others are still placed.
+                If Not File.Exists(component.CADPath) Then RaiseEvent SendFeedback(clsLanguage.langStr(611, component.Name, component.CADPath), 0) : Continue For
 
                 'Reset
                 hasPosition = False
@@ -368,7 +370,7 @@ Partial Public Class clsSWFunc
 
             'Return the original conventions and position of the c/w file
             'Set the current conventions
-            SetCurrentAssyAlignment(CByte(CStr(clsOptions.Instance.Orientation)))
+            SetCurrentAssyAlignment(CByte(CStr(orientation)))
 
             'Add custom summary information to the sestupAD
             If Not CWFilename = "" Then

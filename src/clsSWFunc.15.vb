@@ -308,8 +308,8 @@ Partial Public Class clsSWFunc
                 currentConfig.GetParameters(valNames, valValues) 'not sure if will be ordered with Thickness first
 
                 ' Each outline value is converted to millimetres before the compare. Centimetres
-                ' are divided by 0.1 (2.5 gives 25), metres by 0.001 (0.006 gives 6) and inches by
-                ' 0.0393 (0.25 gives about 6.36). A configuration matches when it is within 0.01
+                ' are divided by 0.1 (2.5 gives 25), metres by 0.001 (0.006 gives 6) and inches
+                ' multiplied by 25.4 (0.25 gives 6.35). A configuration matches when it is within 0.01
                 ' mm of the required height.
                 For j As Integer = 0 To valNames.Count - 1
                     If valNames(j) = "D1@Component_Outline" Then
@@ -321,7 +321,7 @@ Partial Public Class clsSWFunc
                         ElseIf CType(units(0), Int32) = swUnitsLinear_e.swMETER Then 'Meters
                             currentInstanceHeight = currentInstanceHeight / 0.001
                         ElseIf CType(units(0), Int32) = swUnitsLinear_e.swINCH Then 'Inches
-                            currentInstanceHeight = currentInstanceHeight / 0.0393
+                            currentInstanceHeight = currentInstanceHeight * 25.4
                         End If
 
                         If Math.Abs(currentInstanceHeight - desiredInstanceHeight) < 0.01 Then
