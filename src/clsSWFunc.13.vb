@@ -53,13 +53,14 @@ Partial Public Class clsSWFunc
         Dim objModel As ModelDoc2
 
         Try
-            objModel = objSWApp.ActiveDoc
+            objModel = objSWApp.ActiveDoc : objSWModel = objModel
             ' Component IDs take the form Name@Title, where Title is the active document's title
             ' after StripSuffix with ".", so the raw part name alone does not select.
             NameIn = NameIn & "@" & StripSuffix(objModel.GetTitle(), ".", "")
             ' Append is False, so this replaces any existing selection. With SelectOnly set, the
             ' view is left unchanged.
-            If objModel.Extension.SelectByID2(NameIn, "COMPONENT", 0, 0, 0, False, 0, Nothing, 0) And Not SelectOnly Then
+            If Not objModel.Extension.SelectByID2(NameIn, "COMPONENT", 0, 0, 0, False, 0, Nothing, 0) Then Return False
+            If Not SelectOnly Then
                 AssyAlignment = GetCurrentAssyAlignment()
                 ' An alignment of 0 means no usable assembly alignment. The GoTo then skips the
                 ' True at the Exit_Function label.
