@@ -10,7 +10,8 @@ Public Class ViewNotesTests
 
     ' an assembly aligned 1 (board in XY) with R1-1 and U1-1 on top and C1-1 below, its host names kept; then a
     ' fresh library instance, as when the saved assembly is opened again
-    Private Shared Function Board(app As SldWorks, ByRef f As clsSWFunc) As Object
+    Private Shared Function Board(ByRef f As clsSWFunc) As Object
+        Dim app As New SldWorks()
         f = clsSWFunc.CreateInstance(app)
         Dim comps As clsBaseComponent() = {CT.Comp("RES", CT.MakePart(app, "R1.sldprt"), "R1", 10, 20, True, 0),
                                            CT.Comp("IC", CT.MakePart(app, "U1.sldprt"), "U1", 30, 40, True, 90),
@@ -39,9 +40,8 @@ Public Class ViewNotesTests
 
     <Fact>
     Public Sub ZoomsAndSelectsByNameAndByTheStoredAlignment()
-        Dim app As New SldWorks()
         Dim f As clsSWFunc = Nothing
-        Dim asm = Board(app, f)
+        Dim asm = Board(f)
         Dim views As List(Of String) = asm.ViewLog
 
         Assert.True(f.ZoomByName("U1-1", True, False))
@@ -62,9 +62,8 @@ Public Class ViewNotesTests
 
     <Fact>
     Public Sub AnnotatesOneBoardSideAndDeletesTheNotes()
-        Dim app As New SldWorks()
         Dim f As clsSWFunc = Nothing
-        Dim asm = Board(app, f)
+        Dim asm = Board(f)
         Dim err = ""
         ' top side by reference designator, at the centre of each component's box (mm)
         Assert.Equal(0, CInt(f.AddAssyAnnotations(0, 0, 0, False, True, err)))
