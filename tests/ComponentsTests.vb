@@ -164,6 +164,11 @@ Public Class ComponentsTests
         ' no height matches: a configuration named by the height, its outline set to it
         Assert.True(f.ChangeConfigurationByRefDes(r, 0, 1.2))
         Assert.Equal("1.2", asm.GetComponentByName("R1").ReferencedConfiguration)
+        ' which the next change to that height finds again
+        Dim n = asm.GetComponentByName("R1").GetModelDoc2().GetConfigurationNames().Length
+        Assert.True(f.ChangeConfigurationByRefDes(r, 0, 0.5) And f.ChangeConfigurationByRefDes(r, 0, 1.2))
+        Assert.Equal("1.2", asm.GetComponentByName("R1").ReferencedConfiguration)
+        Assert.Equal(n, asm.GetComponentByName("R1").GetModelDoc2().GetConfigurationNames().Length)
     End Sub
 
 End Class
