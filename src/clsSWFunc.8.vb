@@ -331,7 +331,7 @@ Partial Public Class clsSWFunc
                             ElseIf unitsIn(0) = 2 Then
                                 covValue = covValue / 0.001  'meters to mm
                             ElseIf unitsIn(0) = 3 Then
-                                covValue = covValue / 0.0393    'in to mm
+                                covValue = covValue * 25.4    'in to mm
                             End If
                             Dim tVal As String = HeightList(y).ToString
 
@@ -485,7 +485,7 @@ Partial Public Class clsSWFunc
                         ElseIf unitsIn(0) = 2 Then
                             covValue = covValue / 0.001  'meters to mm
                         ElseIf unitsIn(0) = 3 Then
-                            covValue = covValue / 0.0393    'in to mm
+                            covValue = covValue * 25.4    'in to mm
                         End If
                         ' Rounding to two decimals turns 25.449 into 25.45.
                         covValue = Math.Round(covValue, 2)
@@ -571,7 +571,7 @@ Partial Public Class clsSWFunc
         Try
             Dim Result As String
             Result = objSWPartModel.GetCustomInfoValue(ConfigName, PropertyName)
-            Success = True
+            Success = ExistsInStringArray(objSWPartModel.GetCustomInfoNames2(ConfigName), PropertyName)
             Return Result
         Catch ex As Exception
             Success = False

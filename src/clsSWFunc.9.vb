@@ -104,10 +104,9 @@ Partial Public Class clsSWFunc
 
             ' The empty configuration name reads the document-level property names, so the
             ' existence check ignores ConfigName.
-            Dim _allProperties As String() = objSWModel.GetCustomInfoNames2("")
+            Dim _allProperties As String() = If(objSWModel.GetCustomInfoNames2(""), New String() {})
             Dim result As Boolean
-            ' When the document has no custom properties, nothing is written and False is
-            ' returned, but the save flag is still set.
+            ' A document without custom properties gives an empty list, so the property is added.
             If _allProperties IsNot Nothing Then
                 If _allProperties.Contains(PropertyName) = False Then
                     result = AddCustomProperty(ConfigName, PropertyName, PropertyValue)
