@@ -46,7 +46,7 @@ Partial Public Class clsSWFunc
 
         Try
             ' Any database exception is reported as False.
-            objDatabase.UpdatePLMIDForDocument(documentName, plmID, IsBoard)
+            Return objDatabase.UpdatePLMIDForDocument(documentName, plmID, IsBoard)
         Catch ex As Exception
             Return False
         End Try

@@ -137,7 +137,7 @@ Partial Public Class clsSWFunc
     End Function
 
     Public Sub DeleteLatestCacheDir()
-        If (uploadedfilePath IsNot Nothing) Then
+        If (uploadedfilePath <> "") Then
             ' Only the most recently written subdirectory is cleaned. The first directory found
             ' seeds the comparison.
             Dim allDirPaths As String() = Directory.GetDirectories(uploadedfilePath)
