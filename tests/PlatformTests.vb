@@ -83,4 +83,22 @@ Public Class PlatformTests
         Assert.False(File.Exists(Path.Combine(dir, "L0603.SLDPRT")))
     End Sub
 
+    ''' <summary>When method B fails too, method C takes the PLM id of the latest part in the CAD Explorer cache.</summary>
+    <Fact>
+    Public Sub SecondFailureTakesTheCadExplorerCopy()
+        Dim p As String = Path.Combine(dir, "D1.SLDPRT"), plmID As String = ""
+        CType(app.NewPart(), ModelDoc2).SaveAs4(p, 0, 1, 0, 0)
+        Assert.True(cad.OpenAndUploadFileToPlatForm(p, plmID))
+        cad.uploadedfilePath = Path.Combine(dir, "explorer")
+        Directory.CreateDirectory(Path.Combine(cad.uploadedfilePath, "s1"))
+        CType(app.OpenDoc(p, 1), ModelDoc2).SaveAs4(Path.Combine(cad.uploadedfilePath, "s1", "D1.sldprt"), 0, 1, 0, 0)
+        app.CloseAllDocuments(True)
+        RoutingComponentManager.FailingSaves = 2
+        Dim cachePath As String = "", fromC As String = ""
+        Dim held As String = SaveToPlatform("D1", cachePath, fromC)
+        Assert.Equal({plmID, plmID}, {fromC, held})
+        Assert.True(cad.methodBFailing)
+        Assert.True(File.Exists(cachePath))
+    End Sub
+
 End Class
