@@ -207,7 +207,7 @@ Partial Public Class clsSWFunc
         If colBodies Is Nothing Then Return resultBody
 
         ' The unused copy is released before handing back the first body of the result.
-        System.Runtime.InteropServices.Marshal.ReleaseComObject(resultBody)
+        If System.Runtime.InteropServices.Marshal.IsComObject(resultBody) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(resultBody)
         Return colBodies(0)
 
     End Function

@@ -279,7 +279,7 @@ RestartTraces:
             Next
             'export to PCAD check
             If Not selectedPartNames Is Nothing And Not traceAdded Then
-                Marshal.ReleaseComObject(baseBody)
+                If Marshal.IsComObject(baseBody) Then Marshal.ReleaseComObject(baseBody)
                 baseBody = testBody
                 traceAdded = True
                 idx = 0

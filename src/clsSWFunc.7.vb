@@ -110,11 +110,11 @@ Partial Public Class clsSWFunc
             ' The first time the loop passes index 1 with acceptFill still set, it switches to the
             ' signal pass. Unless only top and bottom are built on a board that isn't three
             ' layers, it rewinds to index 1. Index 1 is then built twice: once against the layer
-            ' below it and once against the layer above it.
+            ' below it and once against the layer above it, which uses up the three-layer rewind below.
             If acceptFill And nLayerLoop > 1 Then
                 acceptFill = False
                 If OnlyTopAndBottom = False Or numLayers = 3 Then
-                    nLayerLoop = 1
+                    nLayerLoop = 1 : dontExit = False
                 End If
             End If
             If OnlyTopAndBottom Then
@@ -287,7 +287,7 @@ Partial Public Class clsSWFunc
                     For Each objTB As Body2 In aCombinedBodies
                         ' These feature names must match the names selected for colouring at the
                         ' end of the layer.
-                        pdoc.CreateFeatureFromBody3(objTB, True, swCreateFeatureBodyOpts_e.swCreateFeatureBodySimplify).Name = "TRACES" & LastLayerFill.ToString
+                        pdoc.CreateFeatureFromBody3(objTB, True, swCreateFeatureBodyOpts_e.swCreateFeatureBodySimplify).Name = "TRACES" & counter.ToString
                     Next
                 End If
             End If
@@ -369,7 +369,7 @@ Partial Public Class clsSWFunc
                     If Not (aCombinedBodies Is Nothing) Then
                         If Not asOneFeature Then
                             For Each objPB As Body2 In aCombinedBodies
-                                pdoc.CreateFeatureFromBody3(objPB, True, swCreateFeatureBodyOpts_e.swCreateFeatureBodySimplify).Name = "PADS" & LastLayerFill.ToString
+                                pdoc.CreateFeatureFromBody3(objPB, True, swCreateFeatureBodyOpts_e.swCreateFeatureBodySimplify).Name = "PADS" & counter.ToString
                             Next
                         End If
                     End If
@@ -444,7 +444,7 @@ Partial Public Class clsSWFunc
                     If Not (aCombinedBodies Is Nothing) Then
                         If Not asOneFeature Then
                             For Each objPB As Body2 In aCombinedBodies
-                                pdoc.CreateFeatureFromBody3(objPB, True, swCreateFeatureBodyOpts_e.swCreateFeatureBodySimplify).Name = "COPPERS" & LastLayerFill.ToString
+                                pdoc.CreateFeatureFromBody3(objPB, True, swCreateFeatureBodyOpts_e.swCreateFeatureBodySimplify).Name = "COPPERS" & counter.ToString
                             Next
                         End If
                     End If
@@ -460,20 +460,20 @@ Partial Public Class clsSWFunc
                 ' Each named feature is selected and recoloured in turn. lColor and TBrightness
                 ' are used, while the other material values come from the part. VIAS features are
                 ' not created in this method.
-                swmodel.Extension.SelectByID2("TRACES" & LastLayerFill.ToString, "REFSURFACE", 0, 0, 0, False, 0, Nothing, 0)
-                swmodel.SelectedFeatureProperties(lColor, MatProps(3), MatProps(4), MatProps(5), MatProps(6), TBrightness, MatProps(8), False, False, "TRACES" & LastLayerFill.ToString)
+                swmodel.Extension.SelectByID2("TRACES" & counter.ToString, "REFSURFACE", 0, 0, 0, False, 0, Nothing, 0)
+                swmodel.SelectedFeatureProperties(lColor, MatProps(3), MatProps(4), MatProps(5), MatProps(6), TBrightness, MatProps(8), False, False, "TRACES" & counter.ToString)
                 swmodel.ClearSelection2(True)
 
-                swmodel.Extension.SelectByID2("COPPERS" & LastLayerFill.ToString, "REFSURFACE", 0, 0, 0, False, 0, Nothing, 0)
-                swmodel.SelectedFeatureProperties(lColor, MatProps(3), MatProps(4), MatProps(5), MatProps(6), TBrightness, MatProps(8), False, False, "COPPERS" & LastLayerFill.ToString)
+                swmodel.Extension.SelectByID2("COPPERS" & counter.ToString, "REFSURFACE", 0, 0, 0, False, 0, Nothing, 0)
+                swmodel.SelectedFeatureProperties(lColor, MatProps(3), MatProps(4), MatProps(5), MatProps(6), TBrightness, MatProps(8), False, False, "COPPERS" & counter.ToString)
                 swmodel.ClearSelection2(True)
 
-                swmodel.Extension.SelectByID2("VIAS" & LastLayerFill.ToString, "REFSURFACE", 0, 0, 0, False, 0, Nothing, 0)
-                swmodel.SelectedFeatureProperties(lColor, MatProps(3), MatProps(4), MatProps(5), MatProps(6), TBrightness, MatProps(8), False, False, "VIAS" & LastLayerFill.ToString)
+                swmodel.Extension.SelectByID2("VIAS" & counter.ToString, "REFSURFACE", 0, 0, 0, False, 0, Nothing, 0)
+                swmodel.SelectedFeatureProperties(lColor, MatProps(3), MatProps(4), MatProps(5), MatProps(6), TBrightness, MatProps(8), False, False, "VIAS" & counter.ToString)
                 swmodel.ClearSelection2(True)
 
-                swmodel.Extension.SelectByID2("PADS" & LastLayerFill.ToString, "REFSURFACE", 0, 0, 0, False, 0, Nothing, 0)
-                swmodel.SelectedFeatureProperties(lColor, MatProps(3), MatProps(4), MatProps(5), MatProps(6), TBrightness, MatProps(8), False, False, "PADS" & LastLayerFill.ToString)
+                swmodel.Extension.SelectByID2("PADS" & counter.ToString, "REFSURFACE", 0, 0, 0, False, 0, Nothing, 0)
+                swmodel.SelectedFeatureProperties(lColor, MatProps(3), MatProps(4), MatProps(5), MatProps(6), TBrightness, MatProps(8), False, False, "PADS" & counter.ToString)
                 swmodel.ClearSelection2(True)
             Else
 
