@@ -101,10 +101,12 @@ Public Class ThermalTests
         f.ExtrudeAndColour("Board", board.Shape.Extrusions(0), 0, 128, 0, 0, 0, False)
     End Sub
 
+    Private Shared Sub Quiet(a As Object, b As Integer)
+    End Sub
+
+    ' the copper in colour (255, 128, 0), transparency 500 of 1000
     Private Function Model(revs As clsECADRevisions, asOneFeature As Boolean, onlyTopAndBottom As Boolean) As Integer
-        Return f.ModelTracesPads(revs, 255, 128, 0, 500, asOneFeature, Sub(m, i)
-                                                                      End Sub, Sub(n, t)
-                                                                               End Sub, onlyTopAndBottom)
+        Return f.ModelTracesPads(revs, 255, 128, 0, 500, asOneFeature, AddressOf Quiet, AddressOf Quiet, onlyTopAndBottom)
     End Function
 
     Private Function CopperFeatures() As List(Of Feature)
@@ -129,7 +131,7 @@ Public Class ThermalTests
         Assert.Equal({"Top"}, Names())
         Dim mp = CType(CopperFeatures()(0).GetMaterialPropertyValues2(0, Nothing), Double())
         Assert.Equal({1, 128 / 255, 0}, mp.Take(3))
-        Assert.Equal(0.5, mp(7))   ' transparency 500 of 1000
+        Assert.Equal(0.5, mp(7))
         Assert.Equal(Math.Round(CopperArea / 8000 * 100, 2), revs.objECAD.Layers(2).conductivePercentage)
         Assert.Equal(0, revs.objECAD.Layers(0).conductivePercentage)
         ' the copper stands from the middle of the core (0.8 mm) to the top of the top layer (1.635 mm)
