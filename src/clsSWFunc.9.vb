@@ -106,6 +106,7 @@ Partial Public Class clsSWFunc
             ' existence check ignores ConfigName.
             Dim _allProperties As String() = If(objSWModel.GetCustomInfoNames2(""), New String() {})
             Dim result As Boolean
+            ' A document without custom properties gives an empty list, so the property is added.
             If _allProperties IsNot Nothing Then
                 If _allProperties.Contains(PropertyName) = False Then
                     result = AddCustomProperty(ConfigName, PropertyName, PropertyValue)
@@ -136,7 +137,7 @@ Partial Public Class clsSWFunc
     End Function
 
     Public Sub DeleteLatestCacheDir()
-        If (uploadedfilePath IsNot Nothing) Then
+        If (uploadedfilePath <> "") Then
             ' Only the most recently written subdirectory is cleaned. The first directory found
             ' seeds the comparison.
             Dim allDirPaths As String() = Directory.GetDirectories(uploadedfilePath)
