@@ -539,7 +539,7 @@ Partial Public Class clsSWFunc
                         objExtrusion.zMax = objGeometryIn.Shape.Extrusions(extrusionindex).zMax
                     End If
 
-                    ' A lone arc is a simple round hole: its centre plus the geometry's Xpos and
+                    ' A lone circle is a simple round hole: its centre plus the geometry's Xpos and
                     ' Ypos becomes the hole position, and the added segment is centred on the
                     ' hole's origin.
                     If objGeometryIn.Shape.Extrusions(extrusionindex).nLineSegments = 1 And objGeometryIn.Shape.Extrusions(extrusionindex).LineSegments(0).segType = cwUDTDEF.clsLineSegment.enumsegType.Circle Then
