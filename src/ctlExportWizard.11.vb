@@ -1,4 +1,3 @@
-Imports System.Collections.Generic
 Imports cwUDTDEF
 
 Partial Public Class ctlExportWizard

@@ -1,6 +1,5 @@
 Imports System.IO
 Imports System.Runtime.InteropServices
-Imports System.Windows.Forms
 Imports Microsoft.Win32
 Imports SolidWorks.Interop.sldworks
 Imports Xunit

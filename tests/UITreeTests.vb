@@ -1,4 +1,3 @@
-Imports System.Windows.Forms
 Imports Xunit
 Imports cwUDTDEF
 Imports cwUDTTree

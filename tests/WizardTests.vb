@@ -1,5 +1,4 @@
 Imports System.Reflection
-Imports System.Windows.Forms
 Imports Xunit
 Imports swCADFunc
 Imports SolidWorks.Interop.sldworks
