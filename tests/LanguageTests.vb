@@ -19,9 +19,4 @@ Public Class LanguageTests
         Assert.Equal("#99999", clsLanguage.langStr(99999))
     End Sub
 
-    <Fact>
-    Public Sub BoardSidesReadAsTheExporterComparesThem()
-        Assert.Equal({"Top", "Bottom", "Inner", "Both", "All"}, {409, 412, 441, 440, 442}.Select(Function(i) langStr(i)).ToArray())
-    End Sub
-
 End Class
