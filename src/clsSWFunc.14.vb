@@ -85,7 +85,7 @@ Partial Public Class clsSWFunc
                 End If
             End If
 
-            objModelDoc.SetAddToDB(True)
+            objModelDoc?.SetAddToDB(True)
 
             If objModelDoc Is Nothing Then
                 UpdateBoardEntities = False

@@ -224,12 +224,12 @@ Partial Public Class clsSWFunc
 
                 Dim runningNumber As Boolean = False
 
-                ' Only Boards(0) is searched. The scan stops at the first component whose
-                ' Buildstatus is not 1, so later components are never matched.
+                ' Only Boards(0) is searched. Components whose Buildstatus is not 1 are
+                ' skipped.
                 For i As Integer = 0 To objRevisions.latest.objECAD.Boards(0).nComponents - 1
-                    ' Once runningNumber is set, the next outer iteration exits. Each
+                    ' Once runningNumber is set, the remaining components are skipped. Each
                     ' designator is therefore applied to at most one instance.
-                    If runningNumber Or Not (objRevisions.latest.objECAD.Boards(0).Components(i).Buildstatus = 1) Then Exit For
+                    If runningNumber Or Not (objRevisions.latest.objECAD.Boards(0).Components(i).Buildstatus = 1) Then Continue For
 
                     For j As Integer = 0 To objRevisions.latest.objECAD.Boards(0).Components(i).nInstances - 1
                         If Not (objRevisions.latest.objECAD.Boards(0).Components(i).Instances(j).RefDes = refDes) Then Continue For

@@ -316,10 +316,9 @@ Partial Public Class clsSWFunc
                 End If
 
               Case "CoordSys"
-                ' The feature name is upper-cased but UCSName is compared as it stands, so it
-                ' matches only when the option is upper case. UserDefinedOffset becomes 1 on
+                ' The feature name and UCSName are compared ignoring case. UserDefinedOffset becomes 1 on
                 ' success and 2 on failure, and a later matching feature overrides both.
-                If objFeature.Name.ToUpper() = clsOptions.Instance.UCSName And Not Lightweight Then
+                If objFeature.Name.ToUpper() = clsOptions.Instance.UCSName.ToUpper() And Not Lightweight Then
                   objCoordSysData = objFeature.GetDefinition()
                   If ProcessUserDefinedCoordSys(objCurrentComponent, objCoordSysData, CptOrientation, xOffset, yOffset, zValue, RotOffset, bUpsideDown) Then
                     UpsideDown = bUpsideDown

@@ -114,7 +114,7 @@ Partial Public Class ctlExportWizard
             FeatureType = cwUDTDEF.clsBaseComponent.ComponentType.Ellipse
 
         ElseIf FeatureName.ToUpper.Contains(cwOPTDEF.clsOptions.Instance.GetCADFeatureName(cwUDTDEF.clsBaseComponent.ComponentType.Arc).ToUpper) Then
-            FeatureType = cwUDTDEF.clsBaseComponent.ComponentType.Ellipse
+            FeatureType = cwUDTDEF.clsBaseComponent.ComponentType.Arc
             'feature name contains Arc
 
         ElseIf FeatureName.ToUpper.Contains(cwOPTDEF.clsOptions.Instance.GetCADFeatureName(cwUDTDEF.clsBaseComponent.ComponentType.Circle).ToUpper) Then

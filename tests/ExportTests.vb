@@ -230,4 +230,27 @@ Public Class ExportTests
         Assert.NotEmpty(empty.Feedback)
     End Sub
 
+    ''' <summary>A coordinate system named as the UCS option, in mixed case, gives the instance its origin.</summary>
+    <Fact>
+    Public Sub MixedCaseUcsGivesTheInstanceItsOrigin()
+        Dim s As New ExportStand()
+        s.BuildAssembly(s.BuildBoard(), ExportStand.Comp("R0603", "R1", 20, 30))
+        Dim part As ModelDoc2 = CType(CType(s.Assy, AssemblyDoc).GetComponents(True)(1), Component2).GetModelDoc2()
+        Dim sm As SketchManager = part.SketchManager
+        sm.Insert3DSketch(True)
+        Dim o As Object = sm.CreatePoint(0.001, 0.0005, 0.0016)
+        Dim x As Object = sm.CreateLine(0.001, 0.0005, 0.0016, 0.002, 0.0005, 0.0016)
+        Dim y As Object = sm.CreateLine(0.001, 0.0005, 0.0016, 0.001, 0.0015, 0.0016)
+        sm.Insert3DSketch(True)
+        part.FeatureManager.CreateCoordinateSystem(o, x, y, Nothing).Name = "MyCS"
+        Dim old As String = clsOptions.Instance.UCSName
+        clsOptions.Instance.UCSName = "MyCS"
+        Try
+            Dim i = Instances(Export(s, False)).Single().Item2
+            Assert.Equal("21,30.5", $"{i.Xpos},{i.Ypos}")
+        Finally
+            clsOptions.Instance.UCSName = old
+        End Try
+    End Sub
+
 End Class

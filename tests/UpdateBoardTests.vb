@@ -78,4 +78,15 @@ Public Class UpdateBoardTests
         Assert.False(handler.SuspendNotifications)
     End Sub
 
+    ' A suppressed component selected in the assembly leaves no model to update: the update is refused.
+    <Fact>
+    Public Sub SelectedSuppressedComponentIsRefused()
+        Dim s As New ExportStand()
+        s.BuildAssembly(s.BuildBoard(), ExportStand.Comp("R0603", "R1", 20, 30))
+        Dim r1 As SolidWorks.Interop.sldworks.Component2 = CType(s.Assy, SolidWorks.Interop.sldworks.AssemblyDoc).GetComponents(True)(1)
+        r1.SetSuppression2(0)
+        r1.Select2(False, 0)
+        Assert.False(s.Func.UpdateBoardEntities(s.Func.GetBoardComponentName(), New clsBoard, New clsBoard, ""))
+    End Sub
+
 End Class

@@ -213,4 +213,24 @@ Public Class WizardTests
         End Try
     End Sub
 
+    ' A feature named as an arc picked on page 6 takes the keep-out type then chosen in the combo, in its listed name.
+    <Fact>
+    Public Sub KeepoutNamedAsAnArcTakesTheChosenType()
+        Dim asm = ShowForBoardAssembly()
+        Try
+            Dim part As ModelDoc2 = CType(CType(asm, AssemblyDoc).GetComponents(True)(0), Component2).GetModelDoc2()
+            part.Extension.SelectByID2("Front Plane", "PLANE", 0, 0, 0, False, 0, Nothing, 0)
+            Dim arc = Pad(part, 0.01, 0.05, 0.02, 0.06, 0.001)
+            arc.Name = cwOPTDEF.clsOptions.Instance.GetCADFeatureName(cwUDTDEF.clsBaseComponent.ComponentType.Arc) & "1"
+            For pg = 2 To 5
+                ClickNext()
+            Next
+            Pick(arc, swSelectType_e.swSelBODYFEATURES)
+            Ctl(Of ComboBox)("cboKeepoutType").SelectedIndex = 1
+            Assert.Equal(cwOPTDEF.clsOptions.Instance.GetCADFeatureName(cwUDTDEF.clsBaseComponent.ComponentType.All_Top_Layers) & "1", Ctl(Of DevComponents.AdvTree.AdvTree)("atFeatures").SelectedNode.Cells(1).Text)
+        Finally
+            IO.File.Delete(boardPath)
+        End Try
+    End Sub
+
 End Class
