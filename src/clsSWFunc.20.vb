@@ -297,7 +297,7 @@ Partial Public Class clsSWFunc
                   ' Rotation.
                   Select Case cptType
                     Case clsBaseComponent.ComponentType.Board, clsBaseComponent.ComponentType.Panel, clsBaseComponent.ComponentType.Pallet
-                      If zMin < BoardZMin Then BoardZMin = zMin
+                      If zMin < BoardZMin Or BoardZMax = BoardZMin Then BoardZMin = zMin
                       If zMax > BoardZMax Then BoardZMax = zMax
                       CptGeo(nCpt).Name = objFeature.Name
                     Case clsBaseComponent.ComponentType.Component, clsBaseComponent.ComponentType.Mechanical

@@ -79,9 +79,9 @@ Partial Public Class ctlExportWizard
 
                         Case "CoordSys"
                             If findCWX Then
-                                ' Only the feature name is upper-cased, so this matches only when
-                                ' UCSName is stored in upper case.
-                                If swfeat.Name.ToUpper = cwOPTDEF.clsOptions.Instance.UCSName Then
+                                ' The feature name and UCSName are both upper-cased, so this
+                                ' matches whatever the case of UCSName.
+                                If swfeat.Name.ToUpper = cwOPTDEF.clsOptions.Instance.UCSName.ToUpper Then
                                     If addtoList = True Then
                                         'add the feature defined by swfeat to the aperture list
                                         'to add it to the aperture list is required that the ObjName is the name of the component

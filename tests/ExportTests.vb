@@ -148,7 +148,7 @@ Public Class ExportTests
         Assert.Equal({"R0603 R1 20,30 top", "SOIC8 U1 60,40 bottom"}, Instances(b).Select(Function(t) $"{t.Item1.Name} {t.Item2.RefDes} {t.Item2.Xpos},{t.Item2.Ypos} {If(t.Item2.OnTop, "top", "bottom")}"))
     End Sub
 
-    ''' <summary>A board placed 5 mm above the assembly origin keeps that height, its keep-out on it.</summary>
+    ''' <summary>A board placed 5 mm above the assembly origin keeps that height and its thickness, its keep-out on it.</summary>
     <Fact>
     Public Sub BoardAboveOriginKeepsItsPlacementHeight()
         Dim s As New ExportStand()
@@ -158,6 +158,9 @@ Public Class ExportTests
         Dim b As clsBoard = Export(s, False)
         Assert.Equal({5.0, 6.6}, {b.Shape.Extrusions(0).zMin, b.Shape.Extrusions(0).zMax})
         Assert.Equal({6.6, 11.6}, {b.RouteKeepOuts(0).Shape.Extrusions(0).zMin, b.RouteKeepOuts(0).Shape.Extrusions(0).zMax})
+        ' its thickness stays 1.6 and its holes still go through
+        Assert.Equal({5.0, 1.6}, {b.BoardZMin, Math.Round(b.Height, 6)})
+        Assert.All(b.PlatedHoles.Take(b.nPlatedHoles), Sub(h) Assert.Equal(clsExtrusion.enmExtrudeType.cwExtrusion_Thru_All, h.Shape.Extrusions(0).ExtrudeType))
     End Sub
 
     ''' <summary>

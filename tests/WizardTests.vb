@@ -233,4 +233,28 @@ Public Class WizardTests
         End Try
     End Sub
 
+    ' An electrical part's page 2 lists its coordinate system named as the UCS option, whatever the option's case.
+    <Fact>
+    Public Sub ElectricalPartListsItsMixedCaseCoordinateSystem()
+        Dim part = NewBoardPart()
+        Dim sm = part.SketchManager
+        sm.Insert3DSketch(True)
+        Dim o As Object = sm.CreatePoint(0, 0, 0.0016)
+        Dim x As Object = sm.CreateLine(0, 0, 0.0016, 0.001, 0, 0.0016)
+        Dim y As Object = sm.CreateLine(0, 0, 0.0016, 0, 0.001, 0.0016)
+        sm.Insert3DSketch(True)
+        part.FeatureManager.CreateCoordinateSystem(o, x, y, Nothing).Name = "MyCS"
+        Dim old = cwOPTDEF.clsOptions.Instance.UCSName
+        cwOPTDEF.clsOptions.Instance.UCSName = "MyCS"
+        Try
+            Assert.True(f.ShowExportWizard(False))
+            Ctl(Of RadioButton)("rdElectrical").PerformClick()
+            ClickNext()
+            Assert.Equal({"MyCS"}, ListedFeatures())
+            Assert.True(Ctl(Of RadioButton)("rdFeature").Checked)
+        Finally
+            cwOPTDEF.clsOptions.Instance.UCSName = old
+        End Try
+    End Sub
+
 End Class
