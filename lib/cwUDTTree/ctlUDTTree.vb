@@ -127,40 +127,8 @@ Namespace cwUDTTree
 
         ''' <summary>The model items of a group in tree order; traces, filled areas and pads layer by layer.</summary>
         Private Function GetItems(ByVal code As String) As Object()
-            Dim ecad As clsUDTDEF = objRevisions.latest.objECAD
-            Dim items As New List(Of Object)
-            If code = "LY" Then
-                AddFirst(items, ecad.Layers, ecad.nLayers)
-            ElseIf code = "TR" OrElse code = "FA" OrElse code = "PD" Then
-                For i As Integer = 0 To ecad.nLayers - 1
-                    Dim lay As clsLayer = ecad.Layers(i)
-                    If code = "TR" Then AddFirst(items, lay.Traces, lay.nTraces)
-                    If code = "FA" Then AddFirst(items, lay.FilledAreas, lay.nFilledAreas)
-                    If code = "PD" Then AddFirst(items, lay.Pads, lay.nPads)
-                Next
-            ElseIf ecad.nBoards > 0 Then
-                Dim b As clsBoard = ecad.Boards(0)
-                Dim lists As New Dictionary(Of String, Array) From {
-                    {"CO", b.Components}, {"NH", b.NonPlatedHoles}, {"PH", b.PlatedHoles}, {"CK", b.CompKeepOuts},
-                    {"RK", b.RouteKeepOuts}, {"VK", b.ViaKeepOuts}, {"TK", b.TraceKeepOuts}, {"PK", b.TestPKeepOuts},
-                    {"SK", b.SilkKeepOuts}, {"HK", b.HoleKeepOuts}, {"CI", b.CompKeepIns}, {"RI", b.RouteKeepIns},
-                    {"OO", b.OtherOutlines}, {"NN", b.Notes}}
-                Dim counts As New Dictionary(Of String, Integer) From {
-                    {"CO", b.nComponents}, {"NH", b.nNonPlatedHoles}, {"PH", b.nPlatedHoles}, {"CK", b.nCompKeepOuts},
-                    {"RK", b.nRouteKeepOuts}, {"VK", b.nViaKeepOuts}, {"TK", b.nTraceKeepOuts}, {"PK", b.nTestPKeepOuts},
-                    {"SK", b.nSilkKeepOuts}, {"HK", b.nHoleKeepOuts}, {"CI", b.nCompKeepIns}, {"RI", b.nRouteKeepIns},
-                    {"OO", b.nOtherOutlines}, {"NN", b.nNotes}}
-                If lists.ContainsKey(code) Then AddFirst(items, lists(code), counts(code))
-            End If
-            Return items.ToArray()
+            Return objRevisions.latest.objECAD.GetItems(code)
         End Function
-
-        Private Shared Sub AddFirst(ByVal items As List(Of Object), ByVal arr As Array, ByVal n As Integer)
-            If arr Is Nothing Then Exit Sub
-            For i As Integer = 0 To Math.Min(n, arr.Length) - 1
-                items.Add(arr.GetValue(i))
-            Next
-        End Sub
 
         Private Shared Function ItemText(ByVal item As Object, ByVal fallback As String) As String
             Dim s As String = ""
