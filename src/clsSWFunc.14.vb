@@ -125,7 +125,7 @@ Partial Public Class clsSWFunc
 
             ' Starts as the active assembly document. It becomes the board part's own document
             ' once the outline is redrawn.
-            objSWBoardModel = GetActiveModelDoc2()
+            objSWBoardModel = objModelDoc
 
 ' Restart point for the feature walk. Deleting a feature changes the component's feature tree, so
 ' the walk begins again from the first feature after every keep-in, keep-out or group deletion.

@@ -181,6 +181,10 @@ Partial Public Class clsSWFunc
                         End If
                     End If
                 End If
+                AttPackValue = CleanAttribute.GetParameter(Me.AttPackName)
+                If PackageName <> "" Then AttPackValue.SetStringValue2(PackageName, swInConfigurationOpts_e.swAllConfiguration, "")
+                AttPartNoValue = CleanAttribute.GetParameter(Me.AttPartNoName)
+                If PartNo <> "" Then AttPartNoValue.SetStringValue2(PartNo, swInConfigurationOpts_e.swAllConfiguration, "")
                 If Me.AttributeType = 3 Then
                     AttIdentifierValue = CleanAttribute.GetParameter(Me.AttIdentifier)
                     If Identifier <> "" Then
@@ -241,7 +245,7 @@ Partial Public Class clsSWFunc
                             ' The instance name is the file's base name, a dash and the
                             ' one-based instance index. For example, CADPath
                             ' "C:\lib\R0603.SLDPRT" with j = 0 gives "R0603-1".
-                            Dim newFileName As String = componentPath.Substring(componentPath.LastIndexOf(sepPosition) + 1)
+                            Dim newFileName As String = componentPath.Substring(componentPath.LastIndexOfAny({sepPosition, "/"c}) + 1)
                             Dim extensionStartPos As Integer = -1
                             extensionStartPos = newFileName.LastIndexOf(".")
                             ' A file name without a "." makes LastIndexOf return -1 and

@@ -177,7 +177,7 @@ Partial Public Class clsSWFunc
         If objExpWizard.ReverseOrientation Then RotateAllBoardEntities(ecadRevision)
 
         ' get current model
-        objSWModel = GetActiveModelDoc2()
+        objSWModel = objSWApp.ActiveDoc
         ' add in components properties
         If objSWModel IsNot Nothing And BoardFound Then
             ' Get components surrounding the board

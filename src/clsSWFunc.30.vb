@@ -275,9 +275,10 @@ Partial Public Class clsSWFunc
         linAngle.x2 = Math.Round(Xpos1, 6)
         linAngle.y2 = Math.Round(Ypos1, 6)
 
-        ' Worked numbers: AbsAngle 0 -> 360 - 0 - 90 = 270, AbsAngle 300 -> 60 - 90 = -30 -> 330
-        ' after the wrap below.
-        CPTAngle = 360 - linAngle.AbsAngle
+        ' The segment points back along the direction, so it is turned by 180 to measure the angle
+        ' counter-clockwise. Worked numbers: AbsAngle 270 (not turned) -> 270 + 180 - 90 = 360 -> 0,
+        ' AbsAngle 0 -> 90 after the wrap below.
+        CPTAngle = linAngle.AbsAngle + 180
 
         CPTAngle = CPTAngle - 90
 

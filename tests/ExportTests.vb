@@ -180,6 +180,38 @@ Public Class ExportTests
         End Try
     End Sub
 
+    ''' <summary>
+    ''' Components placed by AddComponentsToAssembly (C1 at 0, C2 at 90, U1 at 180 degrees on top, the last one left
+    ''' selected) come back with their name, part number, rotation and own outline; the export names the assembly, and a
+    ''' second export gives the same.
+    ''' </summary>
+    <Fact>
+    Public Sub PlacedComponentsComeBackWithNamePartNumberAndRotation()
+        Dim s As New ExportStand()
+        Dim files = {s.BuildBoard(), s.BuildPart("CAP0805", False, Tuple.Create(ExportStand.Geometry(CT.Component, ExportStand.Rect(0, 0, 2, 1, 0, 0.5)), "IC")),
+                     s.BuildPart("SOIC8", False, Tuple.Create(ExportStand.Geometry(CT.Component, ExportStand.Rect(0, 0, 4, 3, 0, 1.5)), "IC"))}
+        Dim comps As clsBaseComponent() = {New clsComponent With {.Name = "PCB", .PartNumber = "PCB", .CADPath = files(0)},
+            New clsComponent With {.Name = "CAP0805", .PartNumber = "PN-CAP", .CADPath = files(1)}, New clsComponent With {.Name = "SOIC8", .PartNumber = "PN-SOIC", .CADPath = files(2)}}
+        For Each p In {Tuple.Create(0, "PCB", 0.0, 0.0, 0.0), Tuple.Create(1, "C1", 20.0, 30.0, 0.0), Tuple.Create(1, "C2", 40.0, 30.0, 90.0), Tuple.Create(2, "U1", 60.0, 40.0, 180.0)}
+            Dim inst = CType(comps(p.Item1), clsComponent).AddInstance()
+            inst.RefDes = p.Item2 : inst.Xpos = p.Item3 : inst.Ypos = p.Item4 : inst.Rotation = p.Item5 : inst.Zpos = If(p.Item1 = 0, 0, 1.6)
+        Next
+        Assert.True(s.Func.CreateCADAssembly("Assy"))
+        s.Assy = s.App.ActiveDoc
+        Assert.True(s.Func.AddComponentsToAssembly(comps, "", False, "PCB.emn", False, False))
+        Dim file As String = Path.Combine(s.Dir, "Assy.SLDASM")
+        s.Assy.SaveAs4(file, 0, 1, 0, 0)
+        For Each lightweight In {False, True}
+            Dim ok As Boolean
+            Dim rev As clsECADRevisions = s.Func.ExportAssembly(ok, lightweight)
+            Assert.True(ok, String.Join(vbLf, s.Feedback))
+            Assert.Equal(file, rev.MCADNativeFilePath)
+            Assert.Equal({"CAP0805 PN-CAP C1 20,30 r0 0,0 2,0 2,1 0,1", "CAP0805 PN-CAP C2 40,30 r90 0,0 2,0 2,1 0,1", "SOIC8 PN-SOIC U1 60,40 r180 0,0 4,0 4,3 0,3"},
+                Instances(rev.objECAD.Boards(0)).Select(Function(t) $"{t.Item1.Name} {t.Item1.PartNumber} {t.Item2.RefDes} {t.Item2.Xpos},{t.Item2.Ypos} r{t.Item2.Rotation} " &
+                    String.Join(" ", t.Item1.Shape.Extrusions(0).LineSegments.Take(4).Select(Function(l) $"{Math.Round(l.x1, 6)},{Math.Round(l.y1, 6)}"))).OrderBy(Function(x) x))
+        Next
+    End Sub
+
     ''' <summary>The assembly's designators, its board component and a feature looked up by name.</summary>
     <Fact>
     Public Sub RefDesListBoardNameAndFeatureLookup()

@@ -157,7 +157,7 @@ Public Class PropsConfigsTests
         Assert.Equal({"Chip resistor", "PN-0603", "R1", "R0603-1"}, {name, number, refDes, swName})
     End Sub
 
-    ''' <summary>A component not built yet does not stop the designator scan of those after it.</summary>
+    ''' <summary>A component not built yet does not stop the designator scan of those after it; a CADPath with "/" finds its part.</summary>
     <Fact>
     Public Sub UpdateComponentRefDesSkipsComponentsNotBuilt()
         Dim asm As AssemblyDoc = app.NewAssembly()
@@ -166,7 +166,7 @@ Public Class PropsConfigsTests
         Dim b As clsBoard = revs.latest.objECAD.AddBoard()
         b.AddComponent().AddInstance().RefDes = "C1"
         Dim c As clsComponent = b.AddComponent()
-        c.CADPath = "C:\lib\R0805.SLDPRT" : c.Buildstatus = 1
+        c.CADPath = "/lib/R0805.SLDPRT" : c.Buildstatus = 1
         c.AddInstance().RefDes = "R2"
         Assert.True(cad.UpdateComponentRefDes(revs, New Dictionary(Of String, String) From {{"x", "R2"}}))
         Assert.Equal("R2", asm.GetComponentByName("R0805-1").ComponentReference)
