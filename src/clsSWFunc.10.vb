@@ -413,7 +413,7 @@ Partial Public Class clsSWFunc
 
         Dim sa() As String = sketchIdString.Split("|")
         For Each s In sa
-            If s.StartsWith(h.ID) Then
+            If s.StartsWith(h.ID & "=") Then
                 Dim sb() As String = s.Split("=")
                 Return sb(sb.Length - 1)
             End If

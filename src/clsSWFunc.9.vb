@@ -196,7 +196,7 @@ Partial Public Class clsSWFunc
                     Dim strPLMID As String = swModelDocExt.GetPLMID()
                     ' The test part is closed before its PLM ID is checked, so the hidden document
                     ' does not stay open on failure.
-                    objSWApp.CloseDoc(modelPath)
+                    objSWApp.CloseDoc(objSWTestModel.GetTitle)
                     testPartTrialDone = True
                     ' An empty PLM ID counts as a failed upload. The throw routes it to the Catch
                     ' block, which sets methodAFailing and cleans the cache.

@@ -493,11 +493,11 @@ Partial Public Class ctlExportWizard
                             txtPartNumber.Text = number
                         End If
 
-                        ' Outside inch display the stored height is divided by 0.0254, so 0.00254
+                        ' Outside mm display the stored height is divided by 0.0254, so 0.00254
                         ' is shown as 0.1. Page 8 multiplies by 0.0254 again before comparing.
                         ' Setting Value outside the control's Minimum..Maximum raises
                         ' ArgumentOutOfRangeException.
-                        If clsOptions.Instance.DisplayUnits = clsOptions.swUnitsSystem.Inches Then
+                        If clsOptions.Instance.DisplayUnits = clsOptions.swUnitsSystem.Millimeters Then
                             numComponentHeight.Value = CDec(packageHeight)
                         Else
                             numComponentHeight.Value = CDec(packageHeight / 0.0254)
@@ -557,9 +557,9 @@ Partial Public Class ctlExportWizard
                         ' Heights are compared rounded to 4 decimals, so 0.00254 and 0.0025400001
                         ' count as equal and do not offer an overwrite.
                         Dim checkcompheight As Double
-                        ' Same unit rule as page 7: outside inch display the shown height is
+                        ' Same unit rule as page 7: outside mm display the shown height is
                         ' multiplied by 0.0254, so 0.1 becomes 0.00254.
-                        If clsOptions.Instance.DisplayUnits = clsOptions.swUnitsSystem.Inches Then
+                        If clsOptions.Instance.DisplayUnits = clsOptions.swUnitsSystem.Millimeters Then
                             Dim component As Double = numComponentHeight.Value
                             checkcompheight = component
                         Else

@@ -192,6 +192,8 @@ Public Class ExportTests
                      s.BuildPart("SOIC8", False, Tuple.Create(ExportStand.Geometry(CT.Component, ExportStand.Rect(0, 0, 4, 3, 0, 1.5)), "IC"))}
         Dim comps As clsBaseComponent() = {New clsComponent With {.Name = "PCB", .PartNumber = "PCB", .CADPath = files(0)},
             New clsComponent With {.Name = "CAP0805", .PartNumber = "PN-CAP", .CADPath = files(1)}, New clsComponent With {.Name = "SOIC8", .PartNumber = "PN-SOIC", .CADPath = files(2)}}
+        ' the part the library saved last is closed: it cannot be saved again
+        Assert.False(s.Func.SaveActivePartDoc(Path.Combine(s.Dir, "again.SLDPRT"), False, ""))
         For Each p In {Tuple.Create(0, "PCB", 0.0, 0.0, 0.0), Tuple.Create(1, "C1", 20.0, 30.0, 0.0), Tuple.Create(1, "C2", 40.0, 30.0, 90.0), Tuple.Create(2, "U1", 60.0, 40.0, 180.0)}
             Dim inst = CType(comps(p.Item1), clsComponent).AddInstance()
             inst.RefDes = p.Item2 : inst.Xpos = p.Item3 : inst.Ypos = p.Item4 : inst.Rotation = p.Item5 : inst.Zpos = If(p.Item1 = 0, 0, 1.6)

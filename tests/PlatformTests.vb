@@ -50,6 +50,7 @@ Public Class PlatformTests
         ' a successful trial upload (no CAD Explorer cache folder here) keeps method A
         cad.UploadTestPartToPlatform()
         Assert.True(cad.testPartTrialDone)
+        Assert.Null(app.ActiveDoc)     ' the hidden test part is closed
         Dim cachePath As String = "", plmID As String = ""
         Dim held As String = SaveToPlatform("C0805", cachePath, plmID)
         Assert.Equal(plmID, held)

@@ -33,6 +33,10 @@ Public Class PropertiesCtlTests
             ctl.UpdateObjECAD(True)
             Assert.Equal("R9", revs.latest.objECAD.Boards(0).Components(0).Instances(1).RefDes)
             Assert.Equal("R1", revs.latest.objECAD.Boards(0).Components(0).Instances(0).RefDes)
+            ' an empty designator is refused and the one held shown again
+            txt.Text = " "
+            ctl.UpdateObjECAD(False)
+            Assert.Equal({"R9", "R9"}, {revs.latest.objECAD.Boards(0).Components(0).Instances(1).RefDes, txt.Text})
         End Using
     End Sub
 

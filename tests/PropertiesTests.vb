@@ -127,13 +127,15 @@ Public Class PropertiesTests
             Sub(cad, asm, app)
                 Dim frm As frmSWProperties = Nothing
                 Dim tv = OpenTab(cad, asm, frm)
-                tv.SelectedNode = Node(tv, "SOIC8")
-                Field(frm, "ctlComponent", "txtName").Text = "SOIC8W"
-                Field(frm, "ctlComponent", "txtPartnumber").Text = "SO8-N"
+                tv.SelectedNode = Node(tv, "R0603")
+                Field(frm, "ctlComponent", "txtName").Text = "R0603W"
+                Field(frm, "ctlComponent", "txtPartnumber").Text = "RC-N"
                 PressUpdate(frm)
-                Dim part As ModelDoc2 = CType(CType(asm, AssemblyDoc).GetComponentByName("SOIC8-1"), Component2).GetModelDoc2()
-                Assert.Equal("SO8-N", part.GetCustomInfoValue("", "CW_Number"))
-                Assert.Equal("SOIC8W", part.GetCustomInfoValue("", "CW_Name"))
+                Dim part As ModelDoc2 = CType(CType(asm, AssemblyDoc).GetComponentByName("R0603-1"), Component2).GetModelDoc2()
+                Assert.Equal("RC-N", part.GetCustomInfoValue("", "CW_Number"))
+                Assert.Equal("R0603W", part.GetCustomInfoValue("", "CW_Name"))
+                ' the tree refills itself and the form keeps the edited item
+                Assert.Equal("R0603W", Field(frm, "ctlComponent", "txtName").Text)
             End Sub)
     End Sub
 

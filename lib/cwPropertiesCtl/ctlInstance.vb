@@ -36,7 +36,10 @@ Namespace cwPropertiesCtl
         ''' <summary>bRefresh shows the instance again after writing, as the model now holds it.</summary>
         Public Sub UpdateObjECAD(ByVal bRefresh As Boolean)
             If objInstance Is Nothing Then Exit Sub
-            objInstance.RefDes = FieldText("Reference designator").Trim()
+            Dim refDes As String = FieldText("Reference designator").Trim()
+            ' an empty designator is refused, as the tree's rename refuses it, and the one held is shown again
+            If refDes = "" Then ShowInstance() : Exit Sub
+            objInstance.RefDes = refDes
             If bRefresh Then ShowInstance()
         End Sub
     End Class

@@ -58,12 +58,15 @@ Namespace cwUDTTree
             If objRevisions Is Nothing Then Exit Sub
             Dim selTag As String = If(tvUDT.SelectedNode Is Nothing, "", CStr(tvUDT.SelectedNode.Tag))
             Dim group As TreeNode = FindTag(tvUDT.Nodes, MakeTag(nodeType, 0, 0))
+            ' the selection the TreeView moves while nodes are refilled is not the user's
+            mSilent = True
             If group Is Nothing OrElse GetItems(nodeType).Length = 0 Then
                 BuildTree()
                 group = FindTag(tvUDT.Nodes, MakeTag(nodeType, 0, 0))
             Else
                 FillGroup(group, nodeType)
             End If
+            mSilent = False
             If expand AndAlso group IsNot Nothing Then group.Expand()
             If keepSelection AndAlso selTag <> "" Then FindNodeByTag(selTag)
         End Sub
