@@ -80,8 +80,6 @@ Partial Public Class clsSWFunc
 
                 'Get the current component
                 component = ComponentsIn(i)
-                ' A component whose file is missing is reported and left out, so the others are still placed.
-                If Not File.Exists(component.CADPath) Then RaiseEvent SendFeedback(clsLanguage.langStr(611, component.Name, component.CADPath), 0) : Continue For
 
                 'Reset
                 hasPosition = False

@@ -781,7 +781,7 @@ Partial Public Class clsSWFunc
     ''' instance cannot install it again.
     ''' </summary>
     Private Function objSWApp_DestroyNotify() As Integer
-        objHook.Uninstall() : DetachEventHandlers()
+        objHook.Uninstall()
 
         objSWAssy = Nothing
         objSWModel = Nothing

@@ -7,12 +7,6 @@ Partial Public Class clsSWFunc
 
 #Region "Event wiring"
 
-    ' The application's handlers, kept so that RemoveHandler removes the very delegates AddHandler added.
-    Private onActiveDocChange As DSldWorksEvents_ActiveDocChangeNotifyEventHandler = AddressOf objSWApp_ActiveDocChangeNotify
-    Private onDocumentLoad As DSldWorksEvents_DocumentLoadNotify2EventHandler = AddressOf objSWApp_DocumentLoadNotify2
-    Private onFileOpenPost As DSldWorksEvents_FileOpenPostNotifyEventHandler = AddressOf objSWApp_FileOpenPostNotify
-    Private onAppDestroy As DSldWorksEvents_DestroyNotifyEventHandler = AddressOf objSWApp_DestroyNotify
-
     ''' <summary>
     ''' Creates the document handler tables, connects the application's document events and attaches
     ''' handlers to the documents already open. Without an application only the tables are made.
@@ -22,26 +16,11 @@ Partial Public Class clsSWFunc
         openPartDocs = New Hashtable
         If objSWApp Is Nothing Then Exit Sub
 
-        AddHandler objSWApp.ActiveDocChangeNotify, onActiveDocChange
-        AddHandler objSWApp.DocumentLoadNotify2, onDocumentLoad
-        AddHandler objSWApp.FileOpenPostNotify, onFileOpenPost
-        AddHandler objSWApp.DestroyNotify, onAppDestroy
+        AddHandler objSWApp.ActiveDocChangeNotify, AddressOf objSWApp_ActiveDocChangeNotify
+        AddHandler objSWApp.DocumentLoadNotify2, AddressOf objSWApp_DocumentLoadNotify2
+        AddHandler objSWApp.FileOpenPostNotify, AddressOf objSWApp_FileOpenPostNotify
+        AddHandler objSWApp.DestroyNotify, AddressOf objSWApp_DestroyNotify
         AttachEventsToAllDocuments()
-    End Sub
-
-    ''' <summary>
-    ''' Undoes AttachEventHandlers when the application goes: its events, and the handlers of the
-    ''' documents still open.
-    ''' </summary>
-    Private Sub DetachEventHandlers()
-        If objSWApp Is Nothing Then Exit Sub
-        RemoveHandler objSWApp.ActiveDocChangeNotify, onActiveDocChange
-        RemoveHandler objSWApp.DocumentLoadNotify2, onDocumentLoad
-        RemoveHandler objSWApp.FileOpenPostNotify, onFileOpenPost
-        RemoveHandler objSWApp.DestroyNotify, onAppDestroy
-        For Each handler As DocumentEventHandler In openAssyDocs.Values.Cast(Of DocumentEventHandler).Concat(openPartDocs.Values.Cast(Of DocumentEventHandler)).ToArray
-            handler.DetachEventHandlers()
-        Next
     End Sub
 
     ' The pane's handlers, kept so that RemoveHandler removes the very delegates AddHandler added.

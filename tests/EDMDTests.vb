@@ -8,8 +8,8 @@ Public Class EDMDTests
         Dim idx As String = Path.GetTempFileName()
         File.WriteAllText(idx, "<DataSet><Item name=""Board"" file=""C:\old\board.SLDASM""><Location>C:\old\board.SLDASM</Location><Value>1,6</Value></Item></DataSet>")
         Try
-            EDMD.EDMDMain.SetExternalLocation(idx, "/work/new/board2.SLDASM", True, ",")
-            Assert.Equal("<DataSet><Item name=""Board"" file=""/work/new/board2.SLDASM""><Location>/work/new/board2.SLDASM</Location><Value>1,6</Value></Item></DataSet>", File.ReadAllText(idx))
+            EDMD.EDMDMain.SetExternalLocation(idx, "new/board2.SLDASM", True, ",")
+            Assert.Equal("<DataSet><Item name=""Board"" file=""new/board2.SLDASM""><Location>new/board2.SLDASM</Location><Value>1,6</Value></Item></DataSet>", File.ReadAllText(idx))
         Finally
             File.Delete(idx)
         End Try

@@ -7,8 +7,7 @@ Public Class StartTests
 
     ''' <summary>
     ''' A part opened after CreateInstance gets its handler: with the export wizard shown, a face picked
-    ''' in it reaches AddSelectionToTaskPane, which takes it (the handler then names it "TopFace"). Once
-    ''' the host quits, its events no longer reach the library.
+    ''' in it reaches AddSelectionToTaskPane, which takes it (the handler then names it "TopFace").
     ''' </summary>
     <Fact>
     Public Sub DocumentOpenedAfterCreateInstanceFeedsSelectionsToTaskPane()
@@ -23,14 +22,12 @@ Public Class StartTests
         Dim face As Object = boss.GetFaces()(0)
         Try
             Assert.True(f.ShowExportWizard(False))
-            face.Select4(False, Nothing)
+            face.Select2(False, 0)
             Assert.Same(face, CType(part, PartDoc).GetEntityByName("TopFace", 2))
         Finally
             f.RemoveExportWizard()
+            app.ExitApp()
         End Try
-
-        app.ExitApp()
-        app.NewPart()
     End Sub
 
     ''' <summary>

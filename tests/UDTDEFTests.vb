@@ -64,20 +64,6 @@ Public Class UDTDEFTests
     End Sub
 
     <Fact>
-    Public Sub NamesOfOneMeaningMeet()
-        Assert.Equal(clsLineSegment.enumsegType.Line, clsLineSegment.enumsegType.st_lin)
-        Assert.Equal(clsLineSegment.enumsegType.ArcCurve, clsLineSegment.enumsegType.st_arc)
-        Assert.Equal(clsLineSegment.enumsegType.ftypecircle, clsLineSegment.enumsegType.st_circle)
-        Assert.Equal(clsECADRevisions.eBuildStage.committed, clsECADRevisions.eBuildStage.eBuildOK)
-        Assert.Equal(clsECADRevisions.eBuildStage.cancelled, clsECADRevisions.eBuildStage.eBuildCancelledByUser)
-        Assert.Equal({CT.Board, CT.Board, CT.Board}, {CT.eBoard, CT.ecadPCBoard, CT.ePWB})
-        Assert.Equal(CT.eHolesNonPlated, CT.SK_NONPLATEDHOLE)
-        Assert.Equal(0, CInt(CT.None))
-        Assert.Equal(0, CInt(clsExtrusion.enmExtrudeType.BOSS_EXTRUDE))
-        Assert.NotEqual(0, CInt(clsExtrusion.enmExtrudeType.etNegative))
-    End Sub
-
-    <Fact>
     Public Sub LooseSegmentsChainIntoClosedProfiles()
         Dim segs = Function() New clsLineSegment() {
             New clsLineSegment With {.x1 = 0, .y1 = 0, .x2 = 10, .y2 = 0},

@@ -13,9 +13,9 @@ Public Class ViewNotesTests
     Private Shared Function Board(ByRef f As clsSWFunc) As Object
         Dim app As New SldWorks()
         f = clsSWFunc.CreateInstance(app)
-        Dim comps As clsBaseComponent() = {CT.Comp("RES", CT.MakePart(app, "R1.sldprt"), "R1", 10, 20, True, 0),
-                                           CT.Comp("IC", CT.MakePart(app, "U1.sldprt"), "U1", 30, 40, True, 90),
-                                           CT.Comp("CAP", CT.MakePart(app, "C1.sldprt"), "C1", 50, 10, False, 0)}
+        Dim comps As clsBaseComponent() = {CT.Comp("RES", CT.MakePart(app, "R1.sldprt", ""), "R1", 10, 20, True, 0),
+                                           CT.Comp("IC", CT.MakePart(app, "U1.sldprt", ""), "U1", 30, 40, True, 90),
+                                           CT.Comp("CAP", CT.MakePart(app, "C1.sldprt", ""), "C1", 50, 10, False, 0)}
         Dim asm As Object = app.NewAssembly()
         Dim naming = clsOptions.Instance.FeatureTreeName
         clsOptions.Instance.FeatureTreeName = 0

@@ -1,5 +1,5 @@
 /* Stand-in for Windows' user32.dll: only the functions swCADFunc calls (SetWindowLong from the
- * properties form; SetWindowsHookEx, CallNextHookEx and UnhookWindowsHookEx from the keyboard hook)
+ * properties form; SetWindowsHookExW, CallNextHookEx and UnhookWindowsHookEx from the keyboard hook)
  * plus keybd_event, which presses a key by calling the installed keyboard hooks as Windows would.
  * Built as libuser32.so beside the assemblies, where Mono finds it for "user32".
  * A thread hook (thread id <> 0) is kept for the thread that installs it; id 0 hooks every thread. */
@@ -24,7 +24,7 @@ static int applies(const hook *h, int id) {
     return h->id == id && (h->anyThread || pthread_equal(h->thread, pthread_self()));
 }
 
-void *SetWindowsHookEx(int idHook, HOOKPROC lpfn, void *hmod, uint32_t dwThreadId) {
+void *SetWindowsHookExW(int idHook, HOOKPROC lpfn, void *hmod, uint32_t dwThreadId) {
     (void)hmod;
     if (!lpfn) return NULL;
     hook *h = calloc(1, sizeof(hook));
@@ -39,8 +39,6 @@ void *SetWindowsHookEx(int idHook, HOOKPROC lpfn, void *hmod, uint32_t dwThreadI
     pthread_mutex_unlock(&lock);
     return h;
 }
-void *SetWindowsHookExA(int i, HOOKPROC p, void *m, uint32_t t) { return SetWindowsHookEx(i, p, m, t); }
-void *SetWindowsHookExW(int i, HOOKPROC p, void *m, uint32_t t) { return SetWindowsHookEx(i, p, m, t); }
 
 int UnhookWindowsHookEx(void *hhk) {
     pthread_mutex_lock(&lock);
@@ -109,5 +107,3 @@ int32_t SetWindowLong(int32_t hWnd, int32_t nIndex, int32_t dwNewLong) {
     pthread_mutex_unlock(&lock);
     return old;
 }
-int32_t SetWindowLongA(int32_t h, int32_t i, int32_t v) { return SetWindowLong(h, i, v); }
-int32_t SetWindowLongW(int32_t h, int32_t i, int32_t v) { return SetWindowLong(h, i, v); }
