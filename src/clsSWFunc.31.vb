@@ -605,6 +605,8 @@ Partial Public Class clsSWFunc
                             objGeometryIn.Shape.Extrusions(extrusionindex).LineSegments(i).x2 = objGeometryIn.Shape.Extrusions(extrusionindex).LineSegments(i).x2 - xcen
                             objGeometryIn.Shape.Extrusions(extrusionindex).LineSegments(i).y1 = objGeometryIn.Shape.Extrusions(extrusionindex).LineSegments(i).y1 - ycen
                             objGeometryIn.Shape.Extrusions(extrusionindex).LineSegments(i).y2 = objGeometryIn.Shape.Extrusions(extrusionindex).LineSegments(i).y2 - ycen
+                            objGeometryIn.Shape.Extrusions(extrusionindex).LineSegments(i).CenterX = objGeometryIn.Shape.Extrusions(extrusionindex).LineSegments(i).CenterX - xcen
+                            objGeometryIn.Shape.Extrusions(extrusionindex).LineSegments(i).CenterY = objGeometryIn.Shape.Extrusions(extrusionindex).LineSegments(i).CenterY - ycen
                             Dim NewLine As clsLineSegment = objExtrusion.AddExistingLineSegment(objGeometryIn.Shape.Extrusions(extrusionindex).LineSegments(i))
                         Next
                     End If

@@ -113,7 +113,7 @@ End Class
 <Collection("host")>
 Public Class ExportTests
 
-    Private Shared Function Export(s As ExportStand, lightweight As Boolean) As clsBoard
+    Friend Shared Function Export(s As ExportStand, lightweight As Boolean) As clsBoard
         Dim ok As Boolean
         Dim rev As clsECADRevisions = s.Func.ExportAssembly(ok, lightweight)
         Assert.True(ok, String.Join(vbLf, s.Feedback))
