@@ -83,6 +83,8 @@ Partial Public Class clsSWFunc
                 ' exit function
                 Return Nothing
             End If
+            ' Board center is always half board height.... Rationale: center is like a 3-points tool for alignment with ecads
+            BoardZCtr = ((BoardZMax - BoardZMin) / 2) + BoardZMin
 
             ' Transfer summary of assembly components
             RaiseEvent SendFeedback(langStr(603, activeDocName), 14)
@@ -219,8 +221,6 @@ Partial Public Class clsSWFunc
             Next
 
         End If
-        ' Board center is always half board height.... Rationale: center is like a 3-points tool for alignment with ecads
-        BoardZCtr = ((BoardZMax - BoardZMin) / 2) + BoardZMin
 
         ' Update board boundaries
         ecadRevision.objECAD.Boards(0).BoardZMin = BoardZMin

@@ -88,6 +88,10 @@ Partial Public Class clsSWFunc
 
                                 'Define the physical geometry
                                 GetZRange(objCurrentComponent, swFeat, compType, IsAssy, ZMax, ZMin, 0, currentBoardAlignment)
+                                ' The board pass widens the board's Z span here, as the component pass does, so that
+                                ' ExportAssembly can take the board centre before the components.
+                                If ZMin < BoardZMin Or BoardZMax = BoardZMin Then BoardZMin = ZMin
+                                If ZMax > BoardZMax Then BoardZMax = ZMax
 
                                 dblZValues(0) = ZMax
                                 dblZValues(1) = ZMin

@@ -164,6 +164,24 @@ Public Class ExportTests
     End Sub
 
     ''' <summary>
+    ''' The same assembly exported at the origin, then raised 10 mm: R1 stays on top and the
+    ''' flipped U1 on the bottom, the side taken from this export's board.
+    ''' </summary>
+    <Fact>
+    Public Sub ComponentSideFollowsThisExportsBoard()
+        Dim s As New ExportStand()
+        s.BuildAssembly(s.BuildBoard(), ExportStand.Comp("R0603", "R1", 20, 30), ExportStand.Comp("SOIC8", "U1", 60, 40))
+        Dim sides = Function() Instances(Export(s, False)).Select(Function(t) t.Item2.RefDes & " " & t.Item2.OnTop)
+        Assert.Equal({"R1 True", "U1 False"}, sides())
+        For Each c As Component2 In CType(s.Assy, AssemblyDoc).GetComponents(True)
+            Dim xf As Double() = c.Transform2.ArrayData
+            xf(11) += 0.01
+            c.Transform2 = New MathUtility().CreateTransform(xf)
+        Next
+        Assert.Equal({"R1 True", "U1 False"}, sides())
+    End Sub
+
+    ''' <summary>
     ''' A component without a designator gets the next free one of its prefix, or is dropped with
     ''' IgnoreWithoutRefDes.
     ''' </summary>
