@@ -53,7 +53,7 @@ Module modExample
         Dim partFile As String = Save("R0603")
 
         ' The assembly: the board at the origin and R1 at (20, 30) on top.
-        Dim comps As clsBaseComponent() = {Placed("PCB1", boardFile, "PCB1", 0, 0), Placed("R0603", partFile, "R1", 20, 30)}
+        Dim comps As clsBaseComponent() = {Placed("PCB1", boardFile, "PCB1", 0, 0), Placed("R0603", partFile, "R1", 20, 30, 1.6)}
         Run("CreateCADAssembly", Function() f.CreateCADAssembly("PCB1_Assy"))
         Run("AddComponentsToAssembly", Function() f.AddComponentsToAssembly(comps, "", False, "PCB1.emn", False, False))
 
@@ -79,7 +79,7 @@ Module modExample
                 Dim c = bd.Components(i)
                 For k As Integer = 0 To c.nInstances - 1
                     Dim inst = c.Instances(k)
-                    Console.WriteLine(String.Format("    component {0}: {1} at ({2:0.##}, {3:0.##}), rotation {4}, side {5}", c.Name, inst.RefDes, inst.Xpos, inst.Ypos, inst.Rotation, inst.Layer))
+                    Console.WriteLine(String.Format("    component {0}: {1} at ({2:0.##}, {3:0.##}), rotation {4}, side {5}", c.Name, inst.RefDes, inst.Xpos, inst.Ypos, inst.Rotation, If(inst.OnTop, "top", "bottom")))
                 Next
             Next
         End If
@@ -103,10 +103,10 @@ Module modExample
         Return h
     End Function
 
-    Private Function Placed(name As String, file As String, refDes As String, x As Double, y As Double) As clsComponent
+    Private Function Placed(name As String, file As String, refDes As String, x As Double, y As Double, Optional z As Double = 0) As clsComponent
         Dim c As New clsComponent With {.Name = name, .PartNumber = name, .CADPath = file}
         Dim inst = c.AddInstance()
-        inst.RefDes = refDes : inst.Xpos = x : inst.Ypos = y
+        inst.RefDes = refDes : inst.Xpos = x : inst.Ypos = y : inst.Zpos = z
         Return c
     End Function
 
