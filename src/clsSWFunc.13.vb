@@ -173,7 +173,7 @@ Exit_Function:
                         End If
                         swChildComp = vChildComp(i - 1)
                         vBox = swChildComp.GetBox(False, False)
-                        If (vBox IsNot DBNull.Value) Then
+                        If (vBox IsNot Nothing AndAlso vBox IsNot DBNull.Value) Then
                             ' GetBox returns XMin, YMin, ZMin, XMax, YMax, ZMax in metres, and the
                             ' factor 1000 gives millimetres. For example, an X range of 0.01 to
                             ' 0.05 becomes 10 to 50, with its centre at 30.
@@ -362,8 +362,11 @@ Exit_Function:
                         Case Else
                             swAnno.SetPosition(NoteIn.Xpos / 1000, NoteIn.Ypos / 1000, 0.0)
                     End Select
-                    ' Height is given in millimetres, while CharHeight expects metres.
-                    DirectCast(swAnno.GetTextFormat(0), TextFormat).CharHeight = NoteIn.Height / 1000
+                    ' Height is given in millimetres, while CharHeight expects metres. The changed
+                    ' format is a copy, so it is set back on the note.
+                    Dim swTextFormat As TextFormat = swAnno.GetTextFormat(0)
+                    swTextFormat.CharHeight = NoteIn.Height / 1000
+                    swAnno.SetTextFormat(0, False, swTextFormat)
                     swModel.GraphicsRedraw2()
                 End If
             End If

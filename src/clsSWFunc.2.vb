@@ -172,10 +172,12 @@ Partial Public Class clsSWFunc
 
         End If
 
-        ' Polls once a second and leaves only once a reference is obtained. Under On Error Resume
-        ' Next, a failed GetObject leaves objSWApp Nothing, so the loop simply tries again.
-        While objSWApp Is Nothing
+        ' Polls once a second, for at most a minute. Under On Error Resume Next, a failed GetObject
+        ' leaves objSWApp Nothing, so the loop simply tries again.
+        Dim nTries As Integer = 0
+        While objSWApp Is Nothing And nTries < 60
             objSWApp = DirectCast(GetObject(Nothing, cwOPTDEF.clsOptions.OEMProgId), SldWorks)
+            nTries += 1
             Thread.Sleep(1000)
         End While
 
@@ -207,7 +209,7 @@ Partial Public Class clsSWFunc
                 If TypeOf subObj Is Sketch Then
                     Return DirectCast(subObj, Sketch)
                 End If
-                tempFeat = feat.GetNextSubFeature
+                tempFeat = tempFeat.GetNextSubFeature
             Loop
         End If
 
@@ -571,7 +573,7 @@ Partial Public Class clsSWFunc
                         Dim node2 = adminfileDoc.SelectSingleNode(member)
                         Dim newElem = browsedFileDoc.CreateNode(XmlNodeType.Element, member, "")
                         Dim elem = adminfileDoc.DocumentElement(member)
-                        newElem.InnerXml = elem.InnerText
+                        newElem.InnerXml = elem.InnerXml
                         rootNode.AppendChild(newElem)
                         browsedFileDoc.Save(BrowsedFile)
                     Next

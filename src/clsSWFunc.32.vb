@@ -247,6 +247,7 @@ Partial Public Class clsSWFunc
         Dim iErr As Integer, iWarn As Integer
 
         Dim swModel As ModelDoc2 = Nothing
+        Dim bUploaded As Boolean = False
         Try
             Dim sShortpath As String = System.IO.Path.GetFileName(compFullPath)
 
@@ -262,8 +263,9 @@ Partial Public Class clsSWFunc
                     s3DEXPOptions.FileName = sShortpath
 
                     If swModExt.SaveTo3DExperience(s3DEXPOptions, iErr, iWarn) = True Then
-                        ' plmIdOut is written only when the save reports success.
+                        ' plmIdOut is written, and True returned, only when the save reports success.
                         plmIdOut = swModExt.GetPLMID
+                        bUploaded = True
                     End If
 
                     objSWApp.CloseDoc(sShortpath)
@@ -273,7 +275,7 @@ Partial Public Class clsSWFunc
             Return False
         End Try
 
-        Return True
+        Return bUploaded
     End Function
 
 

@@ -355,9 +355,9 @@ Partial Public Class clsSWFunc
                         If clsOptions.Instance.DisplayUnits = 0 Then
                             swDocOpened.AddCustomInfo3(HeightList(y).ToString, clsOptions.Instance.PropCompHeight, swCustomInfoType_e.swCustomInfoDouble, HeightList(y))
                         Else
-                            ' When DisplayUnits is not 0, the height is divided by 0.0254 before
-                            ' storing. For example, 25.4 gives 1000.
-                            swDocOpened.AddCustomInfo3(HeightList(y).ToString, clsOptions.Instance.PropCompHeight, swCustomInfoType_e.swCustomInfoDouble, HeightList(y) / 0.0254)
+                            ' When DisplayUnits is not 0, the height is stored in inches. For
+                            ' example, 25.4 gives 1.
+                            swDocOpened.AddCustomInfo3(HeightList(y).ToString, clsOptions.Instance.PropCompHeight, swCustomInfoType_e.swCustomInfoDouble, HeightList(y) / 25.4)
                         End If
                         ' Need to add new value to collection
                         ComponentIn.ConfigNames.Add(HeightList(y).ToString)
@@ -383,6 +383,11 @@ Partial Public Class clsSWFunc
             End If
 
         Catch ex As Exception
+            ' A part opened hidden here is closed again, and the visibility set back.
+            If IsOpen Then
+                objSWApp.CloseDoc(ComponentIn.CADPath)
+                objSWApp.DocumentVisible(True, 1)
+            End If
             Return False
         End Try
         Return True
@@ -424,7 +429,10 @@ Partial Public Class clsSWFunc
             If IsNothing(swDocOpened) Then
                 objSWApp.DocumentVisible(False, 1)
                 swDocOpened = objSWApp.OpenDoc6(stringResults, Type:=1, Options:=1, Configuration:="", Errors:=nErrors, Warnings:=nWarnings)
-                If IsNothing(swDocOpened) Then Return False
+                If IsNothing(swDocOpened) Then
+                    objSWApp.DocumentVisible(visibleResult, 1)
+                    Return False
+                End If
                 IsOpen = True
             End If
 
@@ -508,6 +516,12 @@ Partial Public Class clsSWFunc
             End If
 
         Catch ex As Exception
+            ' A part opened hidden here is closed again, and the visibility recorded before is
+            ' restored.
+            If IsOpen Then
+                objSWApp.CloseDoc(stringResults)
+                objSWApp.DocumentVisible(visibleResult, 1)
+            End If
             Return False
         End Try
         Return True
@@ -531,6 +545,9 @@ Partial Public Class clsSWFunc
                     objSWPartModel = objSWApp.OpenDoc6(PathIn, Type:=1, Options:=1, Configuration:="", Errors:=nErrors, Warnings:=nWarnings)
                     If Not objSWPartModel Is Nothing Then
                         IsOpen = True
+                    Else
+                        objSWApp.DocumentVisible(True, 1)
+                        Return False
                     End If
                 End If
 
@@ -554,6 +571,10 @@ Partial Public Class clsSWFunc
                         objSWApp.DocumentVisible(True, 1)
                     End If
                 Catch ex As Exception
+                    If IsOpen Then
+                        objSWApp.CloseDoc(PathIn)
+                        objSWApp.DocumentVisible(True, 1)
+                    End If
                 End Try
 
                 ' Errors inside the property loop are swallowed and the function still returns

@@ -73,8 +73,8 @@ Partial Public Class clsSWFunc
                     If cwOPTDEF.clsOptions.Instance.DisplayUnits = cwOPTDEF.clsOptions.enumDisplayUnits.enDisplayUnitsMetric Then
                         AddNumericCustomProperty(ComponentIn.Instances(i).InstanceHeight.ToString(), cwOPTDEF.clsOptions.Instance.PropCompHeight, ComponentIn.Instances(i).InstanceHeight)
                     Else
-                        ' Non-metric display divides by 0.0254, e.g. 0.0508 becomes 2.
-                        AddNumericCustomProperty(ComponentIn.Instances(i).InstanceHeight.ToString(), cwOPTDEF.clsOptions.Instance.PropCompHeight, ComponentIn.Instances(i).InstanceHeight / 0.0254)
+                        ' Non-metric display stores inches, e.g. 50.8 becomes 2.
+                        AddNumericCustomProperty(ComponentIn.Instances(i).InstanceHeight.ToString(), cwOPTDEF.clsOptions.Instance.PropCompHeight, ComponentIn.Instances(i).InstanceHeight / 25.4)
                     End If
                 End If
             Next

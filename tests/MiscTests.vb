@@ -97,7 +97,7 @@ Public Class MiscTests
         Dim dir As String = TempDir()
         Dim admin As String = Path.Combine(dir, "admin.xml")
         Dim browsed As String = Path.Combine(TempDir(), "ecadopt.xml")
-        File.WriteAllText(admin, "<clsOptions><UCSName>ADMINCS</UCSName><Orientation>2</Orientation></clsOptions>")
+        File.WriteAllText(admin, "<clsOptions><UCSName>ADMIN&amp;CS</UCSName><Orientation>2</Orientation></clsOptions>")
         File.WriteAllText(browsed, "<clsOptions><Orientation>3</Orientation></clsOptions>")
         Dim closer As New Timer With {.Interval = 100}
         AddHandler closer.Tick, Sub()
@@ -107,12 +107,12 @@ Public Class MiscTests
                                 End Sub
         Try
             Dim f = clsSWFunc.CreateInstance(NewHost())
+            closer.Start()
             Assert.True(f.IsBrowsedFileValid(browsed, admin))
-            Assert.Equal("ADMINCS", XDocument.Load(browsed).Root.<UCSName>.Value)
-            Assert.Equal("ADMINCS", clsOptions.Instance.UCSName)
+            Assert.Equal("ADMIN&CS", XDocument.Load(browsed).Root.<UCSName>.Value)
+            Assert.Equal("ADMIN&CS", clsOptions.Instance.UCSName)
 
             File.WriteAllText(browsed, "not xml")
-            closer.Start()
             Assert.False(f.IsBrowsedFileValid(browsed, admin))
         Finally
             closer.Stop()

@@ -90,6 +90,8 @@ Public Class PlatformTests
         Dim p As String = Path.Combine(dir, "D1.SLDPRT"), plmID As String = ""
         CType(app.NewPart(), ModelDoc2).SaveAs4(p, 0, 1, 0, 0)
         Assert.True(cad.OpenAndUploadFileToPlatForm(p, plmID))
+        Dim noID As String = ""
+        Assert.False(cad.OpenAndUploadFileToPlatForm(Path.Combine(dir, "none.SLDPRT"), noID))
         cad.uploadedfilePath = Path.Combine(dir, "explorer")
         Directory.CreateDirectory(Path.Combine(cad.uploadedfilePath, "s1"))
         CType(app.OpenDoc(p, 1), ModelDoc2).SaveAs4(Path.Combine(cad.uploadedfilePath, "s1", "D1.sldprt"), 0, 1, 0, 0)

@@ -88,6 +88,36 @@ Public Class PropsConfigsTests
         Dim doc As ModelDoc2 = app.OpenDoc(p, 1)
         Assert.Equal("Acme", doc.GetCustomInfoValue("", "Supplier"))
         Assert.Equal("5%", doc.GetCustomInfoValue("", "Tolerance"))
+        ' a part file that cannot be opened is reported, and documents open visible again
+        Assert.False(cad.AddUserDefinedCustomPropertiesToComponents(CInt(c.ID), Nothing, Path.Combine(dir, "none.SLDPRT")))
+        Assert.True(app.GetDocumentVisible(1))
+    End Sub
+
+    ''' <summary>A part file that cannot be opened gives False, and documents open visible again.</summary>
+    <Fact>
+    Public Sub MissingPartFileLeavesDocumentsVisible()
+        Dim p As String = Path.Combine(dir, "none.SLDPRT")
+        Assert.False(cad.CheckAndAddComponentConfigurations(Component(p, 1.0)))
+        Assert.True(app.GetDocumentVisible(1))
+        Assert.False(cad.GetConfigurationNamesAndValues(Component(p)))
+        Assert.True(app.GetDocumentVisible(1))
+    End Sub
+
+    ''' <summary>With inch display, the height property of a new height configuration is stored in inches.</summary>
+    <Fact>
+    Public Sub InchDisplayStoresHeightsInInches()
+        clsOptions.Instance.DisplayUnits = 1
+        Try
+            Dim part As ModelDoc2 = app.NewPart()
+            Assert.True(cad.AddComponentConfigurations(Component("", 2.54)))
+            Assert.Equal(0.1, CDbl(part.GetCustomInfoValue("2.54", clsOptions.Instance.PropCompHeight)), 9)
+            Dim p As String = SavedPart("Inch.SLDPRT")
+            Assert.True(cad.CheckAndAddComponentConfigurations(Component(p, 25.4)))
+            Dim doc As ModelDoc2 = app.OpenDoc(p, 1)
+            Assert.Equal(1.0, CDbl(doc.GetCustomInfoValue("25.4", clsOptions.Instance.PropCompHeight)), 9)
+        Finally
+            clsOptions.Instance.DisplayUnits = 0
+        End Try
     End Sub
 
     <Fact>

@@ -45,4 +45,24 @@ Public Class StartTests
         End Try
     End Sub
 
+    ''' <summary>
+    ''' Instance() with no host running and none that can be started (its executable is missing) gives up
+    ''' after its minute of polling instead of waiting for ever.
+    ''' </summary>
+    <Fact>
+    Public Sub InstanceGivesUpWhenNoHostCanBeStarted()
+        GetType(clsSWFunc).GetField("mInstance", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static).SetValue(Nothing, Nothing)
+        Dim progId As String = cwOPTDEF.clsOptions.OEMProgId
+        cwOPTDEF.clsOptions.OEMProgId = "StartTests.NoHost"
+        cwOPTDEF.clsOptions.Instance.CADExecPath = IO.Path.Combine(IO.Path.GetTempPath(), "nohost", "nohost.exe")
+        Dim t As New Threading.Thread(Sub() clsSWFunc.Instance()) With {.IsBackground = True}
+        Try
+            t.Start()
+            Assert.True(t.Join(120000))
+        Finally
+            cwOPTDEF.clsOptions.OEMProgId = progId
+            cwOPTDEF.clsOptions.Instance.CADExecPath = ""
+        End Try
+    End Sub
+
 End Class

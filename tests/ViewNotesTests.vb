@@ -10,8 +10,8 @@ Public Class ViewNotesTests
 
     ' an assembly aligned 1 (board in XY) with R1-1 and U1-1 on top and C1-1 below, its host names kept; then a
     ' fresh library instance, as when the saved assembly is opened again
-    Private Shared Function Board(ByRef f As clsSWFunc) As Object
-        Dim app As New SldWorks()
+    Private Shared Function Board(ByRef f As clsSWFunc, Optional ByRef app As SldWorks = Nothing) As Object
+        app = New SldWorks()
         f = clsSWFunc.CreateInstance(app)
         Dim comps As clsBaseComponent() = {CT.Comp("RES", CT.MakePart(app, "R1.sldprt", ""), "R1", 10, 20, True, 0),
                                            CT.Comp("IC", CT.MakePart(app, "U1.sldprt", ""), "U1", 30, 40, True, 90),
@@ -62,8 +62,8 @@ Public Class ViewNotesTests
 
     <Fact>
     Public Sub AnnotatesOneBoardSideAndDeletesTheNotes()
-        Dim f As clsSWFunc = Nothing
-        Dim asm = Board(f)
+        Dim f As clsSWFunc = Nothing, app As SldWorks = Nothing
+        Dim asm = Board(f, app)
         Dim err = ""
         ' top side by reference designator, at the centre of each component's box (mm)
         Assert.Equal(0, CInt(f.AddAssyAnnotations(0, 0, 0, False, True, err)))
@@ -81,6 +81,15 @@ Public Class ViewNotesTests
         Assert.Equal(0, CInt(f.AddAssyAnnotations(0, 0, 0, False, True, err)))
         Assert.Empty(Notes(asm))
         Assert.False(f.CancelledScan)
+        ' a component without a box (an empty part) is passed over, the others still get their notes
+        Dim empty As String = IO.Path.Combine(IO.Path.GetTempPath(), IO.Path.GetRandomFileName() & ".sldprt")
+        Dim part As ModelDoc2 = app.NewPart()
+        part.SaveAs4(empty, 0, 1, 0, 0)
+        app.CloseDoc(part.GetTitle())
+        app.ActivateDoc(asm.GetTitle())
+        asm.AddComponents3({empty}, New Double() {}, Nothing)
+        Assert.Equal(0, CInt(f.AddAssyAnnotations(0, 0, 0, False, True, err)))
+        Assert.Equal(2, Notes(asm).Count)
     End Sub
 
     <Fact>
