@@ -270,9 +270,8 @@ Partial Public Class clsSWFunc
         If name.Length = 0 Then
             Return False
         End If
-        ' Returns True even when OpenDoc fails, as long as a name was given.
-        objSWApp.OpenDoc(name, swDocumentTypes_e.swDocASSEMBLY)
-        Return True
+        ' False when the assembly cannot be opened.
+        Return objSWApp.OpenDoc(name, swDocumentTypes_e.swDocASSEMBLY) IsNot Nothing
     End Function
 
     Public Function OpenCADPart(ByVal FullPathIn As String, ByVal ConfigIn As String) As Boolean

@@ -181,6 +181,7 @@ Public Class MiscTests
         Assert.Equal(0, CInt(f.CurrentlyOpenDocument2()))
         Assert.True(f.OpenAssemblyDocument(name))
         Assert.Equal("Board", f.GetCurrentDocName())
+        Assert.False(f.OpenAssemblyDocument(IO.Path.Combine(TempDir(), "none.SLDASM")))
     End Sub
 
     <Fact>
