@@ -25,6 +25,8 @@ Partial Public Class clsSWFunc
         Dim PlatedHolesChanged As Boolean = False
         Dim DeletedFeat As Boolean = False
         Dim DeviceName As String
+        Dim ItemName As String
+        Dim BoardFeatName As String = ""
         Dim FeatureNames As List(Of String) = New List(Of String)
         Dim SketchFeat As Boolean = False
         Dim BoardFound As Boolean = False
@@ -118,8 +120,8 @@ Partial Public Class clsSWFunc
             If Not AssyEventHandler Is Nothing Then AssyEventHandler.SuspendNotifications = True
 
             Dim swAssy As SolidWorks.Interop.sldworks.AssemblyDoc
-            swAssy = objSWApp.ActiveDoc
-            ' Saves the active assembly before any feature is deleted. The option skips the
+            swAssy = objModelDoc
+            ' Saves the assembly before any feature is deleted. The option skips the
             ' rebuild during the save.
             Dim SaveOK As Boolean = swAssy.Save3(swSaveAsOptions_e.swSaveAsOptions_AvoidRebuildOnSave, nErrors, nWarnings)
 
@@ -129,7 +131,8 @@ Partial Public Class clsSWFunc
 
 ' Restart point for the feature walk. Deleting a feature changes the component's feature tree, so
 ' the walk begins again from the first feature after every keep-in, keep-out or group deletion.
-' Both hole flags are reset on each restart. RebuildComponent is not reset.
+' Both hole flags are reset on each restart. RebuildComponent is not reset, so the board feature
+' redrawn before the restart is passed over by its name.
 NEXT_COMPONENT:
             ModelChanged = False
             PlatedHolesChanged = False
@@ -150,6 +153,10 @@ NEXT_COMPONENT:
                             ' The kind of board item is taken from the feature's name, not from
                             ' its SOLIDWORKS type.
                             ComponentType = FeatureTypeFromName(CompSketchFeat.Name)
+                            ' The item name as the export gives it: the feature's name without the
+                            ' configured name, e.g. "Keepout 3" gives "3", and "Keepout" alone itself.
+                            ItemName = Replace(CompSketchFeat.Name, cwOPTDEF.clsOptions.Instance.GetCADFeatureName(ComponentType), "", , , CompareMethod.Binary).TrimStart(" "c)
+                            If ItemName = "" Then ItemName = cwOPTDEF.clsOptions.Instance.GetCADFeatureName(ComponentType)
                             If ComponentType = clsBaseComponent.ComponentType.SK_BOARD Or ComponentType = clsBaseComponent.ComponentType.SK_NONPLATEDHOLE Or ComponentType = clsBaseComponent.ComponentType.SK_PLATEDHOLE Or ComponentType = clsBaseComponent.ComponentType.SK_COMPONENTGROUP Or ComponentType = clsBaseComponent.ComponentType.SK_COMPONENTKEEPIN Or ComponentType = clsBaseComponent.ComponentType.SK_COMPONENTKEEPOUT Or ComponentType = clsBaseComponent.ComponentType.SK_HOLEKEEPOUT Or ComponentType = clsBaseComponent.ComponentType.SK_OUTLINEKEEPOUT Or ComponentType = clsBaseComponent.ComponentType.SK_ROUTEKEEPIN Or ComponentType = clsBaseComponent.ComponentType.SK_ROUTEKEEPOUT Or ComponentType = clsBaseComponent.ComponentType.SK_SILKSCREENKEEPOUT Or ComponentType = clsBaseComponent.ComponentType.SK_TESTPOINTKEEPOUT Or ComponentType = clsBaseComponent.ComponentType.SK_TRACEKEEPOUT Or ComponentType = clsBaseComponent.ComponentType.SK_VIAKEEPOUT Or ComponentType = clsBaseComponent.ComponentType.SK_SOLDERMASKKEEPOUT Then
                                 'Set the feature to the parent sketch then delete both
                                 If (CompSketchFeat.GetTypeName = "Extrusion" Or CompSketchFeat.GetTypeName = "Cut" Or CompSketchFeat.GetTypeName = "Boss") Then
@@ -211,9 +218,12 @@ NEXT_COMPONENT:
                                                         Catch
                                                         End Try
                                                         RebuildComponent = True
-                                                    Else
-                                                        ' Select(False) replaces the selection, so only this
-                                                        ' feature is deleted, then its sketch on its own.
+                                                        BoardFeatName = CompSketchFeat.Name
+                                                    ElseIf Not CompSketchFeat.Name = BoardFeatName Then
+                                                        ' A further board feature, not the one redrawn above
+                                                        ' and met again after a restart, is deleted. Select(False)
+                                                        ' replaces the selection, so only this feature is
+                                                        ' deleted, then its sketch on its own.
                                                         CompSketchFeat.Select(False)
                                                         objSWBoardModel.EditDelete()
                                                         If DeleteParentFeature = True And Not ParentFeature Is Nothing Then
@@ -234,12 +244,12 @@ NEXT_COMPONENT:
                                         If itemToUpdate = "" Or itemToUpdate = "RI" Then
                                             If objBoardChangesIn.nRouteKeepIns > 0 Then
                                                 For j = 0 To objBoardChangesIn.nRouteKeepIns - 1
-                                                    ' Matching is a case-sensitive substring test. An
-                                                    ' item named "RI1" also matches a feature named
-                                                    ' "RI10". Deletion here does not look at the Changed
-                                                    ' flag. Only items not marked NOT_CHANGED are
+                                                    ' The item's name must equal the feature's item
+                                                    ' name in whole, so item "1" does not match the
+                                                    ' feature of item "10". Only items not marked
+                                                    ' NOT_CHANGED are deleted, as only those are
                                                     ' modelled again after the walk.
-                                                    If CompSketchFeat.Name.Contains(objBoardChangesIn.RouteKeepIns(j).Name) Then
+                                                    If ItemName = objBoardChangesIn.RouteKeepIns(j).Name And Not objBoardChangesIn.RouteKeepIns(j).Changed = clsInstance.InstanceChanged.NOT_CHANGED Then
                                                         CompSketchFeat.Select(False)
                                                         ' Deletion goes through the assembly document
                                                         ' objSWModel. The feature was selected in the
@@ -264,7 +274,7 @@ NEXT_COMPONENT:
                                         If itemToUpdate = "" Or itemToUpdate = "CI" Then
                                             If objBoardChangesIn.nCompKeepIns > 0 Then
                                                 For j = 0 To objBoardChangesIn.nCompKeepIns - 1
-                                                    If CompSketchFeat.Name.Contains(objBoardChangesIn.CompKeepIns(j).Name) Then
+                                                    If ItemName = objBoardChangesIn.CompKeepIns(j).Name And Not objBoardChangesIn.CompKeepIns(j).Changed = clsInstance.InstanceChanged.NOT_CHANGED Then
                                                         CompSketchFeat.Select(False)
                                                         objSWModel.EditDelete()
                                                         If DeleteParentFeature = True And Not ParentFeature Is Nothing Then
@@ -284,7 +294,7 @@ NEXT_COMPONENT:
                                         If itemToUpdate = "" Or itemToUpdate = "RK" Then
                                             If objBoardChangesIn.nRouteKeepOuts > 0 Then
                                                 For j = 0 To objBoardChangesIn.nRouteKeepOuts - 1
-                                                    If CompSketchFeat.Name.Contains(objBoardChangesIn.RouteKeepOuts(j).Name) Then
+                                                    If ItemName = objBoardChangesIn.RouteKeepOuts(j).Name And Not objBoardChangesIn.RouteKeepOuts(j).Changed = clsInstance.InstanceChanged.NOT_CHANGED Then
                                                         CompSketchFeat.Select(False)
                                                         objSWModel.EditDelete()
                                                         If DeleteParentFeature = True And Not ParentFeature Is Nothing Then
@@ -305,7 +315,7 @@ NEXT_COMPONENT:
                                         If itemToUpdate = "" Or itemToUpdate = "CK" Then
                                             If objBoardChangesIn.nCompKeepOuts > 0 Then
                                                 For j = 0 To objBoardChangesIn.nCompKeepOuts - 1
-                                                    If CompSketchFeat.Name.Contains(objBoardChangesIn.CompKeepOuts(j).Name) Then
+                                                    If ItemName = objBoardChangesIn.CompKeepOuts(j).Name And Not objBoardChangesIn.CompKeepOuts(j).Changed = clsInstance.InstanceChanged.NOT_CHANGED Then
                                                         CompSketchFeat.Select(False)
                                                         objSWModel.EditDelete()
                                                         If DeleteParentFeature = True And Not ParentFeature Is Nothing Then
@@ -326,7 +336,7 @@ NEXT_COMPONENT:
                                         If itemToUpdate = "" Or itemToUpdate = "VK" Then
                                             If objBoardChangesIn.nViaKeepOuts > 0 Then
                                                 For j = 0 To objBoardChangesIn.nViaKeepOuts - 1
-                                                    If CompSketchFeat.Name.Contains(objBoardChangesIn.ViaKeepOuts(j).Name) Then
+                                                    If ItemName = objBoardChangesIn.ViaKeepOuts(j).Name And Not objBoardChangesIn.ViaKeepOuts(j).Changed = clsInstance.InstanceChanged.NOT_CHANGED Then
                                                         CompSketchFeat.Select(False)
                                                         objSWModel.EditDelete()
                                                         If DeleteParentFeature = True And Not ParentFeature Is Nothing Then
@@ -347,7 +357,7 @@ NEXT_COMPONENT:
                                         If itemToUpdate = "" Or itemToUpdate = "TK" Then
                                             If objBoardChangesIn.nTraceKeepOuts > 0 Then
                                                 For j = 0 To objBoardChangesIn.nTraceKeepOuts - 1
-                                                    If CompSketchFeat.Name.Contains(objBoardChangesIn.TraceKeepOuts(j).Name) Then
+                                                    If ItemName = objBoardChangesIn.TraceKeepOuts(j).Name And Not objBoardChangesIn.TraceKeepOuts(j).Changed = clsInstance.InstanceChanged.NOT_CHANGED Then
                                                         CompSketchFeat.Select(False)
                                                         objSWModel.EditDelete()
                                                         If DeleteParentFeature = True And Not ParentFeature Is Nothing Then
@@ -368,7 +378,7 @@ NEXT_COMPONENT:
                                         If itemToUpdate = "" Or itemToUpdate = "PK" Then
                                             If objBoardChangesIn.nTestPKeepOuts > 0 Then
                                                 For j = 0 To objBoardChangesIn.nTestPKeepOuts - 1
-                                                    If CompSketchFeat.Name.Contains(objBoardChangesIn.TestPKeepOuts(j).Name) Then
+                                                    If ItemName = objBoardChangesIn.TestPKeepOuts(j).Name And Not objBoardChangesIn.TestPKeepOuts(j).Changed = clsInstance.InstanceChanged.NOT_CHANGED Then
                                                         CompSketchFeat.Select(False)
                                                         objSWModel.EditDelete()
                                                         If DeleteParentFeature = True And Not ParentFeature Is Nothing Then
@@ -389,7 +399,7 @@ NEXT_COMPONENT:
                                         If itemToUpdate = "" Or itemToUpdate = "SK" Then
                                             If objBoardChangesIn.nSilkKeepOuts > 0 Then
                                                 For j = 0 To objBoardChangesIn.nSilkKeepOuts - 1
-                                                    If CompSketchFeat.Name.Contains(objBoardChangesIn.SilkKeepOuts(j).Name) Then
+                                                    If ItemName = objBoardChangesIn.SilkKeepOuts(j).Name And Not objBoardChangesIn.SilkKeepOuts(j).Changed = clsInstance.InstanceChanged.NOT_CHANGED Then
                                                         CompSketchFeat.Select(False)
                                                         objSWModel.EditDelete()
                                                         If DeleteParentFeature = True And Not ParentFeature Is Nothing Then
@@ -410,7 +420,7 @@ NEXT_COMPONENT:
                                         If itemToUpdate = "" Or itemToUpdate = "HK" Then
                                             If objBoardChangesIn.nHoleKeepOuts > 0 Then
                                                 For j = 0 To objBoardChangesIn.nHoleKeepOuts - 1
-                                                    If CompSketchFeat.Name.Contains(objBoardChangesIn.HoleKeepOuts(j).Name) Then
+                                                    If ItemName = objBoardChangesIn.HoleKeepOuts(j).Name And Not objBoardChangesIn.HoleKeepOuts(j).Changed = clsInstance.InstanceChanged.NOT_CHANGED Then
                                                         CompSketchFeat.Select(False)
                                                         objSWModel.EditDelete()
                                                         If DeleteParentFeature = True And Not ParentFeature Is Nothing Then
@@ -430,7 +440,7 @@ NEXT_COMPONENT:
                                         If itemToUpdate = "" Or itemToUpdate = "OO" Then
                                             If objBoardChangesIn.nOtherOutlines > 0 Then
                                                 For j = 0 To objBoardChangesIn.nOtherOutlines - 1
-                                                    If CompSketchFeat.Name.Contains(objBoardChangesIn.OtherOutlines(j).Name) Then
+                                                    If ItemName = objBoardChangesIn.OtherOutlines(j).Name And Not objBoardChangesIn.OtherOutlines(j).Changed = clsInstance.InstanceChanged.NOT_CHANGED Then
                                                         CompSketchFeat.Select(False)
                                                         objSWModel.EditDelete()
                                                         If DeleteParentFeature = True And Not ParentFeature Is Nothing Then
@@ -566,7 +576,7 @@ NEXT_COMPONENT:
                                         If itemToUpdate = "" Or itemToUpdate = "CG" Then
                                             If objBoardChangesIn.nCompGroups > 0 Then
                                                 For j = 0 To objBoardChangesIn.nCompGroups - 1
-                                                    If CompSketchFeat.Name.Contains(objBoardChangesIn.CompGroups(j).Name) Then
+                                                    If ItemName = objBoardChangesIn.CompGroups(j).Name And Not objBoardChangesIn.CompGroups(j).Changed = clsInstance.InstanceChanged.NOT_CHANGED Then
                                                         CompSketchFeat.Select(False)
                                                         objSWModel.EditDelete()
                                                         If DeleteParentFeature = True And Not ParentFeature Is Nothing Then
@@ -593,7 +603,7 @@ NEXT_COMPONENT:
                                         If itemToUpdate = "" Or itemToUpdate = "SM" Then
                                             If objBoardChangesIn.nSoldermaskKeepOuts > 0 Then
                                                 For j = 0 To objBoardChangesIn.nSoldermaskKeepOuts - 1
-                                                    If CompSketchFeat.Name.Contains(objBoardChangesIn.SoldermaskKeepOuts(j).Name) Then
+                                                    If ItemName = objBoardChangesIn.SoldermaskKeepOuts(j).Name And Not objBoardChangesIn.SoldermaskKeepOuts(j).Changed = clsInstance.InstanceChanged.NOT_CHANGED Then
                                                         CompSketchFeat.Select(False)
                                                         objSWModel.EditDelete()
                                                         If DeleteParentFeature = True And Not ParentFeature Is Nothing Then

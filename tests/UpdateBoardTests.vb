@@ -91,4 +91,27 @@ Public Class UpdateBoardTests
         Assert.False(s.Func.UpdateBoardEntities(s.Func.GetBoardComponentName(), New clsBoard, New clsBoard, ""))
     End Sub
 
+    ''' <summary>
+    ''' Keep-outs "Keepout 10" and "Keepout 1": changing "1" moves only it. "10" stays, whether the change set leaves it
+    ''' out or lists it unchanged.
+    ''' </summary>
+    <Theory>
+    <InlineData(False)>
+    <InlineData(True)>
+    Public Sub ChangedKeepoutLeavesTheOthers(listUnchanged As Boolean)
+        Dim s As New ExportStand()
+        s.BuildAssembly(s.BuildPart("PCB", True,
+            Tuple.Create(ExportStand.Geometry(CT.Board, ExportStand.Rect(0, 0, 100, 80, 0, 1.6)), "Board"),
+            Tuple.Create(ExportStand.Geometry(CT.ecadKO, ExportStand.Rect(10, 20, 30, 40, 1.6, 6.6)), "Keepout 10"),
+            Tuple.Create(ExportStand.Geometry(CT.ecadKO, ExportStand.Rect(40, 20, 60, 40, 1.6, 6.6)), "Keepout 1")))
+        Dim changes As New clsBoard
+        If listUnchanged Then changes.AddKeepout(CT.SK_ROUTEKEEPOUT).Name = "10"
+        Dim ko As clsKeepout = changes.AddKeepout(CT.SK_ROUTEKEEPOUT)
+        ko.Name = "1" : ko.Changed = clsInstance.InstanceChanged.POSITION_CHANGED
+        ko.Shape.AddExistingExtrusion(ExportStand.Rect(70, 20, 90, 40, 1.6, 6.6))
+        Assert.True(s.Func.UpdateBoardEntities(s.Func.GetBoardComponentName(), changes, Export(s), ""))
+        Dim b As clsBoard = Export(s)
+        Assert.Equal("10@10 1@70", String.Join(" ", b.RouteKeepOuts.Take(b.nRouteKeepOuts).Select(Function(k) $"{k.Name}@{k.Shape.Extrusions(0).LineSegments.Min(Function(l) l.x1)}")))
+    End Sub
+
 End Class
