@@ -284,10 +284,13 @@ Partial Public Class clsSWFunc
 
                         If InsertNewSketch = 2 Then
                             'Case of the feature being created for each extrusion
+                            ' As above, the offset plane is not replaced by the default plane.
                             If GeometryIn.Shape.Extrusions(0).Height = 0 And GeometryIn.Shape.Extrusions(0).zMin > 0 Then
                                 CreateZOffsetPlane(GeometryIn.Shape.Extrusions(0).zMin, "z=" & GeometryIn.Shape.Extrusions(0).zMin)
+                                InsertSketch(OrientationIn, False)
+                            Else
+                                InsertSketch(OrientationIn, True)
                             End If
-                            InsertSketch(OrientationIn, True)
                         End If
 
                         'Lets check whether the geometry is rotated and has to be rotated first before being modelled.

@@ -47,7 +47,7 @@ Partial Public Class clsSWFunc
         ' always points at the last slot of the current block. The first instance fills 0..15, the
         ' second 16..31, and so on.
         Dim indArrayStart As Integer = 15
-        Dim oldAssyUnits As Boolean
+        Dim oldAssyUnits As Boolean = objSWApp.GetUserPreferenceToggle(18)
         Dim orientation As Byte
         Dim statusmsg As String = ""
         Dim hasPosition As Boolean = False
@@ -390,6 +390,10 @@ Partial Public Class clsSWFunc
 
         Catch ex As Exception
 
+            ' The documents are shown again and the preference toggle put back, as on success.
+            objSWApp.DocumentVisible(True, swDocumentTypes_e.swDocPART)
+            objSWApp.DocumentVisible(True, swDocumentTypes_e.swDocASSEMBLY)
+            objSWApp.SetUserPreferenceToggle(18, oldAssyUnits)
             Return False
 
         Finally

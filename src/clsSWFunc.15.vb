@@ -387,6 +387,11 @@ Partial Public Class clsSWFunc
             Return True
 
         Catch ex As Exception
+            ' A part opened here is closed and part documents shown again on failure too.
+            If bHideDoc Then
+                Me.objSWApp.CloseDoc(ComponentIn.CADPath)
+                Me.objSWApp.DocumentVisible(True, swDocumentTypes_e.swDocPART)
+            End If
             Return False
         End Try
     End Function

@@ -152,8 +152,8 @@ Partial Public Class clsSWFunc
             'Check att attribute is set
             If Me.AttributeType > 0 Then
                 ' Successive names CWX_0, CWX_1 and so on are tried until CreateInstance5
-                ' returns an instance. AttID is a class field, so the numbering carries on
-                ' across calls and components.
+                ' returns an instance, as long as each failure is a name already taken. AttID is
+                ' a class field, so the numbering carries on across calls and components.
                 While CleanAttribute Is Nothing
                     AttName = CleanName & "_" & Me.AttID
                     If Me.AttributeType = 3 Then
@@ -164,6 +164,8 @@ Partial Public Class clsSWFunc
                     ' AttID is advanced after a success too, so the next call starts at a new
                     ' name.
                     Me.AttID += 1
+                    ' A failure with a free name is not cured by the next name.
+                    If CleanAttribute Is Nothing AndAlso CType(objSWAssy, ModelDoc2).FeatureByName(AttName) Is Nothing Then Return False
                 End While
                 'Get the att parameters
                 AttRefDesValue = CleanAttribute.GetParameter(Me.AttRefDesName)
@@ -193,7 +195,7 @@ Partial Public Class clsSWFunc
                 End If
             End If
             ' This returns True even when AttributeType stayed 0 and no attribute was written.
-            ' False only comes from an exception.
+            ' False comes from an exception or an instance that could not be made.
             Return True
         Catch ex As Exception
             Return False

@@ -207,13 +207,13 @@ Partial Public Class clsSWFunc
                     ' Routing regions keep Shape.OnTop in step with the element's own OnTop
                     ' flag. The other region types change only the outer flag.
                     objRevisions.objECAD.Boards(0).RouteKeepIns(l).Shape.OnTop = False
-                    objRevisions.objECAD.Boards(0).RouteKeepOuts(l).RoutingLayerType = clsKeepout.RoutingLayers.eBottom
+                    objRevisions.objECAD.Boards(0).RouteKeepIns(l).RoutingLayerType = clsKeepout.RoutingLayers.eBottom
                     objRevisions.objECAD.Boards(0).RouteKeepIns(l).Shape.Extrusions(0).zMax = BoardZMin
                     objRevisions.objECAD.Boards(0).RouteKeepIns(l).Shape.Extrusions(0).zMin = BoardZMin - CompHeight
                 Else
                     objRevisions.objECAD.Boards(0).RouteKeepIns(l).OnTop = True
                     objRevisions.objECAD.Boards(0).RouteKeepIns(l).Shape.OnTop = True
-                    objRevisions.objECAD.Boards(0).RouteKeepOuts(l).RoutingLayerType = clsKeepout.RoutingLayers.eTop
+                    objRevisions.objECAD.Boards(0).RouteKeepIns(l).RoutingLayerType = clsKeepout.RoutingLayers.eTop
                     objRevisions.objECAD.Boards(0).RouteKeepIns(l).Shape.Extrusions(0).zMax = BoardZMax + CompHeight
                     objRevisions.objECAD.Boards(0).RouteKeepIns(l).Shape.Extrusions(0).zMin = BoardZMax
                 End If

@@ -197,4 +197,17 @@ Public Class BoardPartTests
         Assert.Equal({0, 0, 0.0005, 0.01, 0.01, 0.002}, CType(box, Double()).Select(Function(v) Math.Round(v, 6)))
     End Sub
 
+    ''' <summary>A zero-height outline above the base lies on its own offset plane, in one sketch or one per profile.</summary>
+    <Theory>
+    <InlineData(1)>
+    <InlineData(2)>
+    Public Sub ZeroHeightOutlineLiesOnItsOffsetPlane(insertNew As Byte)
+        Dim sw As clsSWFunc = Nothing
+        Dim part As ModelDoc2 = NewPart(sw).ActiveDoc
+        Dim item As New clsBaseComponent With {.Name = "S1", .Type = CT.Silkscreen}
+        AddProfile(item, Rect(0, 0, 10, 10), True, 1.6, 1.6)
+        Assert.True(sw.ModelGeometry(item, insertNew, 1, "S1", 0, 0, 0, 0, False))
+        Assert.Equal("z=1.6", CType(Feat(part, "S1").GetParents()(0), Feature).Name)
+    End Sub
+
 End Class

@@ -157,4 +157,22 @@ Public Class ComponentsTests
         Assert.Equal(n, asm.GetComponentByName("R1").GetModelDoc2().GetConfigurationNames().Length)
     End Sub
 
+    ''' <summary>
+    ''' Failures put back what they changed: a placement keeping no instance the preference toggle, a designator not in
+    ''' the assembly the part opened hidden for it and the parts' visibility.
+    ''' </summary>
+    <Fact>
+    Public Sub FailuresPutBackTheHostsState()
+        Dim app As New SldWorks()
+        Dim f = clsSWFunc.CreateInstance(app)
+        Dim p As String = MakePart(app, "R0402.sldprt", "", "0.5")
+        app.NewAssembly()
+        app.SetUserPreferenceToggle(18, True)
+        Assert.False(f.AddComponentsToAssembly({Comp("RES", p, "R1", 10, 20, True, 0)}, "", False, "", True, True))
+        Assert.True(app.GetUserPreferenceToggle(18))
+        Assert.False(f.ChangeConfigurationByRefDes(Comp("RES", p, "R9", 0, 0, True, 0), 0, 0.5))
+        Assert.Null(app.GetOpenDocumentByName(p))
+        Assert.True(app.GetDocumentVisible(1))
+    End Sub
+
 End Class
