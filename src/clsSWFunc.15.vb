@@ -339,7 +339,7 @@ Partial Public Class clsSWFunc
 
                 ' The height property is deleted before AddCustomInfo3 so an existing property of
                 ' the same name does not block the add. When DisplayUnits is not 0, the value
-                ' stored is the height divided by 0.0254.
+                ' stored is the height in inches.
                 swConfig.CustomPropertyManager.Delete(cwOPTDEF.clsOptions.Instance.PropCompHeight)
                 If cwOPTDEF.clsOptions.Instance.DisplayUnits = 0 Then 'metric
                     swCompModel.AddCustomInfo3(swConfig.Name, cwOPTDEF.clsOptions.Instance.PropCompHeight,
@@ -348,7 +348,7 @@ Partial Public Class clsSWFunc
                 Else 'imperial
                     swCompModel.AddCustomInfo3(swConfig.Name, cwOPTDEF.clsOptions.Instance.PropCompHeight,
                                        swCustomInfoType_e.swCustomInfoDouble,
-                                       desiredInstanceHeight / 0.0254)
+                                       desiredInstanceHeight / 25.4)
                 End If
             Else
                 'Create a configuration named after the height and set its outline dimension to the height
@@ -373,7 +373,7 @@ Partial Public Class clsSWFunc
                 Else 'imperial
                     swCompModel.AddCustomInfo3(desiredInstanceHeight.ToString, cwOPTDEF.clsOptions.Instance.PropCompHeight,
                                        swCustomInfoType_e.swCustomInfoDouble,
-                                       desiredInstanceHeight / 0.0254)
+                                       desiredInstanceHeight / 25.4)
                 End If
             End If
 

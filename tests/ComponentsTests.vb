@@ -145,8 +145,15 @@ Public Class ComponentsTests
         Assert.True(f.AddComponentsToAssembly({r, c}, "", False, "", False, False))
         Assert.Equal("0.8", asm.GetComponentByName("R1").ReferencedConfiguration)
 
-        Assert.True(f.ChangeConfigurationByRefDes(c, 0, 6.35))
+        ' with inch display the height property is stored in inches
+        cwOPTDEF.clsOptions.Instance.DisplayUnits = 1
+        Try
+            Assert.True(f.ChangeConfigurationByRefDes(c, 0, 6.35))
+        Finally
+            cwOPTDEF.clsOptions.Instance.DisplayUnits = 0
+        End Try
         Assert.Equal("Tall", asm.GetComponentByName("C1").ReferencedConfiguration)
+        Assert.Equal(0.25, CDbl(doc.GetCustomInfoValue("Tall", cwOPTDEF.clsOptions.Instance.PropCompHeight)), 9)
         ' no height matches: a configuration named by the height, its outline set to it
         Assert.True(f.ChangeConfigurationByRefDes(r, 0, 1.2))
         Assert.Equal("1.2", asm.GetComponentByName("R1").ReferencedConfiguration)
