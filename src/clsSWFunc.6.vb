@@ -236,9 +236,9 @@ Partial Public Class clsSWFunc
                                 ' Boss profiles add their sheet area and all other extrude types
                                 ' subtract it.
                                 If extrusion.ExtrudeType = clsExtrusion.enmExtrudeType.etBos Then
-                                    area += sheetBody.GetMassProperties(0.001)(3)
+                                    area += sheetBody.GetMassProperties(0.001)(4)
                                 Else
-                                    area -= sheetBody.GetMassProperties(0.001)(3)
+                                    area -= sheetBody.GetMassProperties(0.001)(4)
                                 End If
                             End If
                             ' The surface is cleared so the next GetTrimCurves call does not reuse
@@ -259,9 +259,9 @@ Partial Public Class clsSWFunc
                             sheetBody = swSurface.CreateTrimmedSheet4(curves, False)
                             If Not sheetBody Is Nothing Then
                                 If extrusion.ExtrudeType = clsExtrusion.enmExtrudeType.etBos Then
-                                    area += sheetBody.GetMassProperties(0.001)(3)
+                                    area += sheetBody.GetMassProperties(0.001)(4)
                                 Else
-                                    area -= sheetBody.GetMassProperties(0.001)(3)
+                                    area -= sheetBody.GetMassProperties(0.001)(4)
                                 End If
                             End If
                             swSurface = Nothing
@@ -374,8 +374,8 @@ Partial Public Class clsSWFunc
     End Function
 
     ''' <summary>
-    ''' The first parallel face found sets zMin and the last one sets zMax. The swap below puts them
-    ''' in order. With only one such face, zMax stays 0 before the swap.
+    ''' The lowest and highest of the parallel faces give zMin and zMax. With only one such face both
+    ''' are its height.
     ''' </summary>
     Private Sub GetFaceZs(body As Body2, ByRef zMin As Double, ByRef zMax As Double, orientation As Byte)
         Dim stopper As Boolean
@@ -407,8 +407,11 @@ Partial Public Class clsSWFunc
                             Or (planeParams(0) = normal(0) And planeParams(1) = normal(1) And planeParams(2) = normal(2)) Then
                         If Not stopper Then
                             zMin = planeParams(zCoodinate)
+                            zMax = zMin
                             stopper = True
-                        Else
+                        ElseIf planeParams(zCoodinate) < zMin Then
+                            zMin = planeParams(zCoodinate)
+                        ElseIf planeParams(zCoodinate) > zMax Then
                             zMax = planeParams(zCoodinate)
                         End If
                     End If
