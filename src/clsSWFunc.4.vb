@@ -189,7 +189,7 @@ Partial Public Class clsSWFunc
                             extr = opening
                         End If
 
-                        colBodies = AddExtrusionsToBody(baseBody, New clsExtrusion() {extr}, via.Xpos, via.Ypos, offset, False, tc.Shape.OnTop, markedForDeath, 0.0, 0.0, Nothing, False, swModeler, swMathUtility)
+                        colBodies = If(AddExtrusionsToBody(baseBody, New clsExtrusion() {extr}, via.Xpos, via.Ypos, offset, False, tc.Shape.OnTop, markedForDeath, 0.0, 0.0, Nothing, False, swModeler, swMathUtility), colBodies)
                         If Not markedForDeath Then
                             feedbackfunc(langStr(1547, via.Name, tc.Name), 0)
                         Else
@@ -260,7 +260,8 @@ Partial Public Class clsSWFunc
                 If thinBody Is Nothing Then
                     thinBody = tb.Copy
                 Else
-                    thinBody.Operations2(swBodyOperationType_e.SWBODYADD, tb.Copy, success)
+                    Dim added As Object = thinBody.Operations2(swBodyOperationType_e.SWBODYADD, tb.Copy, success)
+                    If Not added Is Nothing Then thinBody = added(0)
                 End If
 
                 tBody = swModeler.ThickenSheet(thinBody, width, swThickenDirection_e.swThickenDirection_Both)

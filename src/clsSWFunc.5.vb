@@ -58,6 +58,7 @@ Partial Public Class clsSWFunc
 
             bodyCount = 0
             bodies = Nothing
+            traceBody = Nothing
 
             relativeZOffset = ext.zMin
 
@@ -141,7 +142,8 @@ Partial Public Class clsSWFunc
                             ' A failed sheet merge is ignored, and that segment is left out of the
                             ' thickened trace.
                             Try
-                                traceBody.Operations2(swBodyOperationType_e.SWBODYADD, testBody, boolstatus)
+                                Dim added As Object = traceBody.Operations2(swBodyOperationType_e.SWBODYADD, testBody, boolstatus)
+                                If Not added Is Nothing Then traceBody = added(0)
                             Catch ex As Exception
                             End Try
                         End If
@@ -550,6 +552,7 @@ RestartTraces:
             If ext1 Is Nothing Or ext2 Is Nothing Then Return False
             If ext1.ExtrudeType <> ext2.ExtrudeType Then Return False
             If ext1.LineSegments Is Nothing And ext2.LineSegments Is Nothing Then Return True
+            If ext1.LineSegments Is Nothing Or ext2.LineSegments Is Nothing Then Return False
             If ext1.LineSegments.Length <> ext2.LineSegments.Length Then Return False
             For idx = 0 To ext1.LineSegments.Length - 1
                 If ext1.LineSegments(idx).x1 <> ext2.LineSegments(idx).x1 Or _

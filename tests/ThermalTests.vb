@@ -203,6 +203,24 @@ Public Class ThermalTests
         Assert.Equal(Math.Round(8 / 8000 * 100, 2), revs.objECAD.Layers(2).conductivePercentage)
     End Sub
 
+    ' Each piece of a trace stands in the copper once at its own width (a second piece 0.4 mm wide); a second via of the
+    ' trace, drilled with no land on the layer, leaves the first via's land in place.
+    <Fact>
+    Public Sub TracePiecesAndViaLandAreCopperOnce()
+        Dim revs = TwoLayerBoard()
+        AddExt(revs.objECAD.Layers(2).Traces(0), 2, 2, 1.6, 1.635, 0.4, {Seg(10, 70, 40, 70)})
+        Model(revs, True, False)
+        Assert.Equal(Math.Round((CopperArea + 30 * 0.4) / 8000 * 100, 2), revs.objECAD.Layers(2).conductivePercentage)
+
+        Assert.True(f.CreateCADPart())
+        revs = TwoLayerBoard()
+        Dim v2 = revs.objECAD.Layers(2).Traces(1).AddVia()
+        v2.Name = "V2" : v2.Xpos = 10 : v2.Ypos = 50
+        AddExt(v2, 2, 2, 1.6, 1.635, 0, Circle(0, 0, 1)).ExtrudeType = clsExtrusion.enmExtrudeType.enmCut
+        Model(revs, True, True)
+        Assert.Equal(Math.Round(CopperArea / 8000 * 100, 2), revs.objECAD.Layers(2).conductivePercentage)
+    End Sub
+
     <Fact>
     Public Sub DecalsFromTwoImagesGoOnTopAndBottomFaces()
         Dim imgs = {"top", "bottom"}.Select(Function(n) Path.Combine(Path.GetTempPath(), "thermal_" & n & ".bmp")).ToArray()
