@@ -66,6 +66,9 @@ Partial Public Class clsSWFunc
         Dim vCopperLayerZMin As Double = 0
         Dim vCopperLayerZMax As Double = 0
 
+        ' A zero layer count is treated as one so the loop runs once.
+        If numLayers = 0 Then numLayers = 1
+
         ' Calculate step increments by layer.  Each section of layer has a trace pattern and pad copper fill at that layer.
         Dim tempDepth As Integer = CInt(numLayers / 2)
         ' The step is the board extrusion count divided by the upper half of the layers. CInt
@@ -85,9 +88,6 @@ Partial Public Class clsSWFunc
         Dim insertCopperAsSheet As Boolean = False
         ' Copper goes in as sheets only when the option value is 0.
         insertCopperAsSheet = cwOPTDEF.clsOptions.Instance.ModelCopperFeaturesAs = 0
-
-        ' A zero layer count is treated as one so the loop runs once.
-        If numLayers = 0 Then numLayers = 1
 
         ' With no copper of any kind, the part is left untouched and the build counts as
         ' committed.
@@ -277,6 +277,8 @@ Partial Public Class clsSWFunc
                     If Not ButtonPressed Then feedbackfunc.Invoke(cwLanguage.clsLanguage.langStr(1543), eFeedback.ePercentProgress)
 
                 End If
+                ' Without a base body the layer's copper cannot be built.
+                If objTracesBody Is Nothing Then Continue For
                 ' A cancelled or failed build returns at once. Features already created on earlier
                 ' layers are left in the part.
                 objTracesBody = AddTracesToBody(objRevisions, objTracesBody, aTracesDef, FirstLayerFill, LastLayerFill, -dCuHeight, retValue, feedbackfunc, progbarFunc, OnlyTopAndBottom, vBaseCoordinates, counter, swModeler, swMathUtility)
@@ -312,13 +314,15 @@ Partial Public Class clsSWFunc
                 ' into a copy so the traces body stays unchanged.
                 If asOneFeature Then
                     objPadsBody = objTracesBody
-                Else
+                ElseIf Not objTracesBody Is Nothing Then
 
                     objPadsBody = objTracesBody.Copy
                 End If
 
                 If Not (objPadsBody Is Nothing) Then
 
+                    ' Only bodies made from this layer's pads become PADS features.
+                    aCombinedBodies = Nothing
                     For Each padDef As cwUDTDEF.clsPad In aPadsDef
                         ' Filtered pads still advance the count so the progress bar reaches
                         ' cumCounter.
@@ -396,12 +400,13 @@ Partial Public Class clsSWFunc
 
                 If asOneFeature Then
                     objFillBody = objTracesBody
-                Else
+                ElseIf Not objTracesBody Is Nothing Then
                     objFillBody = objTracesBody.Copy
                 End If
 
                 If Not (objFillBody Is Nothing) Then
 
+                    aCombinedBodies = Nothing
                     For Each fillDef As cwUDTDEF.clsFilledArea In aFillDef
                         ' Same rules as the pad loop: filtered fills count towards progress, and
                         ' the stage is polled per fill.

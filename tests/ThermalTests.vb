@@ -221,6 +221,40 @@ Public Class ThermalTests
         Assert.Equal(Math.Round(CopperArea / 8000 * 100, 2), revs.objECAD.Layers(2).conductivePercentage)
     End Sub
 
+    ' As separate features, pads or a filled area all filtered out give no PADS or COPPERS feature; a board outline that is
+    ' not closed gives no copper base, and no layer is built.
+    <Fact>
+    Public Sub SeparateFeaturesOnlyOfWhatIsBuilt()
+        For Each padsOut In {True, False}
+            Assert.True(f.CreateCADPart())
+            Dim revs = TwoLayerBoard(), top = revs.objECAD.Layers(2)
+            Dim fa As New clsFilledArea With {.Name = "F1", .filterStatus = clsInstance.enmFilterStatus.FILTERED_OUT}
+            AddExt(fa, 2, 2, 1.6, 1.635, 0, Rect(5, 5))
+            top.FilledAreas = {fa}
+            If padsOut Then top.Pads(0).filterStatus = fa.filterStatus : top.Pads(1).filterStatus = fa.filterStatus
+            Model(revs, False, False)
+            Assert.Equal(If(padsOut, {"TRACES2"}, {"TRACES2", "PADS2"}), Names())
+        Next
+
+        For Each withTraces In {True, False}
+            Assert.True(f.CreateCADPart())
+            Dim revs = TwoLayerBoard()
+            revs.objECAD.Boards(0).Shape.Extrusions(0).ClosedProfile = False
+            If Not withTraces Then revs.objECAD.Layers(2).Traces = Nothing
+            Assert.Equal(CInt(clsECADRevisions.eBuildStage.committed), Model(revs, False, False))
+            Assert.Empty(CopperFeatures())
+        Next
+    End Sub
+
+    ' A board without a layer stack-up has no copper to model.
+    <Fact>
+    Public Sub BoardWithoutLayersHasNoCopper()
+        Dim revs = Stack()
+        AddExt(revs.objECAD.Boards(0), 0, 0, 0, 1.6, 0, Rect(100, 80))
+        Assert.Equal(CInt(clsECADRevisions.eBuildStage.committed), Model(revs, True, False))
+        Assert.Empty(CopperFeatures())
+    End Sub
+
     <Fact>
     Public Sub DecalsFromTwoImagesGoOnTopAndBottomFaces()
         Dim imgs = {"top", "bottom"}.Select(Function(n) Path.Combine(Path.GetTempPath(), "thermal_" & n & ".bmp")).ToArray()
