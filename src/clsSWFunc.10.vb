@@ -40,6 +40,7 @@ Partial Public Class clsSWFunc
                 ' This is the bitmap's width-to-height ratio, used later to size the decal without
                 ' distortion. For example, 2000 x 1000 px gives 2.0.
                 rat = bmp.Width / bmp.Height
+                bmp.Dispose()
             Else
                 Dim tracesBMPTemp As String
                 Dim tempPath As String = System.IO.Path.GetTempPath()
@@ -58,6 +59,7 @@ Partial Public Class clsSWFunc
                     File.Copy(tracesBMPTemp, tracesBMP, True)
                     bmp = New Bitmap(tracesBMP)
                     rat = bmp.Width / bmp.Height
+                    bmp.Dispose()
                 Else
                     Return False
                 End If
