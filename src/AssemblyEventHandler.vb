@@ -325,7 +325,7 @@ Public Class AssemblyEventHandler
 
             iModel = swComponent.GetModelDoc
 
-            clsSWFunc.Instance().OpenCADPart(iModel.GetPathName, "")
+            clsSWFunc.Instance().OpenCADPart(If(iModel Is Nothing, swComponent.GetPathName, iModel.GetPathName), "")
         End If
 
     End Sub

@@ -492,9 +492,9 @@ Partial Public Class ctlExportWizard
                 Dim z As Integer = 0
                 If currentPage = 4 Then
 
-                    ' FindString returns the first item that starts with the text, ignoring case,
+                    ' FindStringExact returns the first item equal to the text, ignoring case,
                     ' or -1. The -1 case clears the combo selection.
-                    z = Me.cboHoleAssociatedPart.FindString(Me.ObjModifiedHoleParameterList.listNonPlatedHoles(j).AssociatedPart)
+                    z = Me.cboHoleAssociatedPart.FindStringExact(Me.ObjModifiedHoleParameterList.listNonPlatedHoles(j).AssociatedPart)
 
                     Me.cboHoleAssociatedPart.SelectedIndex = z
                     If Me.ObjModifiedHoleParameterList.listNonPlatedHoles(j).HoleOwner = cwHole.enmHoleOwner.NONE Then
@@ -518,7 +518,7 @@ Partial Public Class ctlExportWizard
                         Me.cboHoleType.SelectedIndex = 4
                     End If
                 ElseIf currentPage = 5 Then
-                    z = Me.cboHoleAssociatedPart.FindString(Me.ObjModifiedHoleParameterList.listPlatedHoles(j).AssociatedPart)
+                    z = Me.cboHoleAssociatedPart.FindStringExact(Me.ObjModifiedHoleParameterList.listPlatedHoles(j).AssociatedPart)
                     Me.cboHoleAssociatedPart.SelectedIndex = z
                     If Me.ObjModifiedHoleParameterList.listPlatedHoles(j).HoleOwner = cwHole.enmHoleOwner.NONE Then
                         Me.cboHoleOwner.SelectedIndex = 0

@@ -78,11 +78,11 @@ Partial Public Class ctlExportWizard
                             ' Runs only while no type button is checked, so a choice made earlier
                             ' survives a return to page 1. The tests run in this order, so a model
                             ' that matches both searches gets the first result.
-                            rdElectrical.Checked = True
-                        ElseIf FindCircuitWorksFeaturesInComponent(objSWModel, clsBaseComponent.ComponentType.ElectricalHardware, False, False) Then
-                            rdMechanical.Checked = True
-                        Else
                             rdBoard.Checked = True
+                        ElseIf FindCircuitWorksFeaturesInComponent(objSWModel, clsBaseComponent.ComponentType.ElectricalHardware, False, False) Then
+                            rdElectrical.Checked = True
+                        Else
+                            rdMechanical.Checked = True
                         End If
                     End If
 
@@ -566,8 +566,11 @@ Partial Public Class ctlExportWizard
                             Dim component As Double = numComponentHeight.Value
                             checkcompheight = component * 0.0254
                         End If
+                        ' An empty path (a document never saved, a library entry without a model) is
+                        ' compared as it stands, since it has no full path.
+                        Dim samePath As Boolean = If(ConfigTitle = "" Or drivingComponent.CADPath = "", ConfigTitle = drivingComponent.CADPath, Path.GetFullPath(drivingComponent.CADPath) = Path.GetFullPath(ConfigTitle))
                         'compare the properties of the library component with this component
-                        If Path.GetFullPath(drivingComponent.CADPath) <> Path.GetFullPath(ConfigTitle) _
+                        If Not samePath _
                                 Or Math.Round(checkcompheight, 4) <> Math.Round(drivingComponent.Height, 4) _
                                 Or currentModelType <> drivingComponent.Type _
                                 Or drivingComponent.PartNumber <> txtPartNumber.Text Then
@@ -578,7 +581,7 @@ Partial Public Class ctlExportWizard
                             chkAddtoLibrary.Visible = True : chkAddtoLibrary.Checked = False
                             ' The copy option appears only when the library entry points at a
                             ' different file. It starts disabled and unchecked.
-                            If Path.GetFullPath(drivingComponent.CADPath) <> Path.GetFullPath(ConfigTitle) Then
+                            If Not samePath Then
                                 chkCopyFile.Visible = True : chkCopyFile.Enabled = False
                                 chkCopyFile.Checked = False
                             Else

@@ -364,7 +364,7 @@ Partial Class ctlExportWizard
         Dim objSWCompLocal As Component2
 
         If objSWModelIn.GetType = CInt(swDocumentTypes_e.swDocASSEMBLY) Then
-            objSWCompLocal = CType(objSWModel.GetActiveConfiguration(), Configuration).GetRootComponent()
+            objSWCompLocal = CType(objSWModelIn.GetActiveConfiguration(), Configuration).GetRootComponent()
             Return TraverseAssembly(objSWCompLocal, geometryTypeToFind, findCWX, addToList)
         Else
             Return FindFeaturesInModelDoc2(objSWModelIn, geometryTypeToFind, findCWX, addToList)

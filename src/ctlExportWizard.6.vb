@@ -82,6 +82,7 @@ Partial Public Class ctlExportWizard
                                 ' The feature name and UCSName are both upper-cased, so this
                                 ' matches whatever the case of UCSName.
                                 If swfeat.Name.ToUpper = cwOPTDEF.clsOptions.Instance.UCSName.ToUpper Then
+                                    geomType = cwUDTDEF.clsBaseComponent.ComponentType.CoordinateSystem
                                     If addtoList = True Then
                                         'add the feature defined by swfeat to the aperture list
                                         'to add it to the aperture list is required that the ObjName is the name of the component
@@ -235,8 +236,9 @@ Partial Public Class ctlExportWizard
                 KeepoutTypeName = cwOPTDEF.clsOptions.Instance.GetCADFeatureName(newKeepoutType)
 
                 If CurrentKeeoutType = cwUDTDEF.clsBaseComponent.ComponentType.None Then
-                    'it was not a keepout
-                    CurrentKeepoutName = KeepoutTypeName
+                    'it was not a keepout: the type name goes before its name, as for a picked feature,
+                    'so two such keepouts keep apart
+                    CurrentKeepoutName = KeepoutTypeName & " " & CurrentKeepoutName
                 Else
                     oldKeepoutName = CurrentKeepoutName
                     ' Only the type part of the name is swapped. If the configured names were Slot
@@ -438,7 +440,7 @@ Partial Public Class ctlExportWizard
             If ObjModifiedKeepoutsList.listModifedKeepouts(ixkeepout).KeepoutName = currentKeepoutName Then
                 'replace the parameter
                 ObjModifiedKeepoutsList.listModifedKeepouts(ixkeepout).BoardSide = KeepoutSide
-                If KeepoutSide = "Top" Then
+                If currentIndex = 1 Then
                     ObjModifiedKeepoutsList.listModifedKeepouts(ixkeepout).OnTop = True
                 Else
                     'the keepout for the bottom has to be offset to a positive value
@@ -487,7 +489,7 @@ Partial Public Class ctlExportWizard
                     'if the keepout bottom values are changed to 0 will not be applied in code, so onlythe top side will be modified
                     If ObjModifiedKeepoutsList.listModifedKeepouts(ixkeepout).KeepoutName = CurrentKeepoutName Then
                         ObjModifiedKeepoutsList.listModifedKeepouts(ixkeepout).BoardSide = BoardSide
-                        If BoardSide = "Top" Then
+                        If Idxsel = 1 Then
                             ObjModifiedKeepoutsList.listModifedKeepouts(ixkeepout).OnTop = True
                         Else
                             'the keepout for the bottom has to be offset to a positive value

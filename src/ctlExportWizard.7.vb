@@ -265,7 +265,7 @@ Partial Public Class ctlExportWizard
                         ObjModifiedHoleParameterList.listPlatedHoles.Add(ObjHolesList.listPlatedHoles(ind))
                         ObjModifiedHoleParameterList.listPlatedHoles(ind).AssociatedPart = "Board"
                         ObjModifiedHoleParameterList.listPlatedHoles(ind).HoleOwner = cwUDTDEF.clsHole.enmHoleOwner.Board
-                        ObjModifiedHoleParameterList.listPlatedHoles(ind).HoleType = cwUDTDEF.clsHole.enmHoleType.NPTH
+                        ObjModifiedHoleParameterList.listPlatedHoles(ind).HoleType = cwUDTDEF.clsHole.enmHoleType.cwNone
                     Next
 
                 End If

@@ -121,6 +121,7 @@ Partial Public Class ctlExportWizard
                         Case clsBaseComponent.ComponentType.Board
                             ' We get here from alignment page only after nothing was selected for the silkscreen feature
                             ' So don't break the following tree
+                            bRet = False
                             If objSWModel.GetType = swDocumentTypes_e.swDocASSEMBLY Then
                                 If Not objBoardComponent Is Nothing Then
                                     'marking the top level assembly as components would lead to an error later on while generating the board annotations inside the assembly
@@ -414,7 +415,6 @@ Partial Public Class ctlExportWizard
                             ' Update the component information
                             objComponent.Name = txtPackageName.Text
                             objComponent.PartNumber = txtPartNumber.Text
-                            objComponent.CADPath = objSWModel.GetPathName
                             objComponent.Type = currentModelType
                             If cwOPTDEF.clsOptions.Instance.DisplayUnits = 0 Then
                                 objComponent.Height = numComponentHeight.Value
