@@ -580,8 +580,8 @@ Partial Public Class ctlExportWizard
                             chkAddtoLibrary.Text = clsLanguage.langStr(1766)
                             chkAddtoLibrary.Visible = True : chkAddtoLibrary.Checked = False
                             ' The copy option appears only when the library entry points at a
-                            ' different file. It starts disabled and unchecked.
-                            If Not samePath Then
+                            ' different file and the document has one. It starts disabled and unchecked.
+                            If Not samePath And ConfigTitle <> "" Then
                                 chkCopyFile.Visible = True : chkCopyFile.Enabled = False
                                 chkCopyFile.Checked = False
                             Else
@@ -595,8 +595,8 @@ Partial Public Class ctlExportWizard
                         'this is not a library component
                         chkAddtoLibrary.Visible = True : chkAddtoLibrary.Checked = False
                         ' A component not yet in the library starts with copy shown but disabled
-                        ' and unchecked. It is hidden again below when the document already sits
-                        ' in the component folder.
+                        ' and unchecked. It is hidden again below when the document has no path or
+                        ' already sits in the component folder.
                         chkCopyFile.Visible = True : chkCopyFile.Enabled = False
                         chkCopyFile.Checked = False
                         lblLibrary.Text = clsLanguage.langStr(1767)
@@ -609,6 +609,8 @@ Partial Public Class ctlExportWizard
                             If Path.GetDirectoryName(ConfigTitle) = Path.GetDirectoryName(clsOptions.Instance.ComponentPath) Then
                                 chkCopyFile.Visible = False
                             End If
+                        Else
+                            chkCopyFile.Visible = False
                         End If
                     End If
                 Else
