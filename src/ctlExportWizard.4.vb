@@ -78,11 +78,11 @@ Partial Public Class ctlExportWizard
                             ' Runs only while no type button is checked, so a choice made earlier
                             ' survives a return to page 1. The tests run in this order, so a model
                             ' that matches both searches gets the first result.
-                            rdElectrical.Checked = True
-                        ElseIf FindCircuitWorksFeaturesInComponent(objSWModel, clsBaseComponent.ComponentType.ElectricalHardware, False, False) Then
-                            rdMechanical.Checked = True
-                        Else
                             rdBoard.Checked = True
+                        ElseIf FindCircuitWorksFeaturesInComponent(objSWModel, clsBaseComponent.ComponentType.ElectricalHardware, False, False) Then
+                            rdElectrical.Checked = True
+                        Else
+                            rdMechanical.Checked = True
                         End If
                     End If
 
@@ -566,8 +566,11 @@ Partial Public Class ctlExportWizard
                             Dim component As Double = numComponentHeight.Value
                             checkcompheight = component * 0.0254
                         End If
+                        ' An empty path (a document never saved, a library entry without a model) is
+                        ' compared as it stands, since it has no full path.
+                        Dim samePath As Boolean = If(ConfigTitle = "" Or drivingComponent.CADPath = "", ConfigTitle = drivingComponent.CADPath, Path.GetFullPath(drivingComponent.CADPath) = Path.GetFullPath(ConfigTitle))
                         'compare the properties of the library component with this component
-                        If Path.GetFullPath(drivingComponent.CADPath) <> Path.GetFullPath(ConfigTitle) _
+                        If Not samePath _
                                 Or Math.Round(checkcompheight, 4) <> Math.Round(drivingComponent.Height, 4) _
                                 Or currentModelType <> drivingComponent.Type _
                                 Or drivingComponent.PartNumber <> txtPartNumber.Text Then
@@ -577,8 +580,8 @@ Partial Public Class ctlExportWizard
                             chkAddtoLibrary.Text = clsLanguage.langStr(1766)
                             chkAddtoLibrary.Visible = True : chkAddtoLibrary.Checked = False
                             ' The copy option appears only when the library entry points at a
-                            ' different file. It starts disabled and unchecked.
-                            If Path.GetFullPath(drivingComponent.CADPath) <> Path.GetFullPath(ConfigTitle) Then
+                            ' different file and the document has one. It starts disabled and unchecked.
+                            If Not samePath And ConfigTitle <> "" Then
                                 chkCopyFile.Visible = True : chkCopyFile.Enabled = False
                                 chkCopyFile.Checked = False
                             Else
@@ -592,8 +595,8 @@ Partial Public Class ctlExportWizard
                         'this is not a library component
                         chkAddtoLibrary.Visible = True : chkAddtoLibrary.Checked = False
                         ' A component not yet in the library starts with copy shown but disabled
-                        ' and unchecked. It is hidden again below when the document already sits
-                        ' in the component folder.
+                        ' and unchecked. It is hidden again below when the document has no path or
+                        ' already sits in the component folder.
                         chkCopyFile.Visible = True : chkCopyFile.Enabled = False
                         chkCopyFile.Checked = False
                         lblLibrary.Text = clsLanguage.langStr(1767)
@@ -606,6 +609,8 @@ Partial Public Class ctlExportWizard
                             If Path.GetDirectoryName(ConfigTitle) = Path.GetDirectoryName(clsOptions.Instance.ComponentPath) Then
                                 chkCopyFile.Visible = False
                             End If
+                        Else
+                            chkCopyFile.Visible = False
                         End If
                     End If
                 Else
