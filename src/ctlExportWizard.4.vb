@@ -494,7 +494,7 @@ Partial Public Class ctlExportWizard
                         End If
 
                         ' Outside mm display the stored height is divided by 0.0254, so 0.00254
-                        ' is shown as 0.1. Page 8 multiplies by 0.0254 again before comparing.
+                        ' is shown as 0.1. Page 8 turns the shown inches into mm before comparing.
                         ' Setting Value outside the control's Minimum..Maximum raises
                         ' ArgumentOutOfRangeException.
                         If clsOptions.Instance.DisplayUnits = clsOptions.swUnitsSystem.Millimeters Then
@@ -554,17 +554,17 @@ Partial Public Class ctlExportWizard
 
                     Dim libcomp As cwDatabase.clsLibrary = cwDatabase.clsLibrary.Instance()
                     If libcomp.IsComponentInLibrary(drivingComponent, False, True, False, False) Then
-                        ' Heights are compared rounded to 4 decimals, so 0.00254 and 0.0025400001
+                        ' Heights are compared rounded to 4 decimals, so 2.54 and 2.5400001
                         ' count as equal and do not offer an overwrite.
                         Dim checkcompheight As Double
-                        ' Same unit rule as page 7: outside mm display the shown height is
-                        ' multiplied by 0.0254, so 0.1 becomes 0.00254.
+                        ' The library height is in mm: outside mm display the shown height is
+                        ' multiplied by 25.4, so 0.1 becomes 2.54.
                         If clsOptions.Instance.DisplayUnits = clsOptions.swUnitsSystem.Millimeters Then
                             Dim component As Double = numComponentHeight.Value
                             checkcompheight = component
                         Else
                             Dim component As Double = numComponentHeight.Value
-                            checkcompheight = component * 0.0254
+                            checkcompheight = component * 25.4
                         End If
                         ' An empty path (a document never saved, a library entry without a model) is
                         ' compared as it stands, since it has no full path.

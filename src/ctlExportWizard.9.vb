@@ -359,7 +359,7 @@ Partial Public Class ctlExportWizard
                         If cwOPTDEF.clsOptions.Instance.DisplayUnits = 0 Then
                             objComponent.Height = numComponentHeight.Value
                         Else
-                            objComponent.Height = numComponentHeight.Value * 0.0254
+                            objComponent.Height = numComponentHeight.Value * 25.4
                         End If
 
                         If cwOPTDEF.clsOptions.Instance.ThermalSetComponentProperties Then
@@ -419,7 +419,7 @@ Partial Public Class ctlExportWizard
                             If cwOPTDEF.clsOptions.Instance.DisplayUnits = 0 Then
                                 objComponent.Height = numComponentHeight.Value
                             Else
-                                objComponent.Height = numComponentHeight.Value * 0.0254
+                                objComponent.Height = numComponentHeight.Value * 25.4
                             End If
 
                             bRet = clsLibrary.Instance.UpdateComponent(objComponent.ID, objComponent, "")

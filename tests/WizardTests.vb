@@ -285,6 +285,28 @@ Public Class WizardTests
         End Try
     End Sub
 
+    ' With inch display the shown height is turned into the library's mm: 0.1 in matches a 2.54 mm library component.
+    <Fact>
+    Public Sub InchHeightMatchesTheLibraryComponentInMm()
+        Dim o = cwOPTDEF.clsOptions.Instance, oldLib = o.LibraryPath
+        o.LibraryPath = IO.Path.Combine(IO.Path.GetTempPath(), IO.Path.GetRandomFileName() & ".xml")
+        Try
+            Dim c As New cwUDTDEF.clsComponent With {.Name = "BRD100", .PartNumber = "P100", .Height = 2.54, .Type = cwUDTDEF.clsBaseComponent.ComponentType.Board}
+            Assert.True(cwDatabase.clsLibrary.Instance().IsComponentInLibrary(c, True, False, False, False))
+            WalkToPartInfo(NewBoardPart())
+            o.DisplayUnits = 1
+            Ctl(Of TextBox)("txtPackageName").Text = "BRD100"
+            Ctl(Of TextBox)("txtPartNumber").Text = "P100"
+            Ctl(Of NumericUpDown)("numComponentHeight").Value = 0.1D
+            ClickNext()
+            Assert.Equal(cwLanguage.clsLanguage.langStr(1764), Ctl(Of Label)("lblLibrary").Text)
+        Finally
+            o.DisplayUnits = 0
+            IO.File.Delete(o.LibraryPath)
+            o.LibraryPath = oldLib
+        End Try
+    End Sub
+
     ' Page 4 keeps the part chosen for a hole when its row is clicked again, though an earlier item starts with that
     ' name; page 5 gives the plated hole no hole type rather than the non-plated one.
     <Fact>
