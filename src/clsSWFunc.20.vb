@@ -260,8 +260,11 @@ Partial Public Class clsSWFunc
                     If cptType = clsBaseComponent.ComponentType.Component Or cptType = clsBaseComponent.ComponentType.Mechanical Then
                       ' Top and bottom outlines are stored relative to the sketch origin, and the
                       ' origin itself goes into Xpos and Ypos. For example, x = 0.015 with an
-                      ' origin of 0.010 becomes 0.005, and Xpos becomes 0.01.
+                      ' origin of 0.010 becomes 0.005, and Xpos becomes 0.01. The origin is the
+                      ' sketch's own (0, 0), not the one left by an earlier feature.
+                      xOrigin = 0 : yOrigin = 0
                       SketchtoGlobalCoords(IsAssy, objCurrentComponent, objSketch, xOrigin, yOrigin, 0)
+                      If LineSegs Is Nothing Then Exit Select
                       For iSeg As Integer = 0 To UBound(LineSegs)
                         LineSegs(iSeg).x1 = LineSegs(iSeg).x1 - xOrigin
                         LineSegs(iSeg).x2 = LineSegs(iSeg).x2 - xOrigin
@@ -334,6 +337,8 @@ Partial Public Class clsSWFunc
 
           objFeature = objFeature.GetNextFeature()
         Loop
+        ' A last slot that no feature filled is not kept either.
+        If nCpt = 0 Then CptGeo = Nothing Else ReDim Preserve CptGeo(nCpt - 1)
       End If
 
     Catch ex As Exception

@@ -245,21 +245,20 @@ Partial Public Class clsSWFunc
                             ' Each matching cut is appended after the ones before it. NewSize is
                             ' the running total, and StartIndex is where the new block begins (0
                             ' for the first). For example, 4 segments and then 3 give NewSize 4 at
-                            ' StartIndex 0, then NewSize 7 at StartIndex 4. If a sketch yields
-                            ' Nothing, the copy fails, the walk ends in the Catch, and the
-                            ' segments gathered so far are returned.
+                            ' StartIndex 0, then NewSize 7 at StartIndex 4. A sketch that yields
+                            ' Nothing adds nothing, and the walk goes on.
                             If Not IsNothing(tmpCTFeatLineSegs) Then
                                 NewSize += tmpCTFeatLineSegs.Length
+
+                                If Not IsNothing(CutFeatLineSegs) Then
+                                    StartIndex = NewSize - tmpCTFeatLineSegs.Length
+                                End If
+
+                                ReDim Preserve CutFeatLineSegs(NewSize - 1)
+
+
+                                tmpCTFeatLineSegs.CopyTo(CutFeatLineSegs, StartIndex)
                             End If
-
-                            If Not IsNothing(CutFeatLineSegs) Then
-                                StartIndex = NewSize - tmpCTFeatLineSegs.Length
-                            End If
-
-                            ReDim Preserve CutFeatLineSegs(NewSize - 1)
-
-
-                            tmpCTFeatLineSegs.CopyTo(CutFeatLineSegs, StartIndex)
 
 
                         End If
@@ -328,6 +327,10 @@ Partial Public Class clsSWFunc
             For intFeatureParentCount As Integer = 0 To swFeat.IGetChildCount - 1
 
                 childFeature = FeatChildren(intFeatureParentCount)
+
+                ' A child already suppressed (by the user, or with a feature recorded before) is
+                ' not recorded here, so the restore leaves the user's ones suppressed.
+                If childFeature.IsSuppressed Then Continue For
 
                 Select Case childFeature.GetTypeName
 
@@ -398,8 +401,8 @@ Partial Public Class clsSWFunc
                 ' Nothing is suppressed until a board extrusion has been met in tree order,
                 ' because ObjExtrFeature stays True once set. Features named as Board, Hole or
                 ' Cutout are kept, so only the board's own outline shape stays in the silhouette.
-                ' Every feature suppressed here is recorded, with its children, so that
-                ' UnSupressedFeatures can restore exactly those names.
+                ' Every feature suppressed here is recorded, with its children that were not
+                ' already suppressed, so that UnSupressedFeatures can restore exactly those names.
                 If Not swFeat.IsSuppressed And ObjExtrFeature Then
                     Select Case swFeat.GetTypeName
 
@@ -409,10 +412,12 @@ Partial Public Class clsSWFunc
                                 Not FeatureTypeFromName(swFeat.Name) = clsBaseComponent.ComponentType.Hole And _
                                 Not FeatureTypeFromName(swFeat.Name) = clsBaseComponent.ComponentType.Cutout Then
 
+                                ' The children are recorded first, while the ones the user
+                                ' suppressed can still be told apart.
+                                If swFeat.IGetChildCount > 0 Then InsertChildFeaturesToList(swFeat, FeaturesList)
+
                                 swFeat.SetSuppression(swFeatureSuppressionAction_e.swSuppressFeature)
                                 FeaturesList.Insert(FeaturesList.Count, swFeat.Name)
-
-                                If swFeat.IGetChildCount > 0 Then InsertChildFeaturesToList(swFeat, FeaturesList)
 
                             End If
 
