@@ -7,8 +7,9 @@ Partial Public Class clsSWFunc
     ''' <summary>
     ''' Walks the feature tree of a part, or of one assembly component, and returns one record per
     ''' board extrusion, board cut and cut-out plane, plus one merged board outline when merging is
-    ''' on. It returns Nothing when nothing matches. Any exception ends the walk and returns the
-    ''' records built so far. ZMin and ZMax are left holding the last height range that was read.
+    ''' on. It returns Nothing when nothing matches. Any exception ends the walk, moves the rollback
+    ''' bar back to the end and returns Nothing. ZMin and ZMax are left holding the last height range
+    ''' that was read.
     ''' </summary>
     Private Function GetGeometriesForBoardEntities(ByRef objCurrentComponent As Component2, ByRef swFeat As Feature, _
                                                    ByVal IsAssy As Boolean, ByVal Lightweight As Boolean, _
@@ -38,6 +39,8 @@ Partial Public Class clsSWFunc
 
         Dim dblCurrentX As Double
         Dim dblCurrentY As Double
+        Dim dblBoardZMin As Double
+        Dim dblBoardZMax As Double
 
         Dim objComponents() As clsBaseComponent = Nothing
         Dim intComponent As Integer = 0
@@ -115,6 +118,7 @@ Partial Public Class clsSWFunc
                                 If swSketch Is Nothing Then swSketch = swFeat.GetSpecificFeature2()
 
                                 ExtrusionLineSegs = GetLineSegmentsFromSketch(swSketch, objCurrentComponent, IsAssy)
+                                If ExtrusionLineSegs Is Nothing Then Exit Select
 
                                 ' Running segment count for the merged outline. Example: a first
                                 ' extrusion of 8 segments gives End 8 and Start 0, so 8 slots are
@@ -127,6 +131,9 @@ Partial Public Class clsSWFunc
                                 'Store the geometry for combination with chamfers/fillets if enabled in the options
                                 If CombinedBoardExtrusionsToSingle Then
 
+                                    ' The merged board spans the height ranges of its extrusions.
+                                    If outlineLineSegments Is Nothing Or ZMin < dblBoardZMin Then dblBoardZMin = ZMin
+                                    If outlineLineSegments Is Nothing Or ZMax > dblBoardZMax Then dblBoardZMax = ZMax
                                     ReDim Preserve outlineLineSegments(ExtrusionLineSegListEnd - 1)
                                     ExtrusionLineSegs.CopyTo(outlineLineSegments, ExtrusionLineSegListStart)
 
@@ -227,6 +234,7 @@ Partial Public Class clsSWFunc
                                 swSketch = swTemp.GetSpecificFeature2()
 
                                 Dim CutLineSegs() As clsLineSegment = GetLineSegmentsFromSketch(swSketch, objCurrentComponent, IsAssy)
+                                If CutLineSegs Is Nothing Then Exit Select
 
                                 If Not AdjustChamferOrFilletLineSegList.ContainsKey(swFeat.Name) And CutLineSegs.Length > 0 Then
                                     AdjustChamferOrFilletLineSegList.Add(swFeat.Name, CutLineSegs)
@@ -360,7 +368,7 @@ Partial Public Class clsSWFunc
             End If
 
             ' Only merged mode fills this array. The merged board is added last as a single Board
-            ' record. Its height range is whatever ZMin and ZMax held after the loops above.
+            ' record, with the height range of its board extrusions.
             If outlineLineSegments IsNot Nothing Then
 
                 ReDim Preserve objComponents(intComponent)
@@ -372,7 +380,7 @@ Partial Public Class clsSWFunc
 
                 'Add the data to the array
                 objComponents(intComponent).Shape.AddAndSortLineSegments(outlineLineSegments, False, True)
-                objComponents(intComponent).Shape.AddZHeightData(ComponentName, ZMin, ZMax)
+                objComponents(intComponent).Shape.AddZHeightData(ComponentName, dblBoardZMin, dblBoardZMax)
 
                 'Calculate the rotation for the current model document %%SW
                 Dim dblRotation As Double = ModeltoAssyRotation2(objCurrentComponent)
@@ -397,6 +405,9 @@ Partial Public Class clsSWFunc
 
             End If
         Catch
+            ' The walk failed: the bar goes back to the end (1) and no part records are given.
+            If objFeatMgr IsNot Nothing Then objFeatMgr.EditRollback(1, "")
+            objComponents = Nothing
         End Try
 
 
