@@ -49,43 +49,44 @@ Partial Public Class clsSWFunc
 Step1:
             Select Case Orientation
                 Case Is = 1
-                    Point1 = Round(PointsIn(i + 0), RoundDigital)
-                    Point2 = Round(PointsIn(i + 1), RoundDigital)
+                    Point1 = PointsIn(i + 0)
+                    Point2 = PointsIn(i + 1)
 
-                    Point3 = Round(PointsIn(i + 3), RoundDigital)
-                    Point4 = Round(PointsIn(i + 4), RoundDigital)
+                    Point3 = PointsIn(i + 3)
+                    Point4 = PointsIn(i + 4)
 
-                    Point5 = Round(PointsIn(i + 6), RoundDigital)
-                    Point6 = Round(PointsIn(i + 7), RoundDigital)
+                    Point5 = PointsIn(i + 6)
+                    Point6 = PointsIn(i + 7)
 
                 Case Is = 2
-                    Point1 = Round(PointsIn(i + 0), RoundDigital)
-                    Point2 = Round(PointsIn(i + 2), RoundDigital)
+                    Point1 = PointsIn(i + 0)
+                    Point2 = PointsIn(i + 2)
 
-                    Point3 = Round(PointsIn(i + 3), RoundDigital)
-                    Point4 = Round(PointsIn(i + 5), RoundDigital)
+                    Point3 = PointsIn(i + 3)
+                    Point4 = PointsIn(i + 5)
 
-                    Point5 = Round(PointsIn(i + 6), RoundDigital)
-                    Point6 = Round(PointsIn(i + 8), RoundDigital)
+                    Point5 = PointsIn(i + 6)
+                    Point6 = PointsIn(i + 8)
 
                 Case Is = 3
-                    Point1 = Round(PointsIn(i + 1), RoundDigital)
-                    Point2 = Round(PointsIn(i + 2), RoundDigital)
+                    Point1 = PointsIn(i + 1)
+                    Point2 = PointsIn(i + 2)
 
-                    Point3 = Round(PointsIn(i + 4), RoundDigital)
-                    Point4 = Round(PointsIn(i + 5), RoundDigital)
+                    Point3 = PointsIn(i + 4)
+                    Point4 = PointsIn(i + 5)
 
-                    Point5 = Round(PointsIn(i + 7), RoundDigital)
-                    Point6 = Round(PointsIn(i + 8), RoundDigital)
+                    Point5 = PointsIn(i + 7)
+                    Point6 = PointsIn(i + 8)
             End Select
 
-            ' The slopes are compared exactly after rounding to 6 places, so 0.5000004 and
-            ' 0.4999996 both become 0.5 and match. A vertical segment divides by zero and gives an
-            ' infinite slope.
-            x = Round((Point4 - Point2) / (Point3 - Point1), RoundDigital)
-            d = Round((Point6 - Point4) / (Point5 - Point3), RoundDigital)
+            ' The two segments lie on one line when the sine of the turn between them, their
+            ' cross product over both lengths, is within 1E-6 (RoundDigital places). The points are
+            ' taken unrounded, so collinear points give the same direction however close they
+            ' are, and a vertical segment needs no slope. Coincident points keep the arc.
+            x = (Point3 - Point1) * (Point6 - Point4) - (Point4 - Point2) * (Point5 - Point3)
+            d = Sqrt(((Point3 - Point1) ^ 2 + (Point4 - Point2) ^ 2) * ((Point5 - Point3) ^ 2 + (Point6 - Point4) ^ 2))
 
-            If x <> d Then
+            If Abs(x) > d * 10 ^ -RoundDigital Or d = 0 Then
                 IsProjectedArcALine = False
                 Exit Function
             End If

@@ -135,15 +135,15 @@ lineSeg:
                             otl1.y1 = CDbl(vCircleParams(1))
 
                         Case 4
-                            otl1.x1 = CDbl(vCircleParams(0))
+                            otl1.x1 = CDbl(-vCircleParams(0))
                             otl1.y1 = CDbl(vCircleParams(1))
 
                         Case 5
-                            otl1.x1 = CDbl(vCircleParams(0))
+                            otl1.x1 = CDbl(-vCircleParams(0))
                             otl1.y1 = CDbl(-vCircleParams(2))
 
                         Case 6
-                            otl1.x1 = CDbl(-vCircleParams(2))
+                            otl1.x1 = CDbl(vCircleParams(2))
                             otl1.y1 = CDbl(vCircleParams(1))
                     End Select
 

@@ -229,7 +229,9 @@ Partial Public Class clsSWFunc
                         bWithinBounds = True
                     End If
                 ElseIf arcAngle1 > arcAngle2 Then
-                    If (arcAngle1 < angle) And (angle > arcAngle2) Then
+                    ' The arc crosses the zero direction, so it holds the angles above the first
+                    ' bound and those below the second.
+                    If (arcAngle1 < angle) Or (angle < arcAngle2) Then
                         bWithinBounds = True
                     End If
                 End If
