@@ -136,11 +136,11 @@ Partial Public Class clsSWFunc
             'Get the feature transform
             If TypeOf objFeatureDefinition Is SolidWorks.Interop.sldworks.CircularPatternFeatureData Then
                 Dim swCPFD As SolidWorks.Interop.sldworks.CircularPatternFeatureData = objFeatureDefinition
-                Dim myArr As Integer = swCPFD.IGetSkippedItemArray()
+                Dim myArr() As Integer = swCPFD.SkippedItemArray
                 Dim iCount = swCPFD.GetSkippedItemCount()
 
-                ' A skipped instance gets no segment and leaves Index unchanged.
-                If j = myArr Then Continue For
+                ' Each skipped instance gets no segment and leaves Index unchanged.
+                If iCount > 0 AndAlso Array.IndexOf(myArr, j) >= 0 Then Continue For
 
                 objFeatureTransform = swCPFD.GetTransform(j)
 
@@ -148,11 +148,11 @@ Partial Public Class clsSWFunc
 
             If TypeOf objFeatureDefinition Is SolidWorks.Interop.sldworks.LinearPatternFeatureData Then
                 Dim swLPFD As SolidWorks.Interop.sldworks.LinearPatternFeatureData = objFeatureDefinition
-                Dim myArr As Integer = swLPFD.IGetSkippedItemArray()
+                Dim myArr() As Integer = swLPFD.SkippedItemArray
                 Dim iCount = swLPFD.GetSkippedItemCount()
                 swLPFD.PropagateVisualProperty = True
 
-                If j = myArr Then Continue For
+                If iCount > 0 AndAlso Array.IndexOf(myArr, j) >= 0 Then Continue For
 
                 objFeatureTransform = swLPFD.GetTransform(j)
 
@@ -160,9 +160,9 @@ Partial Public Class clsSWFunc
 
             If TypeOf objFeatureDefinition Is SolidWorks.Interop.sldworks.CurveDrivenPatternFeatureData Then
                 Dim swCDPFD As SolidWorks.Interop.sldworks.CurveDrivenPatternFeatureData = objFeatureDefinition
-                Dim myArr As Integer = swCDPFD.IGetSkippedItemArray()
+                Dim myArr() As Integer = swCDPFD.SkippedItemArray
                 Dim iCount = swCDPFD.GetSkippedItemCount()
-                If j = myArr Then Continue For
+                If iCount > 0 AndAlso Array.IndexOf(myArr, j) >= 0 Then Continue For
 
                 objFeatureTransform = swCDPFD.GetTransform(j)
 
@@ -504,6 +504,8 @@ Partial Public Class clsSWFunc
 
                     If swface.GetLoopCount = 1 Then
                         'Circles can only have one loop.   Complex circles with "islands" will have multiple loops.
+                        ' The slot taken above for this face is given back.
+                        If index = 0 Then objArr = Nothing Else ReDim Preserve objArr(index - 1)
                         Continue For
                     End If
 
