@@ -459,6 +459,7 @@ Partial Public Class clsSWFunc
                 includeangle = objFilletLine.CalcIncludeAngle(objFilletLine.CenterX, objFilletLine.CenterY, False)
             End If
             objFilletLine.IncludeAngle = includeangle
+            objFilletLine.Diameter = radius * 2
             a2 = a2 + 1
         Else
             ' A chamfer is added as a straight line.
