@@ -308,4 +308,44 @@ Public Class ExportTests
         End Try
     End Sub
 
+    ''' <summary>An unnamed round part placed upside down comes back by its silhouette with its centre mirrored, as the view mirrors its lines.</summary>
+    <Fact>
+    Public Sub UpsideDownRoundPartKeepsItsCentreMirrored()
+        Dim s As New ExportStand()
+        Dim e As New clsExtrusion With {.zMin = 0, .zMax = 1, .ClosedProfile = True}
+        e.AddExistingLineSegment(New clsLineSegment With {.x1 = 3, .y1 = 2, .segType = ST.Circle, .Diameter = 2, .IncludeAngle = 360})
+        Dim part = s.BuildPart("ROUND", False, Tuple.Create(ExportStand.Geometry(CT.Component, e), "Boss"))
+        s.BuildAssembly(s.BuildBoard())
+        CType(s.Assy, AssemblyDoc).AddComponents3({part}, {1, 0, 0, 0, -1, 0, 0, 0, -1, 0.06, 0.04, 0, 1, 0, 0, 0}, Nothing)
+        Dim l = Instances(Export(s, False)).Single().Item1.Shape.Extrusions(0).LineSegments(0)
+        Assert.Equal("Circle -3,2 d2", $"{l.segType} {Math.Round(l.x1, 6)},{Math.Round(l.y1, 6)} d{l.Diameter}")
+    End Sub
+
+    ''' <summary>
+    ''' Sketches named as the component but without an outline, one before and one after its extrusion, leave the
+    ''' component as it is: one instance at its place with its own outline.
+    ''' </summary>
+    <Fact>
+    Public Sub ComponentNamedSketchesWithoutOutlineChangeNothing()
+        Dim s As New ExportStand()
+        Dim file = s.BuildPart("MARKED", False, Tuple.Create(ExportStand.Geometry(CT.Component, ExportStand.Rect(-1, -0.5, 1, 0.5, 0, 0.5)), "IC"))
+        Dim part As ModelDoc2 = s.App.OpenDoc6(file, 1, 1, "", 0, 0)
+        For Each name In {"IC Notes", "IC Marks"}
+            ' the first before the extrusion (rollback bar before it), the second at the end
+            If name = "IC Notes" Then part.FeatureManager.EditRollback(3, "IC")
+            part.Extension.SelectByID2("Front Plane", "PLANE", 0, 0, 0, False, 0, Nothing, 0)
+            part.SketchManager.InsertSketch(True)
+            part.SketchManager.CreatePoint(0, 0, 0)
+            part.SketchManager.InsertSketch(True)
+            CType(CType(part.SelectionManager, SelectionMgr).GetSelectedObject5(1), Feature).Name = name
+            part.FeatureManager.EditRollback(1, "")
+        Next
+        part.Save3(1, 0, 0)
+        s.BuildAssembly(s.BuildBoard())
+        CType(s.Assy, AssemblyDoc).AddComponents3({file}, {1, 0, 0, 0, 1, 0, 0, 0, 1, 0.02, 0.03, 0.0016, 1, 0, 0, 0}, Nothing)
+        Dim t = Instances(Export(s, False)).Single()
+        Assert.Equal("R1 20,30 -1,-0.5 1,-0.5 1,0.5 -1,0.5", $"{t.Item2.RefDes} {t.Item2.Xpos},{t.Item2.Ypos} " &
+            String.Join(" ", t.Item1.Shape.Extrusions(0).LineSegments.Take(4).Select(Function(l) $"{Math.Round(l.x1, 6)},{Math.Round(l.y1, 6)}")))
+    End Sub
+
 End Class

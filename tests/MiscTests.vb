@@ -195,4 +195,13 @@ Public Class MiscTests
         Assert.False(app.ProgressBar.Running)
     End Sub
 
+    ''' <summary>An arc from -30 to 30 deg about the origin (radius 10) holds points on either side of the zero direction.</summary>
+    <Fact>
+    Public Sub PointOnArcCrossingZeroDirection()
+        Dim f = clsSWFunc.CreateInstance(NewHost())
+        Dim c As New Drawing.PointF(0, 0), b1 As New Drawing.PointF(8.660254F, -5), b2 As New Drawing.PointF(8.660254F, 5)
+        Dim onArc = Function(deg As Double) f.IsPointOnCurve(New Drawing.PointF(CSng(10 * Math.Cos(deg * Math.PI / 180)), CSng(10 * Math.Sin(deg * Math.PI / 180))), c, b1, b2, 10)
+        Assert.Equal({True, True, False}, {onArc(-10), onArc(20), onArc(90)})
+    End Sub
+
 End Class
