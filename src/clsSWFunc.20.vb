@@ -337,7 +337,7 @@ Partial Public Class clsSWFunc
 
           objFeature = objFeature.GetNextFeature()
         Loop
-        ' A last slot that no feature filled is not kept either.
+        ' A slot left by the last feature, which gave no extrusion, is not kept either.
         If nCpt = 0 Then CptGeo = Nothing Else ReDim Preserve CptGeo(nCpt - 1)
       End If
 
