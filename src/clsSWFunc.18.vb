@@ -169,8 +169,9 @@ Partial Public Class clsSWFunc
             RaiseEvent SendFeedback(langStr(604, activeDocName), 15)
             ' add in component geometry and attributes
             Success = AddComponentsGeometryToObjECAD(ecadRevision.objECAD, CompHandle, True, Lightweight, cwOPTDEF.clsOptions.Instance.SilhouetteEdges)
-            ' add in component geometry
-            Success = AddComponentsGeometryToObjECAD(ecadRevision.objECAD, CompHandle, False, Lightweight, 1)
+            ' add in component geometry; the part fails only when neither pass transferred geometry
+            Success = AddComponentsGeometryToObjECAD(ecadRevision.objECAD, CompHandle, False, Lightweight, 1) Or Success
+            If Not Success Then Return Nothing
 
         End If
 
@@ -250,6 +251,7 @@ Partial Public Class clsSWFunc
 
             If objSWModel.GetType = 2 Then
                 CompHandle = CType(objSWModel.GetActiveConfiguration, Configuration).GetRootComponent()
+                objBoardComponent = Nothing
                 ' Lightweight with no tree item, so the search uses the recursive GetChildren
                 ' walk.
                 TraverseAssembly(ecadRevision.objECAD, CompHandle, True, True, Nothing)
@@ -468,7 +470,7 @@ Partial Public Class clsSWFunc
                                        ByRef objCurrentModelDoc As ModelDoc2, _
                                                ByRef exitFunc As Boolean)
 
-        If Not (objCurrentModelDoc Is Nothing) AndAlso objCurrentModelDoc.GetType() = swDocumentTypes_e.swDocPART And Not objCurrentModelDoc.IsOpenedViewOnly() Then
+        If Not (objCurrentModelDoc Is Nothing) AndAlso objCurrentModelDoc.GetType() = swDocumentTypes_e.swDocPART AndAlso Not objCurrentModelDoc.IsOpenedViewOnly() Then
 
             ' The flag is reset per part so the previous component's flag does not carry over. It
             ' is set only when a custom property named PropCompHeight exists, whatever its value.

@@ -41,6 +41,8 @@ Partial Public Class clsSWFunc
                     yOffset = cSys.ArrayData(10) * 1000
                     zValue = cSys.ArrayData(11) * 1000
                     Rotation = ArcCos(cSys.ArrayData(0))
+                    ' The arc cosine has no sign: a frame turned clockwise gives 360 less the angle.
+                    If cSys.ArrayData(1) < 0 Then Rotation = 360 - Rotation
                     If CptOrientation = 1 Then
                         Flipped = False
                     Else
@@ -51,6 +53,7 @@ Partial Public Class clsSWFunc
                     yOffset = cSys.ArrayData(10) * 1000
                     zValue = -cSys.ArrayData(11) * 1000
                     Rotation = ArcCos(cSys.ArrayData(4))
+                    If cSys.ArrayData(1) < 0 Then Rotation = 360 - Rotation
                     If CptOrientation = 1 Then
                         Flipped = True
                     Else
@@ -69,6 +72,7 @@ Partial Public Class clsSWFunc
                     yOffset = -cSys.ArrayData(11) * 1000
                     zValue = cSys.ArrayData(10) * 1000
                     Rotation = ArcCos(cSys.ArrayData(0))
+                    If cSys.ArrayData(2) > 0 Then Rotation = 360 - Rotation
                     If CptOrientation = 2 Then
                         Flipped = False
                     Else
@@ -79,6 +83,7 @@ Partial Public Class clsSWFunc
                     yOffset = -cSys.ArrayData(11) * 1000
                     zValue = -cSys.ArrayData(10) * 1000
                     Rotation = 180 + ArcCos(cSys.ArrayData(0))
+                    If cSys.ArrayData(2) < 0 Then Rotation = 360 - Rotation
                     If CptOrientation = 2 Then
                         Flipped = True
                     Else
@@ -95,6 +100,7 @@ Partial Public Class clsSWFunc
                     yOffset = cSys.ArrayData(10) * 1000
                     zValue = cSys.ArrayData(9) * 1000
                     Rotation = ArcCos(cSys.ArrayData(4))
+                    If cSys.ArrayData(1) < 0 Then Rotation = 360 - Rotation
                     If CptOrientation = 3 Then
                         Flipped = False
                     Else
@@ -105,6 +111,7 @@ Partial Public Class clsSWFunc
                     yOffset = cSys.ArrayData(10) * 1000
                     zValue = -cSys.ArrayData(9) * 1000
                     Rotation = ArcCos(cSys.ArrayData(2))
+                    If cSys.ArrayData(1) < 0 Then Rotation = 360 - Rotation
                     If CptOrientation = 3 Then
                         Flipped = True
                     Else
@@ -270,11 +277,12 @@ Partial Public Class clsSWFunc
         If modDocIn Is Nothing Then Return False
 
         Try
-            modDocIn.AddCustomInfo3("", "CW_Board", swCustomInfoType_e.swCustomInfoYesOrNo, "Yes")
+            ' An existing property (for example set to No) is not added again, so its value is set.
+            If Not modDocIn.AddCustomInfo3("", "CW_Board", swCustomInfoType_e.swCustomInfoYesOrNo, "Yes") Then modDocIn.CustomInfo2("", "CW_Board") = "Yes"
             SetSaveFlag(modDocIn)
         Catch excp As Exception
-            ' If adding the property fails, for example because it already exists, its value is
-            ' set directly. An error here is not caught.
+            ' If adding the property throws, its value is set directly. An error here is not
+            ' caught.
             modDocIn.CustomInfo2("", "CW_Board") = "Yes"
             SetSaveFlag(modDocIn)
         End Try

@@ -44,9 +44,9 @@ Partial Public Class clsSWFunc
 
         If IsAssy = True And (GeometryType = clsBaseComponent.ComponentType.Connector Or GeometryType = clsBaseComponent.ComponentType.Component Or GeometryType = clsBaseComponent.ComponentType.Mechanical Or GeometryType = clsBaseComponent.ComponentType.Outline) Then
             Extrusions2 = objCurrentComponent.GetBox(False, True)
-            ' With a DBNull box there is nothing to index, so stop before reading the six
-            ' coordinates.
-            If Extrusions2 Is DBNull.Value Then
+            ' With no box (Nothing or DBNull) there is nothing to index, so stop before reading the
+            ' six coordinates.
+            If Extrusions2 Is Nothing OrElse Extrusions2 Is DBNull.Value Then
                 Return False
             End If
 
@@ -122,6 +122,7 @@ Partial Public Class clsSWFunc
         End If 'end check on assy
         ZMaxVal = Math.Round(zMaxCoord, numRound)
         ZMinVal = Math.Round(zMinCoord, numRound)
+        Return True
 
     End Function
 
@@ -210,13 +211,14 @@ Partial Public Class clsSWFunc
                 zMinCoord = tmpVal
             End If
         End If 'end check on hole and component
-        If GeometryType = clsBaseComponent.ComponentType.Hole Then 'only in assy the hole values will be in meter
+        If GeometryType = clsBaseComponent.ComponentType.Hole And BoardOrientation <> 0 Then 'only the branch above without scaling leaves the hole values in meter
             zMinCoord = zMinCoord * 1000
             zMaxCoord = zMaxCoord * 1000
         End If
 
         ZMaxVal = Math.Round(zMaxCoord, numRound)
         ZMinVal = Math.Round(zMinCoord, numRound)
+        Return True
 
     End Function
     Private Function ModeltoAssyRotation2(ByRef objComponent As Component2) As Double
@@ -401,6 +403,7 @@ MORErr:
             ' property name and a switch name, and not a PADS property, are copied.
             For k As Integer = 0 To eCADPropNames.Length - 1
                 If SWPropNames(k) <> "" And SWSwitchNames(k) <> "" And IsPADSProperty(SWPropNames(k)) = False Then
+                    tmpValue = ""
                     curSWMdl = swComp.GetModelDoc2
                     If curSWMdl Is Nothing = False Then
                         tmpValue = curSWMdl.CustomInfo2("", SWSwitchNames(k))

@@ -43,16 +43,16 @@ Partial Public Class clsSWFunc
                                 objComponent.RefDesPrefix = "R"
                             Else
                                 Dim aString As String = Regex.Match(objComponent.PartNumber, "[A-Z].*").Value
-                                If aString <> "" And anInstanceRefDes.Length = 1 Then
+                                If aString <> "" And aString.Length = 1 Then
                                     objComponent.RefDesPrefix = aString
                                 Else
                                     objComponent.RefDesPrefix = "R"
                                 End If
                             End If
                         Else
-                            ' Only the first character of another instance's designator becomes
-                            ' the prefix, so "LED3" yields "L".
-                            objComponent.RefDesPrefix = anInstanceRefDes(0)
+                            ' The part of another instance's designator before its first digit
+                            ' becomes the prefix, so "LED3" yields "LED".
+                            objComponent.RefDesPrefix = Regex.Match(anInstanceRefDes, "^[^0-9]*").Value
                         End If
                     End If
                     Dim RefNumStr As String = ""
@@ -80,7 +80,7 @@ Partial Public Class clsSWFunc
                                     End If
                                 Next
                                 If HasLetters Then Continue For
-                                RefNum = RefNumStr
+                                If Not Integer.TryParse(RefNumStr, RefNum) Then Continue For
                             End If
                             If RefNum > RefNumMax Then RefNumMax = RefNum
                         End If
@@ -378,10 +378,8 @@ Partial Public Class clsSWFunc
                     If RefDesNumStr = "" Then
                         RefDesNumTemp = 1
                     Else
-                        ' A suffix that is not a whole number, such as "12A", throws on
-                        ' conversion; the handler then returns False even for a library part,
-                        ' RefDesignator is left as passed in and no entry is added.
-                        RefDesNumTemp = RefDesNumStr
+                        ' A suffix that is not a whole number, such as "12A", is skipped.
+                        If Not Integer.TryParse(RefDesNumStr, RefDesNumTemp) Then Continue For
                     End If
                     If RefDesNumTemp > RefDesNum Then
                         RefDesNum = RefDesNumTemp

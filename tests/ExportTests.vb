@@ -308,4 +308,110 @@ Public Class ExportTests
         End Try
     End Sub
 
+    ''' <summary>A suppressed component, whose model is not loaded, is passed over by both walks.</summary>
+    <Theory>
+    <InlineData(False)>
+    <InlineData(True)>
+    Public Sub SuppressedComponentIsPassedOver(lightweight As Boolean)
+        Dim s As New ExportStand()
+        s.BuildAssembly(s.BuildBoard(), ExportStand.Comp("R0603", "R1", 20, 30), ExportStand.Comp("SOIC8", "U1", 60, 40))
+        CType(CType(s.Assy, AssemblyDoc).GetComponents(True)(2), Component2).SetSuppression2(0)
+        Assert.Equal({"R1"}, Instances(Export(s, lightweight)).Select(Function(t) t.Item2.RefDes))
+    End Sub
+
+    ''' <summary>After an export found its board, the wizard's board search in an assembly without one finds none and shows the wizard.</summary>
+    <Fact>
+    Public Sub BoardSearchAfterAnExportKeepsNoBoardOfIt()
+        Dim s As New ExportStand()
+        s.BuildAssembly(s.BuildBoard(), ExportStand.Comp("R0603", "R1", 20, 30))
+        Export(s, False)
+        Dim part = s.BuildPart("C0603", False, Tuple.Create(ExportStand.Geometry(CT.Component, ExportStand.Rect(-1, -0.5, 1, 0.5, 0, 0.5)), "IC"))
+        Assert.True(s.Func.CreateCADAssembly("NoBoard"))
+        Dim asm As ModelDoc2 = s.App.ActiveDoc
+        CType(asm, AssemblyDoc).AddComponents3({part}, New Double() {1, 0, 0, 0, 1, 0, 0, 0, 1, 0, 0, 0, 1, 0, 0, 0}, Nothing)
+        asm.AddCustomInfo3("", "CW_Orientation", 30, "1")
+        Dim completed As Integer = 0
+        AddHandler s.Func.WizardCompleted, Sub() completed += 1
+        clsOptions.Instance.SelectBoardFace = 0
+        Try
+            Assert.True(s.Func.ShowExportWizard(False))
+            Assert.Equal(0, completed)
+            Assert.Single(s.App.TaskPanes)
+        Finally
+            clsOptions.Instance.SelectBoardFace = 1
+            s.Func.RemoveExportWizard()
+        End Try
+    End Sub
+
+    ''' <summary>A board part exported alone gives its board; a part with no geometry to transfer (silhouettes off) gives Nothing and failure.</summary>
+    <Fact>
+    Public Sub PartExportReportsAFailedTransfer()
+        Dim s As New ExportStand()
+        Dim ok As Boolean
+        s.Func.SetActiveDoc(s.App.OpenDoc6(s.BuildBoard(), 1, 0, "", 0, 0))
+        Assert.Equal(2, s.Func.ExportAssembly(ok, False).objECAD.Boards(0).nPlatedHoles)
+        Assert.True(ok)
+        clsOptions.Instance.SilhouetteEdges = clsOptions.eComponentSilhouetteEdges.NoComponents
+        Try
+            s.Func.SetActiveDoc(s.App.OpenDoc6(s.BuildPart("BLOCK", False, Tuple.Create(ExportStand.Geometry(CT.Board, ExportStand.Rect(0, 0, 100, 80, 0, 1.6)), "Boss")), 1, 0, "", 0, 0))
+            Assert.Null(s.Func.ExportAssembly(ok, False))
+            Assert.False(ok)
+        Finally
+            clsOptions.Instance.SilhouetteEdges = clsOptions.eComponentSilhouetteEdges.AllComponents
+        End Try
+    End Sub
+
+    ''' <summary>A component part whose named feature is a sketch without a body (no box) still comes back with its outline.</summary>
+    <Fact>
+    Public Sub ComponentSketchWithoutBodyKeepsItsOutline()
+        Dim s As New ExportStand()
+        Dim part As ModelDoc2 = s.App.NewPart()
+        part.Extension.SelectByID2("Front Plane", "PLANE", 0, 0, 0, False, 0, Nothing, 0)
+        part.SketchManager.InsertSketch(True)
+        Dim p = {-0.001, -0.001, 0.001, -0.001, 0.001, 0.001, -0.001, 0.001, -0.001, -0.001}
+        For i = 0 To 6 Step 2
+            part.SketchManager.CreateLine(p(i), p(i + 1), 0, p(i + 2), p(i + 3), 0)
+        Next
+        part.SketchManager.InsertSketch(True)
+        part.FeatureByName("Sketch1").Name = "IC"
+        Dim file As String = Path.Combine(s.Dir, "SKT.SLDPRT")
+        part.SaveAs4(file, 0, 1, 0, 0)
+        s.BuildAssembly(s.BuildBoard(), ExportStand.Comp("R0603", "R1", 20, 30))
+        CType(s.Assy, AssemblyDoc).AddComponents3({file}, New Double() {1, 0, 0, 0, 1, 0, 0, 0, 1, 0.07, 0.05, 0.0016, 1, 0, 0, 0}, Nothing)
+        Dim t = Instances(Export(s, False)).Single(Function(x) x.Item1.Name = "SKT")
+        Assert.Equal("70,50 4", $"{t.Item2.Xpos},{t.Item2.Ypos} {t.Item1.Shape.Extrusions(0).nLineSegments}")
+    End Sub
+
+    ''' <summary>A UCS turned about the board normal turns the instance the same way: clockwise 30 gives 330.</summary>
+    <Theory>
+    <InlineData(30.0, 30.0)>
+    <InlineData(-30.0, 330.0)>
+    Public Sub UcsTurnedClockwiseTurnsTheInstanceClockwise(angle As Double, expected As Double)
+        Dim s As New ExportStand()
+        s.BuildAssembly(s.BuildBoard(), ExportStand.Comp("R0603", "R1", 20, 30))
+        Dim part As ModelDoc2 = CType(CType(s.Assy, AssemblyDoc).GetComponents(True)(1), Component2).GetModelDoc2()
+        Dim sm As SketchManager = part.SketchManager
+        Dim c = Math.Cos(angle * Math.PI / 180) * 0.001, sn = Math.Sin(angle * Math.PI / 180) * 0.001
+        sm.Insert3DSketch(True)
+        Dim o As Object = sm.CreatePoint(0, 0, 0.0016)
+        Dim x As Object = sm.CreateLine(0, 0, 0.0016, c, sn, 0.0016)
+        Dim y As Object = sm.CreateLine(0, 0, 0.0016, -sn, c, 0.0016)
+        sm.Insert3DSketch(True)
+        part.FeatureManager.CreateCoordinateSystem(o, x, y, Nothing).Name = clsOptions.Instance.UCSName
+        Dim i = Instances(Export(s, False)).Single().Item2
+        Assert.Equal(expected, Math.Round(i.Rotation, 4))
+    End Sub
+
+    ''' <summary>
+    ''' An unknown designator takes the whole prefix of its component's other designator ("LED2") or a one-letter part
+    ''' number ("H1"); a designator whose number is no whole number ("R1_2") is left out of the count.
+    ''' </summary>
+    <Fact>
+    Public Sub UnknownDesignatorsTakeTheirWholePrefix()
+        Dim s As New ExportStand()
+        s.BuildAssembly(s.BuildBoard(), ExportStand.Comp("LED", "LED1", 20, 30), ExportStand.Comp("LED", "", 30, 30), ExportStand.Comp("H", "", 40, 30),
+                        ExportStand.Comp("R0603", "R1_2", 50, 30), ExportStand.Comp("R0805", "", 60, 30))
+        Assert.Equal({"H1", "LED1", "LED2", "R1", "R1_2"}, Instances(Export(s, True)).Select(Function(t) t.Item2.RefDes).OrderBy(Function(r) r))
+    End Sub
+
 End Class
