@@ -404,7 +404,8 @@ MORErr:
             For k As Integer = 0 To eCADPropNames.Length - 1
                 If SWPropNames(k) <> "" And SWSwitchNames(k) <> "" And IsPADSProperty(SWPropNames(k)) = False Then
                     tmpValue = ""
-                    curSWMdl = swComp.GetModelDoc2
+                    ' A part's own component (no assembly component) takes the defaults.
+                    If swComp IsNot Nothing Then curSWMdl = swComp.GetModelDoc2
                     If curSWMdl Is Nothing = False Then
                         tmpValue = curSWMdl.CustomInfo2("", SWSwitchNames(k))
                     End If
@@ -481,7 +482,7 @@ MORErr:
             'set the height of the instance For EMN use
             'can be changed in the future to cover other designs based on a flag
             'This intend to set the instance height only if the shape height is defined in the SW model configuration
-            If bringCompInstanceHeight = True And objGeometryIn.Shape.Height > 0 And (objCurrentComponent.ReferencedConfiguration.Length <> 0) Then
+            If IsAssy And bringCompInstanceHeight = True And objGeometryIn.Shape.Height > 0 AndAlso (objCurrentComponent.ReferencedConfiguration.Length <> 0) Then
                 tmpInstance.InstanceHeight = Math.Round(objGeometryIn.Shape.Height, 2)
             End If
             tmpComponent.Shape = objGeometryIn.Shape
@@ -501,7 +502,7 @@ MORErr:
 
             tmpInstance.PartNumber = cptPartNumber
 
-            tmpInstance.AssociatedCADFeature = objCurrentComponent.Name
+            If IsAssy Then tmpInstance.AssociatedCADFeature = objCurrentComponent.Name
 
             Dim objLib As clsLibrary = clsLibrary.Instance
             If cptRefDes <> "" Then

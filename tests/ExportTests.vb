@@ -361,6 +361,26 @@ Public Class ExportTests
         End Try
     End Sub
 
+    ''' <summary>
+    ''' A board part exported alone gives its component feature as a component, each thermal property from its own row's
+    ''' default (an empty default stays empty).
+    ''' </summary>
+    <Fact>
+    Public Sub PartExportGivesItsComponentWithEachRowsDefault()
+        Dim s As New ExportStand()
+        Dim p = s.BuildPart("PCBC", True, Tuple.Create(ExportStand.Geometry(CT.Board, ExportStand.Rect(0, 0, 100, 80, 0, 1.6)), "Board"),
+                            Tuple.Create(ExportStand.Geometry(CT.Component, ExportStand.Rect(10, 10, 20, 20, 1.6, 3)), "IC"))
+        Dim old = clsOptions.Instance.ThermalProperties
+        clsOptions.Instance.ThermalProperties = "C|Power dissipation|POWER|Power|2|W;C|Junction to case resistance|THETA_JC|ThetaJC||K/W"
+        Try
+            s.Func.SetActiveDoc(s.App.OpenDoc6(p, 1, 0, "", 0, 0))
+            Dim t = Instances(Export(s, False)).Single()
+            Assert.Equal({"2W", ""}, {t.Item1.Properties("POWER"), t.Item1.Properties("THETA_JC")})
+        Finally
+            clsOptions.Instance.ThermalProperties = old
+        End Try
+    End Sub
+
     ''' <summary>A component part whose named feature is a sketch without a body (no box) still comes back with its outline.</summary>
     <Fact>
     Public Sub ComponentSketchWithoutBodyKeepsItsOutline()
