@@ -332,13 +332,14 @@ Public Class ExportTests
         asm.AddCustomInfo3("", "CW_Orientation", 30, "1")
         Dim completed As Integer = 0
         AddHandler s.Func.WizardCompleted, Sub() completed += 1
+        Dim old As Integer = clsOptions.Instance.SelectBoardFace
         clsOptions.Instance.SelectBoardFace = 0
         Try
             Assert.True(s.Func.ShowExportWizard(False))
             Assert.Equal(0, completed)
             Assert.Single(s.App.TaskPanes)
         Finally
-            clsOptions.Instance.SelectBoardFace = 1
+            clsOptions.Instance.SelectBoardFace = old
             s.Func.RemoveExportWizard()
         End Try
     End Sub
@@ -351,13 +352,14 @@ Public Class ExportTests
         s.Func.SetActiveDoc(s.App.OpenDoc6(s.BuildBoard(), 1, 0, "", 0, 0))
         Assert.Equal(2, s.Func.ExportAssembly(ok, False).objECAD.Boards(0).nPlatedHoles)
         Assert.True(ok)
+        Dim old As Byte = clsOptions.Instance.SilhouetteEdges
         clsOptions.Instance.SilhouetteEdges = clsOptions.eComponentSilhouetteEdges.NoComponents
         Try
             s.Func.SetActiveDoc(s.App.OpenDoc6(s.BuildPart("BLOCK", False, Tuple.Create(ExportStand.Geometry(CT.Board, ExportStand.Rect(0, 0, 100, 80, 0, 1.6)), "Boss")), 1, 0, "", 0, 0))
             Assert.Null(s.Func.ExportAssembly(ok, False))
             Assert.False(ok)
         Finally
-            clsOptions.Instance.SilhouetteEdges = clsOptions.eComponentSilhouetteEdges.AllComponents
+            clsOptions.Instance.SilhouetteEdges = old
         End Try
     End Sub
 
