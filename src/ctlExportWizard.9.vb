@@ -524,8 +524,8 @@ Partial Public Class ctlExportWizard
         If objModelDocIn Is Nothing Then Exit Sub
 
         ' A Nothing document returns above, so a component whose GetModelDoc2 yields Nothing gets
-        ' no mark.
-        objModelDocIn.AddCustomInfo3("", "CW_Board", swCustomInfoType_e.swCustomInfoYesOrNo, "Yes")
+        ' no mark. An existing property (for example set to No) is not added again, so its value is set.
+        If Not objModelDocIn.AddCustomInfo3("", "CW_Board", swCustomInfoType_e.swCustomInfoYesOrNo, "Yes") Then objModelDocIn.CustomInfo2("", "CW_Board") = "Yes"
 
         SetSaveFlag(objModelDocIn)
 

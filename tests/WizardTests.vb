@@ -86,6 +86,7 @@ Public Class WizardTests
     <Fact>
     Public Sub BoardPartWalkThroughMarksTheBoardAndOpensAgain()
         Dim part = NewBoardPart()
+        part.AddCustomInfo3("", "CW_Board", swCustomInfoType_e.swCustomInfoYesOrNo, "No")
         Dim completed As New List(Of Boolean)
         Dim feat = WalkToPartInfo(part)
         AddHandler f.objExpWizard.WizardCompleted, Sub(proceed) completed.Add(proceed)
