@@ -236,9 +236,9 @@ Partial Public Class clsSWFunc
                                 ' Boss profiles add their sheet area and all other extrude types
                                 ' subtract it.
                                 If extrusion.ExtrudeType = clsExtrusion.enmExtrudeType.etBos Then
-                                    area += sheetBody.GetMassProperties(0.001)(4)
+                                    area += sheetBody.GetMassProperties(0.001)(3)
                                 Else
-                                    area -= sheetBody.GetMassProperties(0.001)(4)
+                                    area -= sheetBody.GetMassProperties(0.001)(3)
                                 End If
                             End If
                             ' The surface is cleared so the next GetTrimCurves call does not reuse
@@ -259,9 +259,9 @@ Partial Public Class clsSWFunc
                             sheetBody = swSurface.CreateTrimmedSheet4(curves, False)
                             If Not sheetBody Is Nothing Then
                                 If extrusion.ExtrudeType = clsExtrusion.enmExtrudeType.etBos Then
-                                    area += sheetBody.GetMassProperties(0.001)(4)
+                                    area += sheetBody.GetMassProperties(0.001)(3)
                                 Else
-                                    area -= sheetBody.GetMassProperties(0.001)(4)
+                                    area -= sheetBody.GetMassProperties(0.001)(3)
                                 End If
                             End If
                             swSurface = Nothing

@@ -82,7 +82,9 @@ Partial Public Class ctlExportWizard
                         ElseIf FindCircuitWorksFeaturesInComponent(objSWModel, clsBaseComponent.ComponentType.ElectricalHardware, False, False) Then
                             rdElectrical.Checked = True
                         Else
-                            rdMechanical.Checked = True
+                            ' The wizard's feature search knows no board or hardware feature yet,
+                            ' so every part opens on Board.
+                            rdBoard.Checked = True
                         End If
                     End If
 

@@ -254,8 +254,8 @@ Public Class WizardTests
         cwOPTDEF.clsOptions.Instance.UCSName = "MyCS"
         Try
             Assert.True(f.ShowExportWizard(False))
-            ' neither board nor electrical features: the type page opens on mechanical
-            Assert.True(Ctl(Of RadioButton)("rdMechanical").Checked)
+            ' the type page opens on Board
+            Assert.True(Ctl(Of RadioButton)("rdBoard").Checked)
             Ctl(Of RadioButton)("rdElectrical").PerformClick()
             ClickNext()
             Assert.Equal({"MyCS"}, ListedFeatures())
