@@ -108,6 +108,18 @@ Public Class ExportStand
     Public Shared Function Comp(name As String, refDes As String, x As Double, y As Double, Optional named As Boolean = True) As Tuple(Of String, String, Double, Double, Boolean)
         Return Tuple.Create(name, refDes, x, y, named)
     End Function
+
+    ''' <summary>A coordinate system named name at (x, y, z) in m, its axes the part's x and y turned by angle degrees.</summary>
+    Public Shared Sub AddCoordinateSystem(part As ModelDoc2, x As Double, y As Double, z As Double, name As String, Optional angle As Double = 0)
+        Dim sm As SketchManager = part.SketchManager
+        Dim c = Math.Cos(angle * Math.PI / 180) * 0.001, sn = Math.Sin(angle * Math.PI / 180) * 0.001
+        sm.Insert3DSketch(True)
+        Dim o As Object = sm.CreatePoint(x, y, z)
+        Dim xAxis As Object = sm.CreateLine(x, y, z, x + c, y + sn, z)
+        Dim yAxis As Object = sm.CreateLine(x, y, z, x - sn, y + c, z)
+        sm.Insert3DSketch(True)
+        part.FeatureManager.CreateCoordinateSystem(o, xAxis, yAxis, Nothing).Name = name
+    End Sub
 End Class
 
 <Collection("host")>
@@ -291,13 +303,7 @@ Public Class ExportTests
         Dim s As New ExportStand()
         s.BuildAssembly(s.BuildBoard(), ExportStand.Comp("R0603", "R1", 20, 30))
         Dim part As ModelDoc2 = CType(CType(s.Assy, AssemblyDoc).GetComponents(True)(1), Component2).GetModelDoc2()
-        Dim sm As SketchManager = part.SketchManager
-        sm.Insert3DSketch(True)
-        Dim o As Object = sm.CreatePoint(0.001, 0.0005, 0.0016)
-        Dim x As Object = sm.CreateLine(0.001, 0.0005, 0.0016, 0.002, 0.0005, 0.0016)
-        Dim y As Object = sm.CreateLine(0.001, 0.0005, 0.0016, 0.001, 0.0015, 0.0016)
-        sm.Insert3DSketch(True)
-        part.FeatureManager.CreateCoordinateSystem(o, x, y, Nothing).Name = "MyCS"
+        ExportStand.AddCoordinateSystem(part, 0.001, 0.0005, 0.0016, "MyCS")
         Dim old As String = clsOptions.Instance.UCSName
         clsOptions.Instance.UCSName = "MyCS"
         Try
@@ -452,14 +458,7 @@ Public Class ExportTests
         Dim s As New ExportStand()
         s.BuildAssembly(s.BuildBoard(), ExportStand.Comp("R0603", "R1", 20, 30))
         Dim part As ModelDoc2 = CType(CType(s.Assy, AssemblyDoc).GetComponents(True)(1), Component2).GetModelDoc2()
-        Dim sm As SketchManager = part.SketchManager
-        Dim c = Math.Cos(angle * Math.PI / 180) * 0.001, sn = Math.Sin(angle * Math.PI / 180) * 0.001
-        sm.Insert3DSketch(True)
-        Dim o As Object = sm.CreatePoint(0, 0, 0.0016)
-        Dim x As Object = sm.CreateLine(0, 0, 0.0016, c, sn, 0.0016)
-        Dim y As Object = sm.CreateLine(0, 0, 0.0016, -sn, c, 0.0016)
-        sm.Insert3DSketch(True)
-        part.FeatureManager.CreateCoordinateSystem(o, x, y, Nothing).Name = clsOptions.Instance.UCSName
+        ExportStand.AddCoordinateSystem(part, 0, 0, 0.0016, clsOptions.Instance.UCSName, angle)
         Dim i = Instances(Export(s, False)).Single().Item2
         Assert.Equal(expected, Math.Round(i.Rotation, 4))
     End Sub

@@ -243,13 +243,7 @@ Public Class WizardTests
     <Fact>
     Public Sub ElectricalPartListsItsMixedCaseCoordinateSystem()
         Dim part = NewBoardPart()
-        Dim sm = part.SketchManager
-        sm.Insert3DSketch(True)
-        Dim o As Object = sm.CreatePoint(0, 0, 0.0016)
-        Dim x As Object = sm.CreateLine(0, 0, 0.0016, 0.001, 0, 0.0016)
-        Dim y As Object = sm.CreateLine(0, 0, 0.0016, 0, 0.001, 0.0016)
-        sm.Insert3DSketch(True)
-        part.FeatureManager.CreateCoordinateSystem(o, x, y, Nothing).Name = "MyCS"
+        ExportStand.AddCoordinateSystem(part, 0, 0, 0.0016, "MyCS")
         Dim old = cwOPTDEF.clsOptions.Instance.UCSName
         cwOPTDEF.clsOptions.Instance.UCSName = "MyCS"
         Try
