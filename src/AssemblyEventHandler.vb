@@ -225,7 +225,7 @@ Public Class AssemblyEventHandler
                     ' AssyAlign is not read again after the wizard, so a newly assigned alignment
                     ' skips the export below on this call. TreeDirty stays True and the tree
                     ' builds on the next trigger.
-                    If AssyAlign = 0 Then
+                    If AssyAlign = assyAlignmentUDF.NotDefined Then
                         If Not clsSWFunc.Instance().ShowExportWizard(True, False) Then
                             TreeDirty = True
                             ' Cleared here because this Return skips the reset after the Try

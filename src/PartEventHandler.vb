@@ -49,7 +49,7 @@ Public Class PartEventHandler
             Dim boolAdded As Boolean = userAddin.AddSelectionToTaskPane(selectedObject, selType)
 
             '--- Check and reset the TopFace, if necessary
-            If (2 = selType) And boolAdded Then
+            If (swSelectType_e.swSelFACES = selType) And boolAdded Then
                 swTopFace = iPart.GetEntityByName("TopFace", swSelectType_e.swSelFACES)
                 If Not IsNothing(swTopFace) Then iPart.DeleteEntityName(swTopFace)
                 iPart.SetEntityName(selectedObject, "TopFace")

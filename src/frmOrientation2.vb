@@ -20,7 +20,7 @@ Public Class frmOrientation2
         chkDontAskAgain.Text = langStr(1127)
 
         ' Any value other than 0 leaves the box unchecked.
-        If clsOptions.Instance.SelectBoardFace = 0 Then
+        If clsOptions.Instance.SelectBoardFace = ctlBoardFace.etlBoardFace.swUnknown Then
             chkDontAskAgain.Checked = True
         Else
             chkDontAskAgain.Checked = False
@@ -37,7 +37,7 @@ Public Class frmOrientation2
         If chkDontAskAgain.Checked = True Then
             ' 0 means the prompt is skipped for known assemblies. The setting is saved only here,
             ' so Cancel discards a changed check box.
-            clsOptions.Instance.SelectBoardFace = 0
+            clsOptions.Instance.SelectBoardFace = ctlBoardFace.etlBoardFace.swUnknown
         Else
             clsOptions.Instance.SelectBoardFace = 1
         End If
