@@ -148,15 +148,15 @@ Public Class AssemblyEventHandler
         Dim objFMTabMgr As SolidWorks.Interop.sldworks.ModelViewManager
         Dim bmpRes As New SolidWorksTools.File.BitmapHandler
         Dim asm As System.Reflection.Assembly
-        Dim strTitle As String = ""
+        Dim strBitmapFile As String = ""
         Try
             asm = System.Reflection.Assembly.GetAssembly(Me.GetType)
             ' The tab icon is written to a file from the embedded bitmap because
             ' CreateFeatureMgrControl2 takes an image path.
-            strTitle = bmpRes.CreateFileFromResourceBitmap("swCADFunc.FeatureManager.bmp", asm)
+            strBitmapFile = bmpRes.CreateFileFromResourceBitmap("swCADFunc.FeatureManager.bmp", asm)
 
             objFMTabMgr = iDocument.ModelViewManager
-            objSWFeatMgrTab = objFMTabMgr.CreateFeatureMgrControl2(strTitle, "{7cbbe8d9-8f16-419a-8dc2-fcbdf9f6ffee}", "", "CircuitWorks", swFeatMgrPane_e.swFeatMgrPaneTop)
+            objSWFeatMgrTab = objFMTabMgr.CreateFeatureMgrControl2(strBitmapFile, "{7cbbe8d9-8f16-419a-8dc2-fcbdf9f6ffee}", "", "CircuitWorks", swFeatMgrPane_e.swFeatMgrPaneTop)
             If Not objSWFeatMgrTab Is Nothing Then
                 objCWTree = objSWFeatMgrTab.GetControl()
                 If Not objCWTree Is Nothing Then
@@ -408,7 +408,7 @@ Public Class AssemblyEventHandler
     ''' </summary>
     Public Sub ShowSelItemProperties(ByVal ShowForm As Boolean)
 
-        Dim SWNmb As String = ""
+        Dim SWName As String = ""
         Dim CWId As String = ""
 
         Try
@@ -417,23 +417,23 @@ Public Class AssemblyEventHandler
                 If ShowForm = True Then RebuildCWFMTree(True)
             End If
 
-            Dim SelObj As clsSWFunc = clsSWFunc.Instance()
-            Dim PrC As String = ""
-            Dim PrN As String = ""
-            Dim PrID As String = ""
+            Dim swFunc As clsSWFunc = clsSWFunc.Instance()
+            Dim PrName As String = ""
+            Dim PrNumber As String = ""
+            Dim PrRefDes As String = ""
 
-            If SelObj.GetSelectedItemProperties(PrC, PrN, PrID, CWId, SWNmb) Then
+            If swFunc.GetSelectedItemProperties(PrName, PrNumber, PrRefDes, CWId, SWName) Then
 
                 ' A model item without a stored ID is matched by its SolidWorks name instead.
-                If CWId = "" And Not SWNmb = "" Then
-                    CWId = IDfromCADID(SWNmb)
+                If CWId = "" And Not SWName = "" Then
+                    CWId = IDfromCADID(SWName)
                 End If
 
                 If Not CWId = "" Then
-                    Dim S As String() = Split(CWId, ",")
-                    Dim Node As String = S(0)
-                    Dim Cpt As Integer = CInt(S(1))
-                    Dim Inst As Integer = CInt(S(2))
+                    Dim CWIdFields As String() = Split(CWId, ",")
+                    Dim Node As String = CWIdFields(0)
+                    Dim Cpt As Integer = CInt(CWIdFields(1))
+                    Dim Inst As Integer = CInt(CWIdFields(2))
 
                     If Not objCWTree Is Nothing Then
                         ' CWId is 0-based and tree tags are 1-based: "CO,3,0" finds tag
@@ -492,33 +492,33 @@ Public Class AssemblyEventHandler
 
                 System.Windows.Forms.Cursor.Current = System.Windows.Forms.Cursors.WaitCursor
 
-                Dim Sta As Boolean
+                Dim Success As Boolean
                 Dim RefDes As String
                 Dim CID As String
 
-                Dim C As String = objRevisions.objECAD.Boards(0).Components(CptNoIn - 1).Name  '+++ V12 Rel 6 fix
-                Dim P As String = ""
+                Dim CptName As String = objRevisions.objECAD.Boards(0).Components(CptNoIn - 1).Name  '+++ V12 Rel 6 fix
+                Dim PartNo As String = ""
                 Dim DB As String = ""
 
                 If InstNoIn > 0 Then
                     RefDes = objRevisions.objECAD.Boards(0).Components(CptNoIn - 1).Instances(InstNoIn - 1).RefDes
                     CID = "CO," & CptNoIn - 1 & "," & InstNoIn - 1
-                    Sta = clsSWFunc.Instance().SetSelectedItemProperties("", "", RefDes, CID)
+                    Success = clsSWFunc.Instance().SetSelectedItemProperties("", "", RefDes, CID)
                 Else
-                    C = objRevisions.objECAD.Boards(0).Components(CptNoIn - 1).Name
-                    P = objRevisions.objECAD.Boards(0).Components(CptNoIn - 1).PartNumber
-                    Dim NMB As String = objRevisions.objECAD.Boards(0).Components(CptNoIn - 1).Instances(0).AssociatedCADFeature
-                    Dim OT As Boolean = objRevisions.objECAD.Boards(0).Components(CptNoIn - 1).Instances(0).OnTop
+                    CptName = objRevisions.objECAD.Boards(0).Components(CptNoIn - 1).Name
+                    PartNo = objRevisions.objECAD.Boards(0).Components(CptNoIn - 1).PartNumber
+                    Dim FeatureName As String = objRevisions.objECAD.Boards(0).Components(CptNoIn - 1).Instances(0).AssociatedCADFeature
+                    Dim FeatureOnTop As Boolean = objRevisions.objECAD.Boards(0).Components(CptNoIn - 1).Instances(0).OnTop
                     ' The component's first instance is selected, then receives the name and part
                     ' number.
                     SuspendNotifications = True
-                    Sta = clsSWFunc.Instance().ZoomByName(NMB, OT, True)
-                    Sta = clsSWFunc.Instance().SetSelectedItemProperties(C, P, "", "")
+                    Success = clsSWFunc.Instance().ZoomByName(FeatureName, FeatureOnTop, True)
+                    Success = clsSWFunc.Instance().SetSelectedItemProperties(CptName, PartNo, "", "")
                     SuspendNotifications = False
                 End If
 
 
-                If Sta Then
+                If Success Then
                     If RefreshCWTree = True Then objCWTree.RefreshTree("CO", True, True)
                     System.Windows.Forms.Cursor.Current = System.Windows.Forms.Cursors.Default
                 Else
