@@ -365,7 +365,7 @@ Public Class frmSWProperties
                     End If
                     ' The outline panel serves CK, RK, VK, TK, CI, RI and OO. The ComponentType
                     ' argument picks which list the index refers to.
-                    ctlOutline.LoadUDT(objRevisions.latest, clsBaseComponent.ComponentType.comTypeComponentCutout, cptno - 1, 2)
+                    ctlOutline.LoadUDT(objRevisions.latest, clsBaseComponent.ComponentType.comTypeCompKeepOut, cptno - 1, 2)
                 End If
 
             Case "RK"
@@ -401,7 +401,7 @@ Public Class frmSWProperties
                         ctlBoard.Visible = False
                         ctlLayer.Visible = False
                     End If
-                    ctlOutline.LoadUDT(objRevisions.latest, clsBaseComponent.ComponentType.comTypeCanvasCutout, cptno - 1, 2)
+                    ctlOutline.LoadUDT(objRevisions.latest, clsBaseComponent.ComponentType.comTypeRouteKeepOut, cptno - 1, 2)
                 End If
 
             Case "VK"
@@ -437,7 +437,7 @@ Public Class frmSWProperties
                         ctlBoard.Visible = False
                         ctlLayer.Visible = False
                     End If
-                    ctlOutline.LoadUDT(objRevisions.latest, clsBaseComponent.ComponentType.comTypeTopView, cptno - 1, 2)
+                    ctlOutline.LoadUDT(objRevisions.latest, clsBaseComponent.ComponentType.comTypeViaKeepOut, cptno - 1, 2)
                 End If
 
             Case "TK"
@@ -473,7 +473,7 @@ Public Class frmSWProperties
                         ctlBoard.Visible = False
                         ctlLayer.Visible = False
                     End If
-                    ctlOutline.LoadUDT(objRevisions.latest, clsBaseComponent.ComponentType.comTypeTop3dbody, cptno - 1, 2)
+                    ctlOutline.LoadUDT(objRevisions.latest, clsBaseComponent.ComponentType.comTypeTraceKeepOut, cptno - 1, 2)
                 End If
 
             ' These types share the title of "TK". For a nonzero number nothing is loaded and the
@@ -531,7 +531,7 @@ Public Class frmSWProperties
                         ctlBoard.Visible = False
                         ctlLayer.Visible = False
                     End If
-                    ctlOutline.LoadUDT(objRevisions.latest, clsBaseComponent.ComponentType.comTypeClass, cptno - 1, 2)
+                    ctlOutline.LoadUDT(objRevisions.latest, clsBaseComponent.ComponentType.comTypeCompKeepIn, cptno - 1, 2)
                 End If
 
             Case "RI"
@@ -567,7 +567,7 @@ Public Class frmSWProperties
                         ctlBoard.Visible = False
                         ctlLayer.Visible = False
                     End If
-                    ctlOutline.LoadUDT(objRevisions.latest, clsBaseComponent.ComponentType.comTypeHorizonLine, cptno - 1, 2)
+                    ctlOutline.LoadUDT(objRevisions.latest, clsBaseComponent.ComponentType.comTypeRouteKeepIn, cptno - 1, 2)
                 End If
 
             Case "OO"
@@ -603,7 +603,7 @@ Public Class frmSWProperties
                         ctlBoard.Visible = False
                         ctlLayer.Visible = False
                     End If
-                    ctlOutline.LoadUDT(objRevisions.latest, clsBaseComponent.ComponentType.comTypeClassView, cptno - 1, 2)
+                    ctlOutline.LoadUDT(objRevisions.latest, clsBaseComponent.ComponentType.comTypeOtherOutline, cptno - 1, 2)
                 End If
 
             Case "TR"

@@ -16,13 +16,13 @@ Namespace cwPropertiesCtl
         ''' <summary>Tree node code of the board list an outline list type stands for.</summary>
         Private Shared Function ListNode(ByVal listType As clsBaseComponent.ComponentType) As String
             Select Case listType
-                Case clsBaseComponent.ComponentType.comTypeComponentCutout : Return "CK"
-                Case clsBaseComponent.ComponentType.comTypeCanvasCutout : Return "RK"
-                Case clsBaseComponent.ComponentType.comTypeTopView : Return "VK"
-                Case clsBaseComponent.ComponentType.comTypeTop3dbody : Return "TK"
-                Case clsBaseComponent.ComponentType.comTypeClass : Return "CI"
-                Case clsBaseComponent.ComponentType.comTypeHorizonLine : Return "RI"
-                Case clsBaseComponent.ComponentType.comTypeClassView : Return "OO"
+                Case clsBaseComponent.ComponentType.comTypeCompKeepOut : Return "CK"
+                Case clsBaseComponent.ComponentType.comTypeRouteKeepOut : Return "RK"
+                Case clsBaseComponent.ComponentType.comTypeViaKeepOut : Return "VK"
+                Case clsBaseComponent.ComponentType.comTypeTraceKeepOut : Return "TK"
+                Case clsBaseComponent.ComponentType.comTypeCompKeepIn : Return "CI"
+                Case clsBaseComponent.ComponentType.comTypeRouteKeepIn : Return "RI"
+                Case clsBaseComponent.ComponentType.comTypeOtherOutline : Return "OO"
             End Select
             Return ""
         End Function

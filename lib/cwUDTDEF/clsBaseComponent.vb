@@ -145,13 +145,13 @@ Namespace cwUDTDEF
             RoutedPlaneInactive = 160
             RoutedCoincidentGeometry = 161
             ' outline lists
-            comTypeComponentCutout = 170
-            comTypeCanvasCutout = 171
-            comTypeTopView = 172
-            comTypeTop3dbody = 173
-            comTypeClass = 174
-            comTypeHorizonLine = 175
-            comTypeClassView = 176
+            comTypeCompKeepOut = 170
+            comTypeRouteKeepOut = 171
+            comTypeViaKeepOut = 172
+            comTypeTraceKeepOut = 173
+            comTypeCompKeepIn = 174
+            comTypeRouteKeepIn = 175
+            comTypeOtherOutline = 176
         End Enum
 
         Private mShape As clsBaseGeometry
