@@ -274,7 +274,7 @@ Partial Public Class clsSWFunc
         Try
             If swSketchAttDef Is Nothing Then
                 swSketchAttDef = objSWApp.DefineAttribute(swSketchAttIdentifier)
-                swSketchAttDef.AddParameter(swSketchIdIdentifier, 1, 0, 0)
+                swSketchAttDef.AddParameter(swSketchIdIdentifier, swParamType_e.swParamTypeString, 0, 0)
                 swSketchAttDef.Register()
             End If
         Catch ex As Exception
@@ -342,25 +342,25 @@ Partial Public Class clsSWFunc
     Private Function GetSketchAttribute(ByVal platedHole As Boolean, ByRef sketchWithAtt As Sketch) As SolidWorks.Interop.sldworks.Attribute
         With cwOPTDEF.clsOptions.Instance
             Dim att As SolidWorks.Interop.sldworks.Attribute
-            Dim tmpCADName As String
+            Dim holesFeatureName As String
             Dim tempatt As SolidWorks.Interop.sldworks.Attribute
             Dim boardComp As Component2
             Dim boardCompName As String
             Dim boardFeats As Feature()
 
-            tmpCADName = .GetCADFeatureName(cwUDTDEF.clsBaseComponent.ComponentType.CWHoles)
+            holesFeatureName = .GetCADFeatureName(cwUDTDEF.clsBaseComponent.ComponentType.CWHoles)
             tempatt = Nothing
             boardComp = Nothing
 
             If Not platedHole Then
-                tmpCADName = cwOPTDEF.clsOptions.Instance.GetCADFeatureName(cwUDTDEF.clsBaseComponent.ComponentType.CWUnplatedHoles)
+                holesFeatureName = cwOPTDEF.clsOptions.Instance.GetCADFeatureName(cwUDTDEF.clsBaseComponent.ComponentType.CWUnplatedHoles)
             End If
 
             boardCompName = GetBoardComponentName(boardComp)
             If boardComp IsNot Nothing Then
-                boardFeats = GetFeaturesByName(boardComp.GetModelDoc2(), tmpCADName & "*")
+                boardFeats = GetFeaturesByName(boardComp.GetModelDoc2(), holesFeatureName & "*")
             Else
-                boardFeats = GetFeaturesByName(objSWModel, tmpCADName & "*")
+                boardFeats = GetFeaturesByName(objSWModel, holesFeatureName & "*")
             End If
 
             If boardFeats IsNot Nothing Then
@@ -436,16 +436,16 @@ Partial Public Class clsSWFunc
 
         sketchAtt = GetAttributeFromSketch(sketch)
 
-        Dim pltdString As String = "_PTH"
+        Dim nameSuffix As String = "_PTH"
         If Not plated Then
-            pltdString = "_NPTH"
+            nameSuffix = "_NPTH"
         End If
 
         ' swSketchAttDef was defined by the GetAttributeFromSketch call above, which must run
         ' before CreateInstance5. The _PTH or _NPTH suffix gives the plated and unplated instances
         ' distinct names.
         If sketchAtt Is Nothing Then
-            sketchAtt = swSketchAttDef.CreateInstance5(objSWModel, sketch, swSketchAttIdentifier & pltdString, attVal, swInConfigurationOpts_e.swAllConfiguration)
+            sketchAtt = swSketchAttDef.CreateInstance5(objSWModel, sketch, swSketchAttIdentifier & nameSuffix, attVal, swInConfigurationOpts_e.swAllConfiguration)
         End If
 
 
@@ -459,17 +459,17 @@ Partial Public Class clsSWFunc
     Private Function IsSolidWorksRunning() As Boolean
         Try
 
-            Dim SWr() As Process = System.Diagnostics.Process.GetProcesses(System.Environment.MachineName.ToString)
+            Dim processes() As Process = System.Diagnostics.Process.GetProcesses(System.Environment.MachineName)
 
-            For processIndex As Integer = 0 To UBound(SWr)
-                If SWr(processIndex).ProcessName.ToUpper = IO.Path.GetFileNameWithoutExtension(GetCADExePath()).ToUpper Then
+            For processIndex As Integer = 0 To UBound(processes)
+                If processes(processIndex).ProcessName.ToUpper = IO.Path.GetFileNameWithoutExtension(GetCADExePath()).ToUpper Then
                     Return True
                 End If
             Next
 
             Return False
 
-        Catch error_IsSolidWorksRunning As Exception
+        Catch ex As Exception
             Return False
 
         End Try
@@ -482,7 +482,7 @@ Partial Public Class clsSWFunc
     Public Function GetCADExePath() As String
         Dim rootKey As RegistryKey = Registry.ClassesRoot
         Dim Exepath As String = ""
-        Dim SldWorksValue As String = ""
+        Dim appClsId As String = ""
 
         Try
             If cwOPTDEF.clsOptions.Instance.CADExecPath = "" Then
@@ -490,21 +490,21 @@ Partial Public Class clsSWFunc
 
                 If cwOPTDEF.clsOptions.OEMClsId = "" Then
                     subKey = rootKey.OpenSubKey("SldWorks.Application\CLSID", False)
-                    SldWorksValue = subKey.GetValue("").ToString
+                    appClsId = subKey.GetValue("").ToString
                     subKey.Close()
                 Else
-                    SldWorksValue = cwOPTDEF.clsOptions.OEMClsId
+                    appClsId = cwOPTDEF.clsOptions.OEMClsId
                 End If
 
-                If SldWorksValue <> "" Then
-                    Dim Subkey1 As RegistryKey
+                If appClsId <> "" Then
+                    Dim serverKey As RegistryKey
 
-                    Subkey1 = rootKey.OpenSubKey("CLSID\" & SldWorksValue & "\LocalServer32", False)
+                    serverKey = rootKey.OpenSubKey("CLSID\" & appClsId & "\LocalServer32", False)
 
-                    Exepath = Replace(Subkey1.GetValue("").ToString(), """", "")
+                    Exepath = Replace(serverKey.GetValue("").ToString(), """", "")
                     Exepath = Replace(IO.Path.GetFullPath(Exepath), " (x86)", "")
 
-                    Subkey1.Close()
+                    serverKey.Close()
                     Return Exepath
                 Else
                     Return ""
@@ -536,37 +536,37 @@ Partial Public Class clsSWFunc
     Public Function IsBrowsedFileValid(ByRef BrowsedFile As String, ByRef AdminFileName As String, Optional ByRef showErrorMsg As Boolean = True) As Boolean
         Dim browsedFileDoc As New XmlDocument()
         Dim adminfileDoc As New XmlDocument()
-        Dim membernames As New List(Of String)
-        Dim membernames2 As New List(Of String)
-        Dim membersExcept As New List(Of String)
+        Dim adminNames As New List(Of String)
+        Dim browsedNames As New List(Of String)
+        Dim missingNames As New List(Of String)
         Dim node As XmlNode
-        Dim value As String
+        Dim browsedFileName As String
         Dim directoryName As String
 
         Try
             adminfileDoc.Load(AdminFileName)
             For Each node In adminfileDoc.DocumentElement.SelectNodes("*")
-                membernames.Add(node.Name)
+                adminNames.Add(node.Name)
             Next
 
             browsedFileDoc.Load(BrowsedFile)
             For Each node In browsedFileDoc.DocumentElement.SelectNodes("*")
-                membernames2.Add(node.Name)
+                browsedNames.Add(node.Name)
             Next
 
             ' Lists admin names absent from the browsed file. Extra elements in the browsed file
             ' are not flagged, and duplicate names count once.
-            membersExcept = membernames.Except(membernames2).ToList
+            missingNames = adminNames.Except(browsedNames).ToList
 
             directoryName = System.IO.Path.GetDirectoryName(BrowsedFile)
 
-            value = IO.Path.GetFileName(BrowsedFile)
+            browsedFileName = IO.Path.GetFileName(BrowsedFile)
 
             ' objSWApp must be connected here. If it is Nothing, the call throws into the Catch
             ' and the file is reported invalid.
-            If membersExcept.Count > 0 And (MajorRevision(objSWApp.RevisionNumber()) > 25 And value.ToLower = "ecadopt.xml") Then
+            If missingNames.Count > 0 And (MajorRevision(objSWApp.RevisionNumber()) > 25 And browsedFileName.ToLower = "ecadopt.xml") Then
                 If cwOPTDEF.clsOptions.Instance.HasWritePermissionOnDir(directoryName) Then
-                    For Each member As String In membersExcept
+                    For Each member As String In missingNames
                         ' New elements go under a root element named clsOptions, and the file is
                         ' saved after each one.
                         Dim rootNode = browsedFileDoc.SelectSingleNode("clsOptions")
@@ -578,20 +578,20 @@ Partial Public Class clsSWFunc
                         browsedFileDoc.Save(BrowsedFile)
                     Next
                     browsedFileDoc.Load(BrowsedFile)
-                    membernames2.Clear()
+                    browsedNames.Clear()
                     For Each node In browsedFileDoc.DocumentElement.SelectNodes("*")
-                        membernames2.Add(node.Name)
+                        browsedNames.Add(node.Name)
                     Next
                     cwOPTDEF.clsLocalOptions.Instance.CopyAdminOptionsToLocalInstanceObject(BrowsedFile)
                     cwOPTDEF.clsLocalOptions.Instance.Save()
-                    membersExcept = membernames.Except(membernames2).ToList
+                    missingNames = adminNames.Except(browsedNames).ToList
                 Else
                     MessageBox.Show(cwLanguage.clsLanguage.langStr(2313), cwLanguage.clsLanguage.langStr(2308), MessageBoxButtons.OK, MessageBoxIcon.Warning)
                     Return False
                 End If
             End If
             If showErrorMsg Then
-                If membersExcept.Count <> 0 Then
+                If missingNames.Count <> 0 Then
                     MessageBox.Show(cwLanguage.clsLanguage.langStr(2309), cwLanguage.clsLanguage.langStr(2308), MessageBoxButtons.OK, MessageBoxIcon.Warning)
                     Return False
                 End If
@@ -610,15 +610,15 @@ Partial Public Class clsSWFunc
     Public Sub SetRegistryKey(ByVal KeyIn As String, ByVal ValueIn As String)
         Dim rootKey As RegistryKey = Registry.CurrentUser
 
-        Dim Key1 As String
+        Dim settingsKeyPath As String
 
-        Key1 = "SOFTWARE\SolidWorks\SolidWorks 2022\CircuitWorks\"
+        settingsKeyPath = "SOFTWARE\SolidWorks\SolidWorks 2022\CircuitWorks\"
 
-        Dim InsertKey As RegistryKey
+        Dim settingsKey As RegistryKey
 
         Try
-            InsertKey = rootKey.CreateSubKey(Key1)
-            InsertKey.SetValue(KeyIn, ValueIn)
+            settingsKey = rootKey.CreateSubKey(settingsKeyPath)
+            settingsKey.SetValue(KeyIn, ValueIn)
         Catch
         End Try
     End Sub
@@ -631,13 +631,13 @@ Partial Public Class clsSWFunc
     ''' </summary>
     Public Function GetRegistryKey(ByVal KeyIn As String) As String
         Dim rootKey As RegistryKey = Registry.CurrentUser
-        Dim Key1 As String
+        Dim settingsKeyPath As String
         Dim openedKey As RegistryKey
 
-        Key1 = "SOFTWARE\SolidWorks\SolidWorks 2022\CircuitWorks\"
+        settingsKeyPath = "SOFTWARE\SolidWorks\SolidWorks 2022\CircuitWorks\"
 
         Try
-            openedKey = rootKey.OpenSubKey(Key1, True)
+            openedKey = rootKey.OpenSubKey(settingsKeyPath, True)
             If openedKey IsNot Nothing Then
                 GetRegistryKey = openedKey.GetValue(KeyIn)
                 openedKey.Close()
@@ -664,7 +664,7 @@ Partial Public Class clsSWFunc
                 Return False
             End If
 
-            If modDoc.GetType = 2 Then
+            If modDoc.GetType = swDocumentTypes_e.swDocASSEMBLY Then
                 If Not openAssyDocs.Contains(modDoc) Then
                     ' AssyEventHandler ends up as the handler of the most recently attached
                     ' assembly. ShowProperties and the property-form handlers use it.
@@ -675,7 +675,7 @@ Partial Public Class clsSWFunc
                 End If
 
             Else
-                If modDoc.GetType = 1 Then
+                If modDoc.GetType = swDocumentTypes_e.swDocPART Then
                     If Not openPartDocs.Contains(modDoc) Then
                         PartDocEventHandler = New PartEventHandler
                         PartDocEventHandler.Init(objSWApp, Me, modDoc)
@@ -716,12 +716,12 @@ Partial Public Class clsSWFunc
     Private Function objSWApp_DocumentLoadNotify2(ByVal docTitle As String, ByVal docPath As String) As Integer
         objSWModel = objSWApp.ActiveDoc
         If objSWModel IsNot Nothing Then
-            If objSWModel.GetType = 2 Then
+            If objSWModel.GetType = swDocumentTypes_e.swDocASSEMBLY Then
                 If Not (openAssyDocs.Contains(objSWModel)) Then
                     AttachModelDocEventHandler(objSWModel)
                 End If
             Else
-                If objSWModel.GetType = 1 Then
+                If objSWModel.GetType = swDocumentTypes_e.swDocPART Then
                     If Not (openPartDocs.Contains(objSWModel)) Then
                         AttachModelDocEventHandler(objSWModel)
                     End If
@@ -742,12 +742,12 @@ Partial Public Class clsSWFunc
         modDoc = objSWApp.GetFirstDocument()
 
         While Not modDoc Is Nothing
-            If modDoc.GetType = 2 Then
+            If modDoc.GetType = swDocumentTypes_e.swDocASSEMBLY Then
                 If Not (openAssyDocs.Contains(modDoc)) Then
                     AttachModelDocEventHandler(modDoc)
                 End If
             Else
-                If modDoc.GetType = 1 Then
+                If modDoc.GetType = swDocumentTypes_e.swDocPART Then
                     If Not (openPartDocs.Contains(modDoc)) Then
                         AttachModelDocEventHandler(modDoc)
                     End If
