@@ -21,7 +21,7 @@ Partial Public Class clsSWFunc
         End If
 
         ' Casting to IPartDoc requires the model to be a part document.
-        feat = CType(model, IPartDoc).CreateFeatureFromBody3(body, asSurface, 2)
+        feat = CType(model, IPartDoc).CreateFeatureFromBody3(body, asSurface, swCreateFeatureBodyOpts_e.swCreateFeatureBodySimplify)
         If Not feat Is Nothing Then
             feat.Name = featureName
             model.Extension.SelectByID2(feat.Name, featType, 0, 0, 0, False, 0, Nothing, 0)
@@ -67,19 +67,19 @@ Partial Public Class clsSWFunc
 
     Public Function IsAssemblyViewOnly() As Boolean
         Try
-            Dim boolResult As Boolean
-            boolResult = False
+            Dim isViewOnly As Boolean
+            isViewOnly = False
             objSWModel = objSWApp.ActiveDoc
             If Not objSWModel Is Nothing Then
                 Select Case True
                     ' Only assemblies are checked, so parts and drawings always return False.
-                    Case objSWModel.GetType = CType(swDocumentTypes_e.swDocASSEMBLY, Integer)
+                    Case objSWModel.GetType = swDocumentTypes_e.swDocASSEMBLY
                         If objSWModel.IsOpenedViewOnly Then
-                            boolResult = True
+                            isViewOnly = True
                         End If
                 End Select
             End If
-            Return boolResult
+            Return isViewOnly
         Catch ex As Exception
             Return False
         End Try
@@ -242,7 +242,7 @@ Partial Public Class clsSWFunc
         Dim swPartModel As ModelDoc2
         Dim nErrors, nWarnings As Long
         'Need to check document is not visible first
-        objSWApp.GetDocumentVisible(1)
+        objSWApp.GetDocumentVisible(swDocumentTypes_e.swDocPART)
         Dim IsOpen As Boolean = False
         Dim ConfigNames As String()
         Dim swDocOpened As ModelDoc2 = Nothing
@@ -286,8 +286,8 @@ Partial Public Class clsSWFunc
                     ' The part is opened hidden at most once. IsOpen records that this function
                     ' opened it, so only then is it closed afterwards.
                     If IsNothing(swDocOpened) Then
-                        objSWApp.DocumentVisible(False, 1)
-                        swDocOpened = objSWApp.OpenDoc6(ComponentIn.CADPath, Type:=1, Options:=1, Configuration:="", Errors:=nErrors, Warnings:=nWarnings)
+                        objSWApp.DocumentVisible(False, swDocumentTypes_e.swDocPART)
+                        swDocOpened = objSWApp.OpenDoc6(ComponentIn.CADPath, Type:=swDocumentTypes_e.swDocPART, Options:=swOpenDocOptions_e.swOpenDocOptions_Silent, Configuration:="", Errors:=nErrors, Warnings:=nWarnings)
                         IsOpen = True
                     End If
                     ' Names are re-read on every pass. If two instances need the same missing
@@ -302,35 +302,35 @@ Partial Public Class clsSWFunc
 
                         swDocOpened.ShowConfiguration(swConfig.Name)
                         Dim unitsIn As Short() = swDocOpened.GetUnits
-                        Dim param(1) As String
+                        Dim paramNames(1) As String
 
-                        Dim paramType(1) As String
-                        swConfig.GetParameters(param, paramType)
+                        Dim paramValues(1) As String
+                        swConfig.GetParameters(paramNames, paramValues)
 
                         Dim covParameter As String = "D1@Component_Outline"
                         covParameter = covParameter.ToLower
                         Dim covValue As Double = 0
 
-                        For m As Integer = 0 To param.Count - 1
-                            param(m) = param(m).ToLower
-                            If param(m) = covParameter Then
-                                covValue = Convert.ToDouble(paramType(m))
+                        For m As Integer = 0 To paramNames.Count - 1
+                            paramNames(m) = paramNames(m).ToLower
+                            If paramNames(m) = covParameter Then
+                                covValue = Convert.ToDouble(paramValues(m))
                                 Exit For
-                            ElseIf param(m).Contains("height") Or param(m).Contains("thickness") Then
-                                covValue = Convert.ToDouble(paramType(m))
+                            ElseIf paramNames(m).Contains("height") Or paramNames(m).Contains("thickness") Then
+                                covValue = Convert.ToDouble(paramValues(m))
                                 Exit For
                             End If
                         Next
 
                         'Find out if the config has the correct value
                         If Not covValue = 0 Then
-                            If unitsIn(0) = 0 Then
+                            If unitsIn(0) = swUnitsLinear_e.swMM Then
                                 covValue = covValue
-                            ElseIf unitsIn(0) = 1 Then
+                            ElseIf unitsIn(0) = swUnitsLinear_e.swCM Then
                                 covValue = covValue / 0.1    'cm to mm
-                            ElseIf unitsIn(0) = 2 Then
+                            ElseIf unitsIn(0) = swUnitsLinear_e.swMETER Then
                                 covValue = covValue / 0.001  'meters to mm
-                            ElseIf unitsIn(0) = 3 Then
+                            ElseIf unitsIn(0) = swUnitsLinear_e.swINCH Then
                                 covValue = covValue * 25.4    'in to mm
                             End If
                             Dim tVal As String = HeightList(y).ToString
@@ -343,16 +343,16 @@ Partial Public Class clsSWFunc
 
                     Next
                     If Not boolFoundConfig Then
+                        Dim paramNames = New String(1) {}
                         Dim paramValues = New String(1) {}
-                        Dim paramTypes = New String(1) {}
                         ' The new configuration is named after the height text, so a height of
                         ' 25.5 gives a configuration called "25.5".
-                        Dim cfg As Configuration = swDocOpened.AddConfiguration3(HeightList(y).ToString, "Height", "Comp_Height", 128)
-                        paramValues(0) = "D1@Component_Outline"
-                        paramTypes(0) = HeightList(y).ToString & " mm"
-                        cfg.SetParameters(paramValues, paramTypes)
+                        Dim cfg As Configuration = swDocOpened.AddConfiguration3(HeightList(y).ToString, "Height", "Comp_Height", swConfigurationOptions2_e.swConfigOption_DontActivate)
+                        paramNames(0) = "D1@Component_Outline"
+                        paramValues(0) = HeightList(y).ToString & " mm"
+                        cfg.SetParameters(paramNames, paramValues)
                         'Check and add custom property
-                        If clsOptions.Instance.DisplayUnits = 0 Then
+                        If clsOptions.Instance.DisplayUnits = clsOptions.enumDisplayUnits.enDisplayUnitsMetric Then
                             swDocOpened.AddCustomInfo3(HeightList(y).ToString, clsOptions.Instance.PropCompHeight, swCustomInfoType_e.swCustomInfoDouble, HeightList(y))
                         Else
                             ' When DisplayUnits is not 0, the height is stored in inches. For
@@ -376,7 +376,7 @@ Partial Public Class clsSWFunc
                 If IsOpen Then
                     objSWApp.CloseDoc(ComponentIn.CADPath)
                     ' Visibility is set back to True whatever it was before this call.
-                    objSWApp.DocumentVisible(True, 1)
+                    objSWApp.DocumentVisible(True, swDocumentTypes_e.swDocPART)
                 End If
             Else
                 AddUserDefinedCustomPropertiesToComponents(ComponentIn.ID, Nothing, ComponentIn.CADPath)
@@ -386,7 +386,7 @@ Partial Public Class clsSWFunc
             ' A part opened hidden here is closed again, and the visibility set back.
             If IsOpen Then
                 objSWApp.CloseDoc(ComponentIn.CADPath)
-                objSWApp.DocumentVisible(True, 1)
+                objSWApp.DocumentVisible(True, swDocumentTypes_e.swDocPART)
             End If
             Return False
         End Try
@@ -396,16 +396,16 @@ Partial Public Class clsSWFunc
 
     Public Function GetConfigurationNamesAndValues(ByRef objComponent As cwUDTDEF.clsComponent, Optional FilePath As String = "") As Boolean
         Dim swPartModel As ModelDoc2
-        Dim stringResults As String
+        Dim docPath As String
 
-        stringResults = objComponent.CADPath
+        docPath = objComponent.CADPath
         ' CADPath takes precedence, and FilePath is used only when CADPath is blank.
-        If stringResults.Trim.Length = 0 Then
+        If docPath.Trim.Length = 0 Then
             'Nothing in CAD path so check if filepath has been sent for a module
             If FilePath.Trim.Length = 0 Then
                 Return False
             Else
-                stringResults = FilePath
+                docPath = FilePath
             End If
 
         End If
@@ -413,7 +413,7 @@ Partial Public Class clsSWFunc
         Dim nErrors, nWarnings As Long
         Dim IsOpen As Boolean
         'Need to check document is not visible first
-        Dim visibleResult As Boolean = objSWApp.GetDocumentVisible(1)
+        Dim visibleResult As Boolean = objSWApp.GetDocumentVisible(swDocumentTypes_e.swDocPART)
 
 
         Dim swDocOpened As ModelDoc2 = Nothing
@@ -424,13 +424,13 @@ Partial Public Class clsSWFunc
         Try
 
             'Check the document is open. If it is, then keep it open.
-            swDocOpened = objSWApp.GetOpenDocumentByName(stringResults)
+            swDocOpened = objSWApp.GetOpenDocumentByName(docPath)
 
             If IsNothing(swDocOpened) Then
-                objSWApp.DocumentVisible(False, 1)
-                swDocOpened = objSWApp.OpenDoc6(stringResults, Type:=1, Options:=1, Configuration:="", Errors:=nErrors, Warnings:=nWarnings)
+                objSWApp.DocumentVisible(False, swDocumentTypes_e.swDocPART)
+                swDocOpened = objSWApp.OpenDoc6(docPath, Type:=swDocumentTypes_e.swDocPART, Options:=swOpenDocOptions_e.swOpenDocOptions_Silent, Configuration:="", Errors:=nErrors, Warnings:=nWarnings)
                 If IsNothing(swDocOpened) Then
-                    objSWApp.DocumentVisible(visibleResult, 1)
+                    objSWApp.DocumentVisible(visibleResult, swDocumentTypes_e.swDocPART)
                     Return False
                 End If
                 IsOpen = True
@@ -461,24 +461,24 @@ Partial Public Class clsSWFunc
                     End If
 
                     Dim unitsIn As Short() = swDocOpened.GetUnits
-                    Dim param(1) As String
+                    Dim paramNames(1) As String
 
-                    Dim paramType(1) As String
-                    swConfig.GetParameters(param, paramType)
+                    Dim paramValues(1) As String
+                    swConfig.GetParameters(paramNames, paramValues)
 
                     Dim nParamCountTest As Integer = swConfig.GetParameterCount
                     Dim covParameter As String = "D1@Component_Outline"
                     covParameter = covParameter.ToLower
                     Dim covValue As Double = 0
 
-                    For m As Integer = 0 To param.Count - 1
-                        param(m) = param(m).ToLower
-                        If param(m) = covParameter Then
-                            covValue = Convert.ToDouble(paramType(m))
+                    For m As Integer = 0 To paramNames.Count - 1
+                        paramNames(m) = paramNames(m).ToLower
+                        If paramNames(m) = covParameter Then
+                            covValue = Convert.ToDouble(paramValues(m))
                             foundParameter = True
                             Exit For
-                        ElseIf param(m).Contains("height") Or param(m).Contains("thickness") Then
-                            covValue = Convert.ToDouble(paramType(m))
+                        ElseIf paramNames(m).Contains("height") Or paramNames(m).Contains("thickness") Then
+                            covValue = Convert.ToDouble(paramValues(m))
                             foundParameter = True
                             Exit For
                         End If
@@ -486,13 +486,13 @@ Partial Public Class clsSWFunc
 
                     'Find out if the config has the correct value
                     If foundParameter Then
-                        If unitsIn(0) = 0 Then
+                        If unitsIn(0) = swUnitsLinear_e.swMM Then
                             covValue = covValue
-                        ElseIf unitsIn(0) = 1 Then
+                        ElseIf unitsIn(0) = swUnitsLinear_e.swCM Then
                             covValue = covValue / 0.1    'cm to mm
-                        ElseIf unitsIn(0) = 2 Then
+                        ElseIf unitsIn(0) = swUnitsLinear_e.swMETER Then
                             covValue = covValue / 0.001  'meters to mm
-                        ElseIf unitsIn(0) = 3 Then
+                        ElseIf unitsIn(0) = swUnitsLinear_e.swINCH Then
                             covValue = covValue * 25.4    'in to mm
                         End If
                         ' Rounding to two decimals turns 25.449 into 25.45.
@@ -510,17 +510,17 @@ Partial Public Class clsSWFunc
 
 
             If IsOpen Then
-                objSWApp.CloseDoc(stringResults)
+                objSWApp.CloseDoc(docPath)
                 ' This restores the visibility recorded before the call, not a fixed True.
-                objSWApp.DocumentVisible(visibleResult, 1)
+                objSWApp.DocumentVisible(visibleResult, swDocumentTypes_e.swDocPART)
             End If
 
         Catch ex As Exception
             ' A part opened hidden here is closed again, and the visibility recorded before is
             ' restored.
             If IsOpen Then
-                objSWApp.CloseDoc(stringResults)
-                objSWApp.DocumentVisible(visibleResult, 1)
+                objSWApp.CloseDoc(docPath)
+                objSWApp.DocumentVisible(visibleResult, swDocumentTypes_e.swDocPART)
             End If
             Return False
         End Try
@@ -534,19 +534,19 @@ Partial Public Class clsSWFunc
         Dim nErrors, nWarnings As Long
         Dim AllCustomProperties As New List(Of KeyValuePair(Of Integer, String))
         Dim propValue As String = ""
-        Dim boolResult As Boolean = False
+        Dim propertyExists As Boolean = False
         Dim IsOpen As Boolean = False
         Try
             AllCustomProperties = objDatabase.GetAllCustomProperties
             ' The rest runs only when the database returns at least one custom property.
             If Not AllCustomProperties Is Nothing And AllCustomProperties.Count > 0 Then
                 If IsNothing(objSWPartModel) Then
-                    objSWApp.DocumentVisible(False, 1)
-                    objSWPartModel = objSWApp.OpenDoc6(PathIn, Type:=1, Options:=1, Configuration:="", Errors:=nErrors, Warnings:=nWarnings)
+                    objSWApp.DocumentVisible(False, swDocumentTypes_e.swDocPART)
+                    objSWPartModel = objSWApp.OpenDoc6(PathIn, Type:=swDocumentTypes_e.swDocPART, Options:=swOpenDocOptions_e.swOpenDocOptions_Silent, Configuration:="", Errors:=nErrors, Warnings:=nWarnings)
                     If Not objSWPartModel Is Nothing Then
                         IsOpen = True
                     Else
-                        objSWApp.DocumentVisible(True, 1)
+                        objSWApp.DocumentVisible(True, swDocumentTypes_e.swDocPART)
                         Return False
                     End If
                 End If
@@ -556,8 +556,8 @@ Partial Public Class clsSWFunc
                         propValue = objDatabase.GetCustomComponentPropertiesValue(compId, kvp.Key)
                         ' An empty configuration name addresses the file-level custom properties.
                         ' An existing property is updated, and otherwise it is added.
-                        GetCustomProperty2("", kvp.Value, objSWPartModel, boolResult)
-                        If boolResult Then
+                        GetCustomProperty2("", kvp.Value, objSWPartModel, propertyExists)
+                        If propertyExists Then
                             objSWPartModel.set_CustomInfo2("", kvp.Value, propValue)
                         Else
                             objSWPartModel.AddCustomInfo3("", kvp.Value, swCustomInfoType_e.swCustomInfoText, propValue)
@@ -568,12 +568,12 @@ Partial Public Class clsSWFunc
                     If IsOpen Then
                         objSWPartModel.Save2(True)
                         objSWApp.CloseDoc(PathIn)
-                        objSWApp.DocumentVisible(True, 1)
+                        objSWApp.DocumentVisible(True, swDocumentTypes_e.swDocPART)
                     End If
                 Catch ex As Exception
                     If IsOpen Then
                         objSWApp.CloseDoc(PathIn)
-                        objSWApp.DocumentVisible(True, 1)
+                        objSWApp.DocumentVisible(True, swDocumentTypes_e.swDocPART)
                     End If
                 End Try
 
