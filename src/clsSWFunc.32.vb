@@ -73,14 +73,13 @@ Partial Public Class clsSWFunc
         ' Step through all the annotations.
         Do While Not Anno Is Nothing
             ' If it is a note,
-            If Anno.GetType() = 6 Then
+            If Anno.GetType() = swAnnotationType_e.swNote Then
                 Dim AnnotPosition As Object
                 Dim AnnotX As Double
                 Dim AnnotY As Double
                 Dim AnnotZ As Double
                 Dim AnnotSelObj As Object
                 Dim AnnotTextFormat As TextFormat
-                Dim AnnotText As String
                 Dim AnnotNote As clsNote
 
                 ' Get the text position of the note.
@@ -121,8 +120,7 @@ Partial Public Class clsSWFunc
                 AnnotNote.Height = Math.Round(AnnotTextFormat.CharHeight * 1000, 4)
 
                 'Get string
-                AnnotText = AnnotSelObj.GetText
-                AnnotNote.Text = AnnotText
+                AnnotNote.Text = AnnotSelObj.GetText
             End If
             ' Get next annotation in the doc.
             Anno = Anno.GetNext3()
@@ -198,12 +196,10 @@ Partial Public Class clsSWFunc
 
     Public Function CurrentCADLang() As String
         Try
-            Dim strCurrentLang As String
 
             ' Any failure to read the language falls back to "english".
-            strCurrentLang = objSWApp.GetCurrentLanguage
+            CurrentCADLang = objSWApp.GetCurrentLanguage
 
-            CurrentCADLang = strCurrentLang
         Catch ex As Exception
             CurrentCADLang = "english"
         End Try

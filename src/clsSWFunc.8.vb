@@ -333,7 +333,6 @@ Partial Public Class clsSWFunc
                             ElseIf unitsIn(0) = swUnitsLinear_e.swINCH Then
                                 covValue = covValue * 25.4    'in to mm
                             End If
-                            Dim tVal As String = HeightList(y).ToString
 
                             If Math.Abs(covValue - HeightList(y)) < 0.01 Then
 
@@ -466,7 +465,6 @@ Partial Public Class clsSWFunc
                     Dim paramValues(1) As String
                     swConfig.GetParameters(paramNames, paramValues)
 
-                    Dim nParamCountTest As Integer = swConfig.GetParameterCount
                     Dim covParameter As String = "D1@Component_Outline"
                     covParameter = covParameter.ToLower
                     Dim covValue As Double = 0

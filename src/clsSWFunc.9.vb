@@ -185,13 +185,13 @@ Partial Public Class clsSWFunc
                 objSWTestModel.Visible = False
                 swModelDocExt = objSWTestModel.Extension
 
-                Dim stSaveTo3DExperienceOptions As SolidWorks.Interop.sldworks.SaveTo3DExperienceOptions = objSWApp.GetSaveTo3DExperienceOptions()
+                Dim saveOptions As SolidWorks.Interop.sldworks.SaveTo3DExperienceOptions = objSWApp.GetSaveTo3DExperienceOptions()
                 Dim modelPath As String = objSWTestModel.GetPathName
                 If swModelDocExt IsNot Nothing Then
 
-                    stSaveTo3DExperienceOptions.FileName = "Test.sldprt"
+                    saveOptions.FileName = "Test.sldprt"
                     WriteLogFileData("Calling SaveTo3DExperience() from Try block of UploadTestPartToPlatform()")
-                    swModelDocExt.SaveTo3DExperience(stSaveTo3DExperienceOptions, errFromUpload, warnFromUpload)
+                    swModelDocExt.SaveTo3DExperience(saveOptions, errFromUpload, warnFromUpload)
                     WriteLogFileData("SaveTo3DExperience() call successful from Try block of UploadTestPartToPlatform()")
                     Dim strPLMID As String = swModelDocExt.GetPLMID()
                     ' The test part is closed before its PLM ID is checked, so the hidden document
@@ -277,8 +277,8 @@ Partial Public Class clsSWFunc
     Public Function OpenCADPart(ByVal FullPathIn As String, ByVal ConfigIn As String) As Boolean
         Dim nErr As Long
         Dim nWarn As Long
-        Const AssyDocType As Integer = 2
-        Const PartDocType As Integer = 1
+        Const AssyDocType As Integer = swDocumentTypes_e.swDocASSEMBLY
+        Const PartDocType As Integer = swDocumentTypes_e.swDocPART
         Const DocOpenOptions As SolidWorks.Interop.swconst.swOpenDocOptions_e = SolidWorks.Interop.swconst.swOpenDocOptions_e.swOpenDocOptions_Silent
 
         Try
@@ -337,7 +337,7 @@ Partial Public Class clsSWFunc
 
     Public Function CreateCoOrdinateSystem(ByVal Orientation As Byte, ByVal Name As String) As Boolean
         Try
-            Dim Features() As DispatchWrapper = New DispatchWrapper(0) {}
+            Dim xAxis() As DispatchWrapper = New DispatchWrapper(0) {}
             Dim sMgr As SolidWorks.Interop.sldworks.SketchManager
             Dim FeatMgr As SolidWorks.Interop.sldworks.FeatureManager
             Dim originTypeArray() As DispatchWrapper = New DispatchWrapper(0) {}
@@ -367,8 +367,8 @@ Partial Public Class clsSWFunc
 
             Dim valOrigin As Object() = New Object(0) {}
             Dim origins As Object() = New Object(0) {}
-            Dim map() As DispatchWrapper = New DispatchWrapper(0) {}
-            Dim utilAxis() As DispatchWrapper = New DispatchWrapper(0) {}
+            Dim yAxis() As DispatchWrapper = New DispatchWrapper(0) {}
+            Dim zAxis() As DispatchWrapper = New DispatchWrapper(0) {}
             xDir = New Double(2) {}
             yDir = New Double(2) {}
             zDir = New Double(2) {}
@@ -465,16 +465,16 @@ Partial Public Class clsSWFunc
             ' Hides the construction sketch so only the coordinate system stays visible.
             objSWModel.BlankSketch()
             origins(0) = origin
-            Features(0) = New DispatchWrapper(xLine)
-            map(0) = New DispatchWrapper(yLine)
-            utilAxis(0) = New DispatchWrapper(zLine)
+            xAxis(0) = New DispatchWrapper(xLine)
+            yAxis(0) = New DispatchWrapper(yLine)
+            zAxis(0) = New DispatchWrapper(zLine)
             ' Errors from creating or naming the coordinate system are swallowed here, so the
             ' function still returns True.
             Try
                 Dim coord As SolidWorks.Interop.sldworks.Feature
                 ' The origin point, then the X, Y and Z lines, in that order, define the
                 ' coordinate system.
-                coord = FeatMgr.CreateCoordinateSystem(origins(0), Features, map, utilAxis)
+                coord = FeatMgr.CreateCoordinateSystem(origins(0), xAxis, yAxis, zAxis)
                 coord.Name = Name
             Catch exp As Exception
 
