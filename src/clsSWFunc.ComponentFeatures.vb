@@ -189,7 +189,7 @@ Partial Public Class clsSWFunc
                     objParentFeature = objFeature.GetParents()(0)
                     objSketch = objParentFeature.GetSpecificFeature2()
                     If FeatureTypeFromName(objParentFeature.Name) = cptType Then
-                      RaiseEvent SendFeedback(clsLanguage.langStr(1417, objFeature.Name, objParentFeature.Name), 7)
+                      RaiseEvent SendFeedback(clsLanguage.langStr(1417, objFeature.Name, objParentFeature.Name), enumPictures.Err)
                       Exit Select
                     End If
                   Else
@@ -328,7 +328,7 @@ Partial Public Class clsSWFunc
                     UserDefinedOffset = 1
                   Else
                     UserDefinedOffset = 2
-                    RaiseEvent SendFeedback(clsLanguage.langStr(1209, strName), 7)
+                    RaiseEvent SendFeedback(clsLanguage.langStr(1209, strName), enumPictures.Err)
                   End If
                 End If
 
@@ -370,7 +370,7 @@ Partial Public Class clsSWFunc
         Dim objActiveDoc As ModelDoc2
         Dim strResolved As String = ""
         Dim strExportedName As String = ""
-        Dim bCuttoutFound As Boolean = False
+        Dim bKeepoutFound As Boolean = False
 
         Dim strFeatType As String
         Dim dBoardZStart As Double
@@ -441,28 +441,28 @@ Partial Public Class clsSWFunc
                                 If dArea >= dMaxArea Then
                                     dMaxArea = dArea
                                     Select Case vOrientation
-                                        Case 1, 4
+                                        Case eASSYAlignment.eA90DegreeRotation, eASSYAlignment.eA90DegreeRotationFLIPPED
                                             dBoardZStart = dBox(2)
                                             dBoardZ = dBox(5) * 1000
-                                        Case 2, 5
+                                        Case eASSYAlignment.eBOARDALIGNY, eASSYAlignment.eBOARDALIGNYFLIPPED
                                             dBoardZStart = dBox(1)
                                             dBoardZ = dBox(4) * 1000
-                                        Case 3, 6
+                                        Case eASSYAlignment.eBOARDALIGNX, eASSYAlignment.eBOARDALIGNXFLIPPED
                                             dBoardZStart = dBox(0)
                                             dBoardZ = dBox(3) * 1000
                                     End Select
                                 End If
 
                                 If strFeatName = currKeepoutName Then
-                                    bCuttoutFound = True
+                                    bKeepoutFound = True
                                     Select Case vOrientation
-                                        Case 1, 4
+                                        Case eASSYAlignment.eA90DegreeRotation, eASSYAlignment.eA90DegreeRotationFLIPPED
                                             dKeepoutZStart = dBox(2)
                                             dKeepoutZ = dBox(5) * 1000
-                                        Case 2, 5
+                                        Case eASSYAlignment.eBOARDALIGNY, eASSYAlignment.eBOARDALIGNYFLIPPED
                                             dKeepoutZStart = dBox(1)
                                             dKeepoutZ = dBox(4) * 1000
-                                        Case 3, 6
+                                        Case eASSYAlignment.eBOARDALIGNX, eASSYAlignment.eBOARDALIGNXFLIPPED
                                             dKeepoutZStart = dBox(0)
                                             dKeepoutZ = dBox(3) * 1000
                                     End Select
@@ -476,7 +476,7 @@ Partial Public Class clsSWFunc
                 ' The side is decided by comparing top faces in millimetres. With a board top of
                 ' 1.6 and a keepout top of 5.0, the result is 1; with a keepout top of 0, it is 2.
                 ' If the keepout is not found, the result is 1.
-                If bCuttoutFound Then
+                If bKeepoutFound Then
                     If dKeepoutZ >= dBoardZ Then
                         BoardIndex = 1
                     Else
