@@ -19,12 +19,12 @@ Partial Public Class clsSWFunc
 
         Dim objBoardBody As Body2 = Nothing
 
-        Dim objOrigin() As Double = Nothing 'Used to do 2D hole templates
+        Dim dLargestBodyBox() As Double = Nothing 'Used to do 2D hole templates
 
         Dim ComponentType As clsBaseComponent.ComponentType
         Dim ComponentName As String = ""
         Dim AddHolesForBoard As Boolean
-        Dim HolesAdded As Boolean = False
+        Dim ShapeFound As Boolean = False
 
         Dim ZMax As Double
         Dim ZMin As Double
@@ -32,14 +32,14 @@ Partial Public Class clsSWFunc
         Dim CptY As Double
 
         ' For example, 12.3456789 rounds to 12.345679.
-        Dim c As Integer = 6 'used to round sketch coordinates to "c" decimal place. Allows tolerance and to make sort (GenerateArcs) control more effective.
+        Dim xyDecimals As Integer = 6 'used to round sketch coordinates to "xyDecimals" decimal place. Allows tolerance and to make sort (GenerateArcs) control more effective.
 
         Try
             ' The Nothing guard stops two Nothing references from matching the board field. A
             ' single-part document with no board component falls to the part-board branch.
             If objCurrentComponent Is objBoardComponent And Not objCurrentComponent Is Nothing Then
                 ComponentType = clsBaseComponent.ComponentType.Board
-                objOrigin = GetLargestBodyCoordinatesManually(objCurrentComponent)
+                dLargestBodyBox = GetLargestBodyCoordinatesManually(objCurrentComponent)
                 'check if Board has features with hole ccad data
                 If objBoardComponent.FeatureByName(clsOptions.Instance.GetCADFeatureName(clsBaseComponent.ComponentType.Hole).ToUpper) Is Nothing AndAlso _
                     objBoardComponent.FeatureByName(clsOptions.Instance.GetCADFeatureName(clsBaseComponent.ComponentType.Cutout).ToUpper) Is Nothing Then
@@ -47,9 +47,9 @@ Partial Public Class clsSWFunc
                 End If
             ElseIf IsAssy = False Then
                 'Using Part based Board's new "meeting pt" board alignment insertion style, it is possible to have a board which is not the
-                'assy level Board component. In this case handle the board as a part but OBJOrigin will now be required:
+                'assy level Board component. In this case handle the board as a part but dLargestBodyBox will now be required:
                 ComponentType = clsBaseComponent.ComponentType.Board
-                objOrigin = GetLargestBodyCoordinatesManually(objCurrentComponent)
+                dLargestBodyBox = GetLargestBodyCoordinatesManually(objCurrentComponent)
                 'check if Board has features with hole ccad data
                 If objSWModel.FeatureByName(clsOptions.Instance.GetCADFeatureName(clsBaseComponent.ComponentType.Hole).ToUpper) Is Nothing AndAlso _
                 objSWModel.FeatureByName(clsOptions.Instance.GetCADFeatureName(clsBaseComponent.ComponentType.Cutout).ToUpper) Is Nothing Then
@@ -88,9 +88,9 @@ Partial Public Class clsSWFunc
 
             If IsBoard = True Then
                 currentBoardAlignment = CptOrientation
-                GetZRange2(objCurrentComponent, ComponentType, IsAssy, ZMax, ZMin, objOrigin, currentBoardAlignment)
+                GetZRange2(objCurrentComponent, ComponentType, IsAssy, ZMax, ZMin, dLargestBodyBox, currentBoardAlignment)
             Else
-                GetZRange2(objCurrentComponent, ComponentType, IsAssy, ZMax, ZMin, objOrigin, 0)
+                GetZRange2(objCurrentComponent, ComponentType, IsAssy, ZMax, ZMin, dLargestBodyBox, 0)
             End If
             Dim ModeltoAssyAng As Double 'This angle returned is an accumulative one related to its library orientation definitions
 
@@ -110,12 +110,12 @@ Partial Public Class clsSWFunc
             ' range. Otherwise it means at least one outline segment.
             If Lightweight Then
                 If ZMax <> ZMin Then
-                    HolesAdded = True
+                    ShapeFound = True
                 End If
             Else
                 If Not objComponentLineSegs Is Nothing Then
                     If objComponentLineSegs.Length > 0 Then
-                        HolesAdded = True
+                        ShapeFound = True
                     End If
                 End If
             End If
@@ -135,9 +135,9 @@ Partial Public Class clsSWFunc
                 ModeltoAssyAng = ModeltoAssyRotation2(objCurrentComponent)
 
                 ModeltoGlobalCoords2(objCurrentComponent, CptX, CptY, 0, True)
-                objGeometries(Upperbound).Shape.Xpos = Math.Round(CptX, c)
-                objGeometries(Upperbound).Shape.Ypos = Math.Round(CptY, c)
-                objGeometries(Upperbound).Shape.Rotation = Math.Round(ModeltoAssyAng, c)
+                objGeometries(Upperbound).Shape.Xpos = Math.Round(CptX, xyDecimals)
+                objGeometries(Upperbound).Shape.Ypos = Math.Round(CptY, xyDecimals)
+                objGeometries(Upperbound).Shape.Rotation = Math.Round(ModeltoAssyAng, xyDecimals)
             End If
             ' Kept in fields so that later components can use the board's Z height range.
             If ComponentType = clsBaseComponent.ComponentType.Board Then
@@ -169,9 +169,9 @@ Partial Public Class clsSWFunc
                         objGeometries(Upperbound).ID = ComponentName
                     End If
                     objGeometries(Upperbound).Name = clsOptions.Instance.GetCADFeatureName(clsBaseComponent.ComponentType.Hole).ToUpper
-                    objGeometries(Upperbound).Shape.Xpos = Math.Round(CptX, c)
-                    objGeometries(Upperbound).Shape.Ypos = Math.Round(CptY, c)
-                    objGeometries(Upperbound).Shape.Rotation = Math.Round(ModeltoAssyAng, c)
+                    objGeometries(Upperbound).Shape.Xpos = Math.Round(CptX, xyDecimals)
+                    objGeometries(Upperbound).Shape.Ypos = Math.Round(CptY, xyDecimals)
+                    objGeometries(Upperbound).Shape.Rotation = Math.Round(ModeltoAssyAng, xyDecimals)
 
                     If Not objGeometries(Upperbound).Shape.Rotation = 0.0 Then
                         objGeometries(Upperbound).Shape.RotateExtrusions(objGeometries(Upperbound).Shape.Rotation)
@@ -182,9 +182,9 @@ Partial Public Class clsSWFunc
                 End If
             End If
 
-            ' HolesAdded means any shape data was found, not just holes. False gives message 609,
+            ' ShapeFound means any shape data was found, not just holes. False gives message 609,
             ' and any exception gives message 610.
-            If HolesAdded Then
+            If ShapeFound Then
                 Return True
             Else
                 RaiseEvent SendFeedback(clsLanguage.langStr(609, ComponentName), 0)
@@ -228,7 +228,7 @@ Partial Public Class clsSWFunc
             If ComponentName.Contains("/") Then StripSuffix(ComponentName, "/", ComponentName)
 
             While Not swFeat Is Nothing
-                Dim sTmp = swFeat.GetTypeName
+                Dim strFeatType = swFeat.GetTypeName
                 If Not swFeat.IsSuppressed Then
 
                     ' Only unsuppressed cuts whose name maps to a Board type are collected. Each
@@ -278,7 +278,7 @@ Partial Public Class clsSWFunc
 
     Private Sub UnSupressedFeatures(ByRef objCurrentComponent As Component2, ByRef swFeat As Feature, ByRef FeaturesList As List(Of String))
         Dim ComponentName As String
-        Dim ObjExtrFeature As Boolean = False
+        Dim BoardExtrusionFound As Boolean = False
 
         Try
             If Not GetActiveModelDoc2() Is Nothing Then
@@ -289,14 +289,14 @@ Partial Public Class clsSWFunc
             If ComponentName.Contains("/") Then StripSuffix(ComponentName, "/", ComponentName)
 
             While Not swFeat Is Nothing
-                Dim sTmp = swFeat.GetTypeName2
-                Select Case sTmp
+                Dim strFeatType = swFeat.GetTypeName2
+                Select Case strFeatType
                     Case "Extrusion", "Boss"
                         ' This flag is never cleared, so every feature after the first board
                         ' extrusion is eligible to be unsuppressed.
-                        If FeatureTypeFromName(swFeat.Name) = clsBaseComponent.ComponentType.Board Then ObjExtrFeature = True
+                        If FeatureTypeFromName(swFeat.Name) = clsBaseComponent.ComponentType.Board Then BoardExtrusionFound = True
                 End Select
-                If swFeat.IsSuppressed And ObjExtrFeature Then
+                If swFeat.IsSuppressed And BoardExtrusionFound Then
                     ' Only features that GetSilhouetteLineSegmentsForBoardOutline suppressed and
                     ' recorded are restored. Features the user suppressed stay suppressed.
                     If FeaturesList.Contains(swFeat.Name) Then
@@ -324,9 +324,9 @@ Partial Public Class clsSWFunc
 
             FeatChildren = swFeat.GetChildren
 
-            For intFeatureParentCount As Integer = 0 To swFeat.IGetChildCount - 1
+            For intChild As Integer = 0 To swFeat.IGetChildCount - 1
 
-                childFeature = FeatChildren(intFeatureParentCount)
+                childFeature = FeatChildren(intChild)
 
                 ' A child already suppressed (by the user, or with a feature recorded before) is
                 ' not recorded here, so the restore leaves the user's ones suppressed.
@@ -360,8 +360,8 @@ Partial Public Class clsSWFunc
                                                 Optional ByRef extrusionBoundsList As List(Of Double) = Nothing) As clsLineSegment()
 
         Dim ComponentName As String
-        Dim ObjExtrFeature As Boolean = False
-        Dim objBoard As clsLineSegment() = Nothing
+        Dim BoardExtrusionFound As Boolean = False
+        Dim objBoardLineSegs As clsLineSegment() = Nothing
 
         Try
 
@@ -373,13 +373,13 @@ Partial Public Class clsSWFunc
             If ComponentName.Contains("/") Then StripSuffix(ComponentName, "/", ComponentName)
 
             While Not swFeat Is Nothing
-                Dim sTmp = swFeat.GetTypeName2
+                Dim strFeatType = swFeat.GetTypeName2
                 Dim componentType As clsBaseComponent.ComponentType = FeatureTypeFromName(swFeat.Name)
 
-                Select Case sTmp
+                Select Case strFeatType
                     Case "Extrusion", "Boss"
                         If FeatureTypeFromName(swFeat.Name) = clsBaseComponent.ComponentType.Board Then
-                            ObjExtrFeature = True
+                            BoardExtrusionFound = True
                             Dim objBox As Object = Nothing
                             swFeat.GetBox(objBox)
 
@@ -399,11 +399,11 @@ Partial Public Class clsSWFunc
                 End Select
 
                 ' Nothing is suppressed until a board extrusion has been met in tree order,
-                ' because ObjExtrFeature stays True once set. Features named as Board, Hole or
+                ' because BoardExtrusionFound stays True once set. Features named as Board, Hole or
                 ' Cutout are kept, so only the board's own outline shape stays in the silhouette.
                 ' Every feature suppressed here is recorded, with its children that were not
                 ' already suppressed, so that UnSupressedFeatures can restore exactly those names.
-                If Not swFeat.IsSuppressed And ObjExtrFeature Then
+                If Not swFeat.IsSuppressed And BoardExtrusionFound Then
                     Select Case swFeat.GetTypeName
 
                         Case "Chamfer", "Fillet", "Extrusion", "Boss", "SMBaseFlange", "Cut", "RevCut"
@@ -427,15 +427,15 @@ Partial Public Class clsSWFunc
             End While
 
 
-            If ObjExtrFeature Then
-                objBoard = GetLineSegmentsFromComponent(GetComponentOrientation(objCurrentComponent, True), objCurrentComponent, Nothing, Nothing)
+            If BoardExtrusionFound Then
+                objBoardLineSegs = GetLineSegmentsFromComponent(GetComponentOrientation(objCurrentComponent, True), objCurrentComponent, Nothing, Nothing)
 
             End If
 
         Catch
         End Try
 
-        Return objBoard
+        Return objBoardLineSegs
 
     End Function
 
