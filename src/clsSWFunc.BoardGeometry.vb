@@ -23,7 +23,7 @@ Partial Public Class clsSWFunc
         Dim objFeatMgr As FeatureManager
 
         Dim ExtrusionLineSegList As New Dictionary(Of String, clsLineSegment())
-        Dim AdjustChamferOrFilletLineSegList As New Dictionary(Of String, clsLineSegment())
+        Dim CutLineSegList As New Dictionary(Of String, clsLineSegment())
         Dim ExtrusionReferences As New Dictionary(Of String, Double())
 
         Dim ExtrusionLineSegs() As clsLineSegment
@@ -32,7 +32,7 @@ Partial Public Class clsSWFunc
 
         Dim ComponentName As String
 
-        Dim swTemp As Feature
+        Dim swParentFeat As Feature
         Dim swSketch As Sketch
 
         Dim compType As clsBaseComponent.ComponentType
@@ -105,12 +105,12 @@ Partial Public Class clsSWFunc
                                 ExtrusionReferences.Add(swFeat.Name, dblZValues)
 
                                 'Get the sketch that defines the extrusion
-                                swTemp = swFeat.GetParents()(0)
+                                swParentFeat = swFeat.GetParents()(0)
 
                                 ' The first parent is normally the sketch. If it cannot give a
                                 ' sketch, the feature's own specific feature is used instead.
                                 Try
-                                    swSketch = swTemp.GetSpecificFeature2()
+                                    swSketch = swParentFeat.GetSpecificFeature2()
                                 Catch ex As Exception
                                     swSketch = swFeat.GetSpecificFeature2()
                                 End Try
@@ -151,7 +151,7 @@ Partial Public Class clsSWFunc
 
                                 'Roll back the model temporarily for selecting the fillet line segments that will be removed from the outline
                                 'and holes replaced with larger fillted ones.
-                                If objFeatMgr IsNot Nothing Then objFeatMgr.EditRollback(4, swFeat.Name)
+                                If objFeatMgr IsNot Nothing Then objFeatMgr.EditRollback(swMoveRollbackBarTo_e.swMoveRollbackBarTo_AfterFeature, swFeat.Name)
 
                                 ' The rollback above stays in effect while later features are
                                 ' read. Only the call after the loop moves the bar back to after
@@ -213,7 +213,7 @@ Partial Public Class clsSWFunc
 
                             End If
 
-                        ' Board cuts go into the fillet/chamfer list. Each one becomes a separate
+                        ' Board cuts go into CutLineSegList. Each one becomes a separate
                         ' record carrying its own height range.
                         Case "Cut"
 
@@ -230,14 +230,14 @@ Partial Public Class clsSWFunc
                                 ExtrusionReferences.Add(swFeat.Name, dblCutZValues)
 
                                 'Get the sketch that defines the cut
-                                swTemp = swFeat.GetParents()(0)
-                                swSketch = swTemp.GetSpecificFeature2()
+                                swParentFeat = swFeat.GetParents()(0)
+                                swSketch = swParentFeat.GetSpecificFeature2()
 
                                 Dim CutLineSegs() As clsLineSegment = GetLineSegmentsFromSketch(swSketch, objCurrentComponent, IsAssy)
                                 If CutLineSegs Is Nothing Then Exit Select
 
-                                If Not AdjustChamferOrFilletLineSegList.ContainsKey(swFeat.Name) And CutLineSegs.Length > 0 Then
-                                    AdjustChamferOrFilletLineSegList.Add(swFeat.Name, CutLineSegs)
+                                If Not CutLineSegList.ContainsKey(swFeat.Name) And CutLineSegs.Length > 0 Then
+                                    CutLineSegList.Add(swFeat.Name, CutLineSegs)
                                 End If
 
                             End If
@@ -317,9 +317,9 @@ Partial Public Class clsSWFunc
             End If
 
             ' Add any line sgments from cuts to the component array
-            If AdjustChamferOrFilletLineSegList IsNot Nothing Then
+            If CutLineSegList IsNot Nothing Then
 
-                For Each kvPair As KeyValuePair(Of String, clsLineSegment()) In AdjustChamferOrFilletLineSegList
+                For Each kvPair As KeyValuePair(Of String, clsLineSegment()) In CutLineSegList
 
                     ReDim Preserve objComponents(intComponent)
 
