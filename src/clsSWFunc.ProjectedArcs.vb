@@ -25,68 +25,67 @@ Partial Public Class clsSWFunc
     ''' loop and returns True.
     ''' </summary>
     Private Function IsProjectedArcALine(ByVal PointsIn As Object, ByVal Orientation As Byte) As Boolean
-        Dim Point1 As Double
-        Dim Point2 As Double
-        Dim Point3 As Double
-        Dim Point4 As Double
-        Dim Point5 As Double
-        Dim Point6 As Double
+        Dim x1 As Double
+        Dim y1 As Double
+        Dim x2 As Double
+        Dim y2 As Double
+        Dim x3 As Double
+        Dim y3 As Double
         Dim c As Integer
-        Dim d As Double
-        Dim x As Double
+        Dim dLengths As Double
+        Dim dCross As Double
         Dim i As Integer
 
-        Dim ArcPoints As Integer
+        Dim nValues As Integer
         Dim Coordinates As Integer
         Dim RoundDigital As Integer = 6
 
-        ArcPoints = UBound(PointsIn) + 1
+        nValues = UBound(PointsIn) + 1
 
         ' Each pass takes points i, i+3 and i+6, then the next pass starts at the middle point, so
         ' every adjacent pair of segments is compared.
-        For i = 0 To ArcPoints - 9 Step 3
+        For i = 0 To nValues - 9 Step 3
 
-Step1:
             Select Case Orientation
                 Case Is = 1
-                    Point1 = PointsIn(i + 0)
-                    Point2 = PointsIn(i + 1)
+                    x1 = PointsIn(i + 0)
+                    y1 = PointsIn(i + 1)
 
-                    Point3 = PointsIn(i + 3)
-                    Point4 = PointsIn(i + 4)
+                    x2 = PointsIn(i + 3)
+                    y2 = PointsIn(i + 4)
 
-                    Point5 = PointsIn(i + 6)
-                    Point6 = PointsIn(i + 7)
+                    x3 = PointsIn(i + 6)
+                    y3 = PointsIn(i + 7)
 
                 Case Is = 2
-                    Point1 = PointsIn(i + 0)
-                    Point2 = PointsIn(i + 2)
+                    x1 = PointsIn(i + 0)
+                    y1 = PointsIn(i + 2)
 
-                    Point3 = PointsIn(i + 3)
-                    Point4 = PointsIn(i + 5)
+                    x2 = PointsIn(i + 3)
+                    y2 = PointsIn(i + 5)
 
-                    Point5 = PointsIn(i + 6)
-                    Point6 = PointsIn(i + 8)
+                    x3 = PointsIn(i + 6)
+                    y3 = PointsIn(i + 8)
 
                 Case Is = 3
-                    Point1 = PointsIn(i + 1)
-                    Point2 = PointsIn(i + 2)
+                    x1 = PointsIn(i + 1)
+                    y1 = PointsIn(i + 2)
 
-                    Point3 = PointsIn(i + 4)
-                    Point4 = PointsIn(i + 5)
+                    x2 = PointsIn(i + 4)
+                    y2 = PointsIn(i + 5)
 
-                    Point5 = PointsIn(i + 7)
-                    Point6 = PointsIn(i + 8)
+                    x3 = PointsIn(i + 7)
+                    y3 = PointsIn(i + 8)
             End Select
 
             ' The two segments lie on one line when the sine of the turn between them, their
             ' cross product over both lengths, is within 1E-6 (RoundDigital places). The points are
             ' taken unrounded, so collinear points give the same direction however close they
             ' are, and a vertical segment needs no slope. Coincident points keep the arc.
-            x = (Point3 - Point1) * (Point6 - Point4) - (Point4 - Point2) * (Point5 - Point3)
-            d = Sqrt(((Point3 - Point1) ^ 2 + (Point4 - Point2) ^ 2) * ((Point5 - Point3) ^ 2 + (Point6 - Point4) ^ 2))
+            dCross = (x2 - x1) * (y3 - y2) - (y2 - y1) * (x3 - x2)
+            dLengths = Sqrt(((x2 - x1) ^ 2 + (y2 - y1) ^ 2) * ((x3 - x2) ^ 2 + (y3 - y2) ^ 2))
 
-            If Abs(x) > d * 10 ^ -RoundDigital Or d = 0 Then
+            If Abs(dCross) > dLengths * 10 ^ -RoundDigital Or dLengths = 0 Then
                 IsProjectedArcALine = False
                 Exit Function
             End If
