@@ -33,71 +33,71 @@ Partial Public Class clsSWFunc
         Dim boolZNegative As Boolean
 
         Dim vCircleParams As Object
-        Dim otl1 As New cwUDTDEF.clsLineSegment
+        Dim objSegment As New cwUDTDEF.clsLineSegment
         Try
             'Get End Params
-            CType(swCurve, ICurve).GetEndParams(dStartParam, dEndParam, bClosed, bPeriodic)
+            swCurve.GetEndParams(dStartParam, dEndParam, bClosed, bPeriodic)
 
             'Get Point Coordinates
-            dStartPoint = CType(swCurve, ICurve).Evaluate(dStartParam)
-            dEndPoint = CType(swCurve, ICurve).Evaluate(dEndParam)
+            dStartPoint = swCurve.Evaluate(dStartParam)
+            dEndPoint = swCurve.Evaluate(dEndParam)
 
             Select Case Orientation
                 Case 1
-                    otl1.x1 = CDbl(dStartPoint(0))
-                    otl1.y1 = CDbl(dStartPoint(1))
+                    objSegment.x1 = CDbl(dStartPoint(0))
+                    objSegment.y1 = CDbl(dStartPoint(1))
 
-                    otl1.x2 = CDbl(dEndPoint(0))
-                    otl1.y2 = CDbl(dEndPoint(1))
+                    objSegment.x2 = CDbl(dEndPoint(0))
+                    objSegment.y2 = CDbl(dEndPoint(1))
 
                 Case 2
-                    otl1.x1 = CDbl(dStartPoint(0))
-                    otl1.y1 = CDbl(-dStartPoint(2))
+                    objSegment.x1 = CDbl(dStartPoint(0))
+                    objSegment.y1 = CDbl(-dStartPoint(2))
 
-                    otl1.x2 = CDbl(dEndPoint(0))
-                    otl1.y2 = CDbl(-dEndPoint(2))
+                    objSegment.x2 = CDbl(dEndPoint(0))
+                    objSegment.y2 = CDbl(-dEndPoint(2))
 
                 Case 3
-                    otl1.x1 = CDbl(-dStartPoint(2))
-                    otl1.y1 = CDbl(dStartPoint(1))
+                    objSegment.x1 = CDbl(-dStartPoint(2))
+                    objSegment.y1 = CDbl(dStartPoint(1))
 
-                    otl1.x2 = CDbl(-dEndPoint(2))
-                    otl1.y2 = CDbl(dEndPoint(1))
+                    objSegment.x2 = CDbl(-dEndPoint(2))
+                    objSegment.y2 = CDbl(dEndPoint(1))
 
                 Case 4
-                    otl1.x1 = CDbl(-dStartPoint(0))
-                    otl1.y1 = CDbl(dStartPoint(1))
+                    objSegment.x1 = CDbl(-dStartPoint(0))
+                    objSegment.y1 = CDbl(dStartPoint(1))
 
-                    otl1.x2 = CDbl(-dEndPoint(0))
-                    otl1.y2 = CDbl(dEndPoint(1))
+                    objSegment.x2 = CDbl(-dEndPoint(0))
+                    objSegment.y2 = CDbl(dEndPoint(1))
 
                 Case 5
-                    otl1.x1 = CDbl(-dStartPoint(0))
-                    otl1.y1 = CDbl(-dStartPoint(2))
+                    objSegment.x1 = CDbl(-dStartPoint(0))
+                    objSegment.y1 = CDbl(-dStartPoint(2))
 
-                    otl1.x2 = CDbl(-dEndPoint(0))
-                    otl1.y2 = CDbl(-dEndPoint(2))
+                    objSegment.x2 = CDbl(-dEndPoint(0))
+                    objSegment.y2 = CDbl(-dEndPoint(2))
 
                 Case 6
-                    otl1.x1 = CDbl(dStartPoint(2))
-                    otl1.y1 = CDbl(dStartPoint(1))
+                    objSegment.x1 = CDbl(dStartPoint(2))
+                    objSegment.y1 = CDbl(dStartPoint(1))
 
-                    otl1.x2 = CDbl(dEndPoint(2))
-                    otl1.y2 = CDbl(dEndPoint(1))
+                    objSegment.x2 = CDbl(dEndPoint(2))
+                    objSegment.y2 = CDbl(dEndPoint(1))
             End Select
 
             ' Curve identities other than those handled leave segType at its default and keep only
             ' the projected endpoints.
-            Select Case CType(swCurve, ICurve).Identity
+            Select Case swCurve.Identity
                 Case 3001
 ' Reached by falling through from case 3001 or by GoTo from arcSeg when the arc projects edge-on.
 ' Either way the endpoints already set above are kept as the line's ends.
 lineSeg:
-                    otl1.segType = cwUDTDEF.clsLineSegment.enumsegType.Line
-                    otl1.IncludeAngle = 0
+                    objSegment.segType = cwUDTDEF.clsLineSegment.enumsegType.Line
+                    objSegment.IncludeAngle = 0
 
                 Case 3002
-                    If CType(swCurve, ICurve).IsBcurve Then
+                    If swCurve.IsBcurve Then
                         ' A B-curve circle leaves segType at its default and keeps only the
                         ' projected endpoints.
                         Exit Select
@@ -110,57 +110,57 @@ lineSeg:
                     End If
 
                     'clean up start and end points, starting at XY origin
-                    otl1.x2 = 0
-                    otl1.y2 = 0
-                    otl1.IncludeAngle = 360
+                    objSegment.x2 = 0
+                    objSegment.y2 = 0
+                    objSegment.IncludeAngle = 360
 
-                    otl1.segType = cwUDTDEF.clsLineSegment.enumsegType.Circle
+                    objSegment.segType = cwUDTDEF.clsLineSegment.enumsegType.Circle
 
-                    vCircleParams = CType(swCurve, ICurve).CircleParams
+                    vCircleParams = swCurve.CircleParams
                     ' Index 6 is taken as the radius in metres. The diameter is scaled to
                     ' millimetres here and not again below, so a radius of 0.005 gives 10.
-                    otl1.Diameter = (vCircleParams(6) * 2) * 1000
+                    objSegment.Diameter = (vCircleParams(6) * 2) * 1000
 
                     Select Case Orientation
                         Case 1
-                            otl1.x1 = CDbl(vCircleParams(0))
-                            otl1.y1 = CDbl(vCircleParams(1))
+                            objSegment.x1 = CDbl(vCircleParams(0))
+                            objSegment.y1 = CDbl(vCircleParams(1))
 
                         Case 2
-                            otl1.x1 = CDbl(vCircleParams(0))
-                            otl1.y1 = CDbl(-vCircleParams(2))
+                            objSegment.x1 = CDbl(vCircleParams(0))
+                            objSegment.y1 = CDbl(-vCircleParams(2))
 
                         Case 3
-                            otl1.x1 = CDbl(-vCircleParams(2))
-                            otl1.y1 = CDbl(vCircleParams(1))
+                            objSegment.x1 = CDbl(-vCircleParams(2))
+                            objSegment.y1 = CDbl(vCircleParams(1))
 
                         Case 4
-                            otl1.x1 = CDbl(-vCircleParams(0))
-                            otl1.y1 = CDbl(vCircleParams(1))
+                            objSegment.x1 = CDbl(-vCircleParams(0))
+                            objSegment.y1 = CDbl(vCircleParams(1))
 
                         Case 5
-                            otl1.x1 = CDbl(-vCircleParams(0))
-                            otl1.y1 = CDbl(-vCircleParams(2))
+                            objSegment.x1 = CDbl(-vCircleParams(0))
+                            objSegment.y1 = CDbl(-vCircleParams(2))
 
                         Case 6
-                            otl1.x1 = CDbl(vCircleParams(2))
-                            otl1.y1 = CDbl(vCircleParams(1))
+                            objSegment.x1 = CDbl(vCircleParams(2))
+                            objSegment.y1 = CDbl(vCircleParams(1))
                     End Select
 
                 Case 3006
 arcSeg:
                     'NOTE: Splines should at least have 6 points. do not do this to fix splines.
                     Dim tessPts As Object
-                    tessPts = CType(swCurve, ICurve).GetTessPts(RES, ANG_RES, dStartPoint, dEndPoint)
+                    tessPts = swCurve.GetTessPts(RES, ANG_RES, dStartPoint, dEndPoint)
                     ' An arc seen edge-on in this view projects to a straight line, so it is
                     ' emitted as a line between its endpoints.
                     If IsProjectedArcALine(tessPts, Orientation) Then
                         GoTo lineSeg
                     End If
 
-                    otl1.segType = cwUDTDEF.clsLineSegment.enumsegType.Arc
+                    objSegment.segType = cwUDTDEF.clsLineSegment.enumsegType.Arc
 
-                    vCircleParams = CType(swCurve, ICurve).CircleParams
+                    vCircleParams = swCurve.CircleParams
                     Select Case Orientation
                         Case 1
                             ' This takes the circle axis component along the view direction. Only
@@ -172,9 +172,9 @@ arcSeg:
                                 boolZNegative = False
                             End If
 
-                            dAngle = otl1.CalcIncludeAngle(CDbl(vCircleParams(0)), CDbl(vCircleParams(1)), boolZNegative)
+                            dAngle = objSegment.CalcIncludeAngle(CDbl(vCircleParams(0)), CDbl(vCircleParams(1)), boolZNegative)
 
-                            otl1.IncludeAngle = dAngle
+                            objSegment.IncludeAngle = dAngle
 
                         Case 2 'XZ
                             If vCircleParams(4) = 1 Then
@@ -183,9 +183,9 @@ arcSeg:
                                 boolZNegative = False
                             End If
 
-                            dAngle = otl1.CalcIncludeAngle(CDbl(vCircleParams(0)), CDbl(-vCircleParams(2)), boolZNegative)
+                            dAngle = objSegment.CalcIncludeAngle(CDbl(vCircleParams(0)), CDbl(-vCircleParams(2)), boolZNegative)
 
-                            otl1.IncludeAngle = dAngle
+                            objSegment.IncludeAngle = dAngle
 
                         Case 3
                             If vCircleParams(3) = 1 Then
@@ -194,9 +194,9 @@ arcSeg:
                                 boolZNegative = False
                             End If
 
-                            dAngle = otl1.CalcIncludeAngle(CDbl(-vCircleParams(2)), CDbl(vCircleParams(1)), boolZNegative)
+                            dAngle = objSegment.CalcIncludeAngle(CDbl(-vCircleParams(2)), CDbl(vCircleParams(1)), boolZNegative)
 
-                            otl1.IncludeAngle = dAngle
+                            objSegment.IncludeAngle = dAngle
 
                         Case 4
                             If vCircleParams(5) = 1 Then
@@ -205,9 +205,9 @@ arcSeg:
                                 boolZNegative = True
                             End If
 
-                            dAngle = otl1.CalcIncludeAngle(CDbl(-vCircleParams(0)), CDbl(vCircleParams(1)), boolZNegative)
+                            dAngle = objSegment.CalcIncludeAngle(CDbl(-vCircleParams(0)), CDbl(vCircleParams(1)), boolZNegative)
 
-                            otl1.IncludeAngle = dAngle
+                            objSegment.IncludeAngle = dAngle
 
                         Case 5
                             If vCircleParams(4) = 1 Then
@@ -216,9 +216,9 @@ arcSeg:
                                 boolZNegative = True
                             End If
 
-                            dAngle = otl1.CalcIncludeAngle(CDbl(-vCircleParams(0)), CDbl(-vCircleParams(2)), boolZNegative)
+                            dAngle = objSegment.CalcIncludeAngle(CDbl(-vCircleParams(0)), CDbl(-vCircleParams(2)), boolZNegative)
 
-                            otl1.IncludeAngle = dAngle
+                            objSegment.IncludeAngle = dAngle
 
                         Case 6
                             If vCircleParams(3) = 1 Then
@@ -227,25 +227,25 @@ arcSeg:
                                 boolZNegative = True
                             End If
 
-                            dAngle = otl1.CalcIncludeAngle(CDbl(vCircleParams(2)), CDbl(vCircleParams(1)), boolZNegative)
+                            dAngle = objSegment.CalcIncludeAngle(CDbl(vCircleParams(2)), CDbl(vCircleParams(1)), boolZNegative)
 
-                            otl1.IncludeAngle = dAngle
+                            objSegment.IncludeAngle = dAngle
 
                     End Select
             End Select
 
             ' Metres to millimetres, e.g. 0.025 becomes 25. For circles this scales the centre.
-            otl1.x1 *= 1000
-            otl1.y1 *= 1000
-            otl1.x2 *= 1000
-            otl1.y2 *= 1000
+            objSegment.x1 *= 1000
+            objSegment.y1 *= 1000
+            objSegment.x2 *= 1000
+            objSegment.y2 *= 1000
 
-            Return otl1
+            Return objSegment
 
         Catch ex As Exception
             ' On any exception the partly filled segment is returned. If the error came before the
             ' scaling, its values are still in metres.
-            Return otl1
+            Return objSegment
         End Try
     End Function
 
@@ -264,34 +264,33 @@ arcSeg:
     Optional ByRef objHoles As cwUDTDEF.clsLineSegment() = Nothing
     ) As cwUDTDEF.clsLineSegment()
 
-        Dim objotl As clsOutline = Nothing
+        Dim objOutline As clsOutline = Nothing
 
         Dim swMathUtility As MathUtility
         Dim modeler As Modeler
         Dim swPartComp As Component2 = Nothing
         Dim otlColl As New OutlineHashtable
 
-        Dim rBody() As DispatchWrapper
+        Dim bodyWrappers() As DispatchWrapper
 
-        Dim swFaces As PartDoc
+        Dim swPart As PartDoc
         Dim arrBodies As Object
 
-        Dim bCurves As Object() = Nothing 'Array of Curve objects
-        Dim bEntities As Object() = Nothing 'Array of Entity Objects
-        Dim bEdgeInds As Double() = Nothing
+        Dim arrCurves As Object() = Nothing 'Array of Curve objects
+        Dim arrEntities As Object() = Nothing 'Array of Entity Objects
+        Dim arrLoopIndices As Double() = Nothing
 
         Dim Res As Double = 0.00001
         Dim lindex As Long
-        Dim lRowUbound As Long
-        Dim lcount As Long
+        Dim lCurveCount As Long
+        Dim lCurve As Long
 
-        Dim sCurve As clsSWFunc.clsOutlineCurve
+        Dim objCurve As clsSWFunc.clsOutlineCurve
         Dim prevIndex As Long = -1
 
         Dim i As Long
         Dim swEdge As Edge
         Dim swFace As Face2
-        Dim varNormalDirection As Object
         Dim arrDirection(2) As Double
 
         modeler = objSWApp.GetModeler
@@ -317,16 +316,15 @@ arcSeg:
                 arrDirection(1) = 0
                 arrDirection(2) = 0
         End Select
-        varNormalDirection = arrDirection
-        Dim DirVector As MathVector = swMathUtility.CreateVector(varNormalDirection)
+        Dim DirVector As MathVector = swMathUtility.CreateVector(arrDirection)
 
         'Get Outline(s)
         If swBody Is Nothing Then
             If swPartComp IsNot Nothing Then
                 arrBodies = swPartComp.GetBodies2(-1)
             Else
-                swFaces = objSWApp.ActiveDoc
-                arrBodies = swFaces.GetBodies2(-1, True)
+                swPart = objSWApp.ActiveDoc
+                arrBodies = swPart.GetBodies2(-1, True)
             End If
         Else
             Dim bodyArray(0) As Body2
@@ -338,58 +336,58 @@ arcSeg:
 
         ' The bodies are wrapped so that COM marshals the array as IDispatch objects to
         ' GetBodyOutline.
-        ReDim rBody(UBound(arrBodies))
+        ReDim bodyWrappers(UBound(arrBodies))
 
         For i = LBound(arrBodies) To UBound(arrBodies)
-            rBody(i) = New DispatchWrapper(arrBodies(i))
+            bodyWrappers(i) = New DispatchWrapper(arrBodies(i))
         Next i
 
 
-        lRowUbound = modeler.GetBodyOutline(rBody,
+        lCurveCount = modeler.GetBodyOutline(bodyWrappers,
                                                DirVector,
                                                Res,
-                                               bCurves,
-                                               bEntities,
-                                               bEdgeInds)
+                                               arrCurves,
+                                               arrEntities,
+                                               arrLoopIndices)
 
-        If lRowUbound > 0 Then
+        If lCurveCount > 0 Then
 
             'Add Each Curve to outline
-            For lcount = 0 To lRowUbound - 1
-                ' bEdgeInds gives the outline loop each curve belongs to. A new outline starts
+            For lCurve = 0 To lCurveCount - 1
+                ' arrLoopIndices gives the outline loop each curve belongs to. A new outline starts
                 ' only when the index changes, so curves of one loop must arrive together.
-                lindex = bEdgeInds(lcount)
+                lindex = arrLoopIndices(lCurve)
 
                 'Add New Outline if Index changes
                 If lindex <> prevIndex Then
                     prevIndex = lindex
-                    objotl = New clsOutline(Orientation)
-                    objotl.lIndex = lindex
-                    otlColl.Add(lindex, objotl)
+                    objOutline = New clsOutline(Orientation)
+                    objOutline.lIndex = lindex
+                    otlColl.Add(lindex, objOutline)
                 End If
 
 
-                sCurve = New clsOutlineCurve
-                sCurve.swCurve = bCurves(lcount)
-                sCurve.swEntity = bEntities(lcount)
+                objCurve = New clsOutlineCurve
+                objCurve.swCurve = arrCurves(lCurve)
+                objCurve.swEntity = arrEntities(lCurve)
 
                 'ADD SELECT TYPE AS EDGE OR FACE
                 On Error Resume Next
                 swEdge = Nothing
-                swEdge = CType(bEntities(lcount), Edge)
+                swEdge = CType(arrEntities(lCurve), Edge)
                 If swEdge IsNot Nothing Then
-                    sCurve.nType = swSelectType_e.swSelEDGES
+                    objCurve.nType = swSelectType_e.swSelEDGES
                 End If
 
                 On Error Resume Next
                 swFace = Nothing
-                swFace = CType(bEntities(lcount), Face2)
+                swFace = CType(arrEntities(lCurve), Face2)
                 If swFace IsNot Nothing Then
-                    sCurve.nType = swSelectType_e.swSelFACES
+                    objCurve.nType = swSelectType_e.swSelFACES
                 End If
 
-                objotl.AddCurve(sCurve, sCurve)
-            Next lcount
+                objOutline.AddCurve(objCurve, objCurve)
+            Next lCurve
         End If
 
         Return GetLineSegmentsFromOutlines(otlColl, True, Orientation, objComponent, objHoles)
@@ -413,13 +411,13 @@ arcSeg:
         End If
 
         Select Case orientation
-            Case 3, 6
+            Case eASSYAlignment.eBOARDALIGNX, eASSYAlignment.eBOARDALIGNXFLIPPED
                 Return Math.Abs(boundingBox(2) - boundingBox(5)) * Math.Abs(boundingBox(1) - boundingBox(4))
 
-            Case 2, 5
+            Case eASSYAlignment.eBOARDALIGNY, eASSYAlignment.eBOARDALIGNYFLIPPED
                 Return Math.Abs(boundingBox(0) - boundingBox(3)) * Math.Abs(boundingBox(2) - boundingBox(5))
 
-            Case 1, 4
+            Case eASSYAlignment.eA90DegreeRotation, eASSYAlignment.eA90DegreeRotationFLIPPED
                 Return Math.Abs(boundingBox(0) - boundingBox(3)) * Math.Abs(boundingBox(1) - boundingBox(4))
 
             Case Else
