@@ -9,20 +9,20 @@ Partial Public Class clsSWFunc
     'Return largest body by bounding box area by 2 principle orietation on respect to "AssyAligment" for a ModelDoc2 object
     Private Function GetLargestBodyByExtents(ByVal comp As Component2) As Body2
 
-        Dim IBody As Object = Nothing
+        Dim arrBodies As Object = Nothing
         Dim objLargestBody As Body2 = Nothing
 
         If comp IsNot Nothing Then
-            IBody = comp.GetBodies2(-1)
+            arrBodies = comp.GetBodies2(-1)
         ElseIf objSWModel.GetType = swDocumentTypes_e.swDocPART Then
-            IBody = CType(objSWModel, PartDoc).GetBodies2(-1, True)
+            arrBodies = CType(objSWModel, PartDoc).GetBodies2(-1, True)
         End If
 
         Dim BoundingBoxArea, MaxBodyArea As Double
 
-        If IBody IsNot Nothing Then
+        If arrBodies IsNot Nothing Then
 
-            For Each objBody As Body2 In IBody
+            For Each objBody As Body2 In arrBodies
 
                 'Find bounding boxes for each body:  xmin, ymin, zmin, xmax, ymax, zmax
                 BoundingBoxArea = GetBoundingBoxAreaByOrientation(objBody.GetBodyBox, AssyAlignment)
@@ -52,14 +52,14 @@ Partial Public Class clsSWFunc
         Dim z As Double = CoordsStart(2)
 
         Select Case AssyAlignment
-            Case 1 'Horizontal (top plane is feature plane and slot direction is defined with respect to this plane.d  SLot direction = postive entity angle
+            Case eASSYAlignment.eA90DegreeRotation 'Horizontal (top plane is feature plane and slot direction is defined with respect to this plane.d  SLot direction = postive entity angle
 
                 CoordsStart(0) = x
                 CoordsStart(1) = y
                 CoordsStart(2) = z
 
             ' With alignment 2, (1, 2, 3) becomes (1, -3, -2).
-            Case 2 'right plane  SLot direction = -1 * postive entity angle
+            Case eASSYAlignment.eBOARDALIGNY 'right plane  SLot direction = -1 * postive entity angle
 
                 CoordsStart(0) = x
                 CoordsStart(1) = -z
@@ -136,11 +136,11 @@ Partial Public Class clsSWFunc
             'Get the feature transform
             If TypeOf objFeatureDefinition Is SolidWorks.Interop.sldworks.CircularPatternFeatureData Then
                 Dim swCPFD As SolidWorks.Interop.sldworks.CircularPatternFeatureData = objFeatureDefinition
-                Dim myArr() As Integer = swCPFD.SkippedItemArray
-                Dim iCount = swCPFD.GetSkippedItemCount()
+                Dim skippedItems() As Integer = swCPFD.SkippedItemArray
+                Dim nSkipped = swCPFD.GetSkippedItemCount()
 
                 ' Each skipped instance gets no segment and leaves Index unchanged.
-                If iCount > 0 AndAlso Array.IndexOf(myArr, j) >= 0 Then Continue For
+                If nSkipped > 0 AndAlso Array.IndexOf(skippedItems, j) >= 0 Then Continue For
 
                 objFeatureTransform = swCPFD.GetTransform(j)
 
@@ -148,11 +148,11 @@ Partial Public Class clsSWFunc
 
             If TypeOf objFeatureDefinition Is SolidWorks.Interop.sldworks.LinearPatternFeatureData Then
                 Dim swLPFD As SolidWorks.Interop.sldworks.LinearPatternFeatureData = objFeatureDefinition
-                Dim myArr() As Integer = swLPFD.SkippedItemArray
-                Dim iCount = swLPFD.GetSkippedItemCount()
+                Dim skippedItems() As Integer = swLPFD.SkippedItemArray
+                Dim nSkipped = swLPFD.GetSkippedItemCount()
                 swLPFD.PropagateVisualProperty = True
 
-                If iCount > 0 AndAlso Array.IndexOf(myArr, j) >= 0 Then Continue For
+                If nSkipped > 0 AndAlso Array.IndexOf(skippedItems, j) >= 0 Then Continue For
 
                 objFeatureTransform = swLPFD.GetTransform(j)
 
@@ -160,9 +160,9 @@ Partial Public Class clsSWFunc
 
             If TypeOf objFeatureDefinition Is SolidWorks.Interop.sldworks.CurveDrivenPatternFeatureData Then
                 Dim swCDPFD As SolidWorks.Interop.sldworks.CurveDrivenPatternFeatureData = objFeatureDefinition
-                Dim myArr() As Integer = swCDPFD.SkippedItemArray
-                Dim iCount = swCDPFD.GetSkippedItemCount()
-                If iCount > 0 AndAlso Array.IndexOf(myArr, j) >= 0 Then Continue For
+                Dim skippedItems() As Integer = swCDPFD.SkippedItemArray
+                Dim nSkipped = swCDPFD.GetSkippedItemCount()
+                If nSkipped > 0 AndAlso Array.IndexOf(skippedItems, j) >= 0 Then Continue For
 
                 objFeatureTransform = swCDPFD.GetTransform(j)
 
@@ -390,13 +390,13 @@ Partial Public Class clsSWFunc
                         ' Direction comes from the sign of the axis component normal to the chosen
                         ' plane: Z for 1, Y for 2, X otherwise. A positive sign means
                         ' anticlockwise.
-                        If AssyAlignment = 1 Then
+                        If AssyAlignment = eASSYAlignment.eA90DegreeRotation Then
                             If circPar(5) > 0 Then
                                 Anticlockwise = True
                             Else
                                 Anticlockwise = False
                             End If
-                        ElseIf AssyAlignment = 2 Then
+                        ElseIf AssyAlignment = eASSYAlignment.eBOARDALIGNY Then
 
                             If circPar(4) > 0 Then
                                 Anticlockwise = True
@@ -439,7 +439,7 @@ Partial Public Class clsSWFunc
         Dim swedges As Object
         Dim objArr() As cwUDTDEF.clsLineSegment = Nothing
 
-        Dim diameter As Double
+        Dim radius As Double
         Dim startPt As Point
         Dim EndPt As Point
         Dim centerPt As Point
@@ -460,14 +460,14 @@ Partial Public Class clsSWFunc
 
             swedges = swface.GetEdges()
 
-            ' Only the points are reset for each face. IsArc, diameter and Anticlockwise carry
+            ' Only the points are reset for each face. IsArc, radius and Anticlockwise carry
             ' over from the previous face whenever no edge sets them.
             startPt = New Point(0, 0)
             EndPt = New Point(0, 0)
             centerPt = New Point(0, 0)
 
             'Get circles parameters from edges'
-            GetStartEndPtsFromEdges(swedges, startPt, EndPt, centerPt, IsArc, diameter, Anticlockwise)
+            GetStartEndPtsFromEdges(swedges, startPt, EndPt, centerPt, IsArc, radius, Anticlockwise)
 
             slotDirection = Anticlockwise
 
@@ -490,9 +490,9 @@ Partial Public Class clsSWFunc
 
                 objLineSegment.segType = clsLineSegment.enumsegType.ftypearc
 
-                ' The value returned in diameter is a radius in millimetres, so it is doubled. A
+                ' The value returned in radius is in millimetres, so it is doubled. A
                 ' radius of 2.5 gives 5.
-                objLineSegment.Diameter = diameter * 2
+                objLineSegment.Diameter = radius * 2
 
                 ' Rounding to 4 places lets the exact 360 and 0 comparisons below match.
                 objLineSegment.IncludeAngle = Math.Round(objLineSegment.CalcIncludeAngle(centerPt.X, centerPt.Y, Anticlockwise), roundOff)
@@ -605,7 +605,7 @@ Partial Public Class clsSWFunc
         Dim objArr() As cwUDTDEF.clsLineSegment = Nothing
         Dim startPt As Point
 
-        Dim diameter As Double
+        Dim radius As Double
         Dim index As Integer = 0
 
         nface = swFeature.GetFaceCount()
@@ -618,8 +618,8 @@ Partial Public Class clsSWFunc
             'Get circles parameters from edges'
             startPt = New Point(0, 0)
 
-            ' diameter is not reset between faces.
-            GetCircleParamsFromEdges(swedges, startPt, diameter)
+            ' radius is not reset between faces.
+            GetCircleParamsFromEdges(swedges, startPt, radius)
 
             Dim IsExist As Boolean = False
             Dim objLineSegment As cwUDTDEF.clsLineSegment
@@ -646,7 +646,7 @@ Partial Public Class clsSWFunc
                 objLineSegment.x1 = startPt.X
                 objLineSegment.y1 = startPt.Y
                 ' The value from GetCircleParamsFromEdges is doubled to give the stored diameter.
-                objLineSegment.Diameter = diameter * 2
+                objLineSegment.Diameter = radius * 2
                 objLineSegment.x2 = 0
                 objLineSegment.y2 = 0
                 objLineSegment.IncludeAngle = 360
