@@ -22,7 +22,7 @@ Partial Public Class clsSWFunc
         Dim TablePoints As Object
         Dim CompPosition(2) As Double
 
-        Dim TempNoOfPts As Integer
+        Dim nInstances As Integer
         Dim PtCtr As Integer
 
         Dim nCtr As Integer
@@ -30,10 +30,10 @@ Partial Public Class clsSWFunc
 
         Dim TempMathPoint As MathPoint
 
-        Dim tempCoordinates(2) As Double
-        Dim tempX As Double
-        Dim tempY As Double
-        Dim tempZ As Double
+        Dim refCoords(2) As Double
+        Dim refX As Double
+        Dim refY As Double
+        Dim refZ As Double
 
 
         'Initialise
@@ -43,14 +43,14 @@ Partial Public Class clsSWFunc
         TablePoints = tableDrivenPattern.PointArray
         ' The count is divided by 3, and each instance below reads three consecutive entries (x,
         ' y, z). For example, 12 entries give 4 instances.
-        TempNoOfPts = tableDrivenPattern.GetPointCount
-        TempNoOfPts = CInt(TempNoOfPts / 3)
+        nInstances = tableDrivenPattern.GetPointCount
+        nInstances = CInt(nInstances / 3)
 
         If tableDrivenPattern.UseCentroid = False Then
 
-            tempX = CoordsCenter(0)
-            tempY = CoordsCenter(1)
-            tempZ = CoordsCenter(2)
+            refX = CoordsCenter(0)
+            refY = CoordsCenter(1)
+            refZ = CoordsCenter(2)
 
         Else
 
@@ -59,34 +59,34 @@ Partial Public Class clsSWFunc
             TempMathPoint = objSWMathUtility.CreatePoint(CompPosition)
             TempMathPoint = TempMathPoint.MultiplyTransform(CorSysTransform)
 
-            tempX = TempMathPoint.ArrayData(0)
-            tempY = TempMathPoint.ArrayData(1)
-            tempZ = TempMathPoint.ArrayData(2)
+            refX = TempMathPoint.ArrayData(0)
+            refY = TempMathPoint.ArrayData(1)
+            refZ = TempMathPoint.ArrayData(2)
 
         End If
 
         ' SolidWorks reports lengths in metres, so scaling by 1000 gives millimetres to match the
         ' table offsets below: 0.025 becomes 25.
-        tempX *= 1000
-        tempY *= 1000
-        tempZ *= 1000
+        refX *= 1000
+        refY *= 1000
+        refZ *= 1000
 
         'Convert from 3D coordinates to 2D coordinates
-        tempCoordinates(0) = tempX
-        tempCoordinates(1) = tempY
-        tempCoordinates(2) = tempZ
+        refCoords(0) = refX
+        refCoords(1) = refY
+        refCoords(2) = refZ
 
         ' Only the reference point goes through the plane conversion; the table offsets added in
-        ' the loop are used as they are. The results are read back from tempCoordinates.
-        ConvertTo3DPlanePoint(tempCoordinates)
+        ' the loop are used as they are. The results are read back from refCoords.
+        ConvertTo3DPlanePoint(refCoords)
 
-        tempX = tempCoordinates(0)
-        tempY = tempCoordinates(1)
-        tempZ = tempCoordinates(2)
+        refX = refCoords(0)
+        refY = refCoords(1)
+        refZ = refCoords(2)
 
         ' With a point count of 0 the loop never runs, and the function returns Nothing rather
         ' than an empty array.
-        For nCtr = 0 To TempNoOfPts - 1
+        For nCtr = 0 To nInstances - 1
 
             'Retrieves the x, y, z location of the current table pattern instance data.
             CoordsCenter(0) = TablePoints(PtCtr + 0)
@@ -98,9 +98,9 @@ Partial Public Class clsSWFunc
             CoordsCenter(2) *= 1000
 
             'Offset circle center with reference table pattern element
-            CoordsCenter(0) = tempX + CoordsCenter(0)
-            CoordsCenter(1) = tempY + CoordsCenter(1)
-            CoordsCenter(2) = tempZ + CoordsCenter(2)
+            CoordsCenter(0) = refX + CoordsCenter(0)
+            CoordsCenter(1) = refY + CoordsCenter(1)
+            CoordsCenter(2) = refZ + CoordsCenter(2)
 
             'Populate slot line - 1 for 1 pattern instance
             Dim objLineSegment As New clsLineSegment
@@ -135,7 +135,7 @@ Partial Public Class clsSWFunc
         Dim swCurve As Curve
         Dim circleParam
         Dim Dp As Integer = 4
-        Dim cpt(2) As Double
+        Dim centreCoords(2) As Double
 
         ' Every circular edge overwrites centerPt and radius, so the last circular edge wins. With
         ' no circular edge both keep their incoming values. The function itself never sets a
@@ -146,16 +146,16 @@ Partial Public Class clsSWFunc
                 ' CircleParams gives the centre at indices 0 to 2 and the radius at index 6.
                 circleParam = swCurve.CircleParams
                 If Not (circleParam Is Nothing) Then
-                    cpt(0) = circleParam(0)
-                    cpt(1) = circleParam(1)
-                    cpt(2) = circleParam(2)
+                    centreCoords(0) = circleParam(0)
+                    centreCoords(1) = circleParam(1)
+                    centreCoords(2) = circleParam(2)
 
                     radius = circleParam(6) 'set radius of the circle
 
-                    'convert cpt to 2D,
-                    ConvertTo3DPlanePoint(cpt)
-                    centerPt.X = cpt(0) * 1000
-                    centerPt.Y = cpt(1) * 1000
+                    'convert centreCoords to 2D,
+                    ConvertTo3DPlanePoint(centreCoords)
+                    centerPt.X = centreCoords(0) * 1000
+                    centerPt.Y = centreCoords(1) * 1000
                     centerPt.X = Math.Round(centerPt.X, Dp)
                     centerPt.Y = Math.Round(centerPt.Y, Dp)
 
@@ -171,14 +171,14 @@ Partial Public Class clsSWFunc
 
     Public Function CompareValues(ByRef v1 As Double, ByRef v2 As Double, _
                            ByRef Tolerance As Double, ByRef NoDp As Integer)
-        Dim c As Double
+        Dim diff As Double
 
         ' Absolute values are compared, so the sign is ignored and -5 and 5 compare equal. With
         ' NoDp 4, 10.00004 and 10 both round to 10 and match.
-        c = Math.Abs((Math.Abs(Math.Round(v1, NoDp))) - (Math.Abs(Math.Round(v2, NoDp))))
-        c = Math.Round(c, NoDp)
+        diff = Math.Abs((Math.Abs(Math.Round(v1, NoDp))) - (Math.Abs(Math.Round(v2, NoDp))))
+        diff = Math.Round(diff, NoDp)
 
-        CompareValues = (c <= Tolerance)
+        CompareValues = (diff <= Tolerance)
 
     End Function
 
@@ -248,8 +248,8 @@ Partial Public Class clsSWFunc
         Dim bPointOnLine As Boolean = False
         Dim i As Integer = 0
         Dim objLineSegmentPts() As clsLineSegment
-        Dim a2 As Integer = 0
-        Dim limit As Integer = 4
+        Dim iFillet As Integer = 0
+        Dim roundOff As Integer = 4
         Dim objNewSegment1 As New clsLineSegment
         Dim objNewSegment2 As New clsLineSegment
         Dim intsectPt As New PointF
@@ -257,13 +257,13 @@ Partial Public Class clsSWFunc
         Dim x1, y1, dist1, dist2, radCurve As Double
         Dim pt1, pt2, pt3, pt4, ptCurveCenter, pt5, pt6 As PointF
         Dim tempY, tempX As Double
-        Dim temp2 As Object
+        Dim bAtSegmentStart As Object
         Dim dTolerance As Double = 0.00001
 
         ' The single slot holds objFilletLine itself, so the fields set on it below are what gets
         ' appended at the end.
-        ReDim Preserve objLineSegmentPts(a2)
-        objLineSegmentPts(a2) = objFilletLine
+        ReDim Preserve objLineSegmentPts(iFillet)
+        objLineSegmentPts(iFillet) = objFilletLine
         For i = 0 To UBound(objSketchLineSegments)
             Select Case objSketchLineSegments(i).segType
                 Case clsLineSegment.enumsegType.ArcCurve
@@ -317,14 +317,14 @@ Partial Public Class clsSWFunc
                         objNewSegment1.y2 = pt3.Y
                         tempX = pt3.X
                         tempY = pt3.Y
-                        temp2 = IsTwoPointsSame(tempX, tempY, _
+                        bAtSegmentStart = IsTwoPointsSame(tempX, tempY, _
                                                     objSketchLineSegments(i).x1, objSketchLineSegments(i).y1, 0.01, 4)
 
                         pt3.Y = tempY
                         pt3.X = tempX
                         ' If that nearer end is the segment's start (within 0.01), the start moves
                         ' to the fillet point; otherwise the end moves.
-                        If temp2 = True Then
+                        If bAtSegmentStart = True Then
                             objSketchLineSegments(i).x1 = startPt.X
                             objSketchLineSegments(i).y1 = startPt.Y
                         Else
@@ -345,11 +345,11 @@ Partial Public Class clsSWFunc
                         objNewSegment2.y2 = pt4.Y
                         tempX = pt4.X
                         tempY = pt4.Y
-                        temp2 = IsTwoPointsSame(tempX, tempY, _
+                        bAtSegmentStart = IsTwoPointsSame(tempX, tempY, _
                                                     objSketchLineSegments(i).x1, objSketchLineSegments(i).y1, 0.01, 4)
                         pt4.Y = tempY
                         pt4.X = tempX
-                        If temp2 = True Then
+                        If bAtSegmentStart = True Then
                             objSketchLineSegments(i).x1 = endPt.X
                             objSketchLineSegments(i).y1 = endPt.Y
                         Else
@@ -401,19 +401,19 @@ Partial Public Class clsSWFunc
 
             If bPointOnLine And bStartPtOnLine Then
                 Dim dist3 As Double = Math.Abs(intsectPt.X - _
-                                                CType(objSketchLineSegments(i), clsLineSegment).x1)
+                                                objSketchLineSegments(i).x1)
                 Dim dist4 As Double = Math.Abs(intsectPt.Y - _
-                                                CType(objSketchLineSegments(i), clsLineSegment).y1)
+                                                objSketchLineSegments(i).y1)
                 Dim dist5 As Double = Math.Abs(intsectPt.X - _
-                                                CType(objSketchLineSegments(i), clsLineSegment).x2)
+                                                objSketchLineSegments(i).x2)
                 Dim dist6 As Double = Math.Abs(intsectPt.Y - _
-                                               CType(objSketchLineSegments(i), clsLineSegment).y2)
+                                               objSketchLineSegments(i).y2)
 
 
-                dist3 = Math.Round(dist3, limit)
-                dist4 = Math.Round(dist4, limit)
-                dist5 = Math.Round(dist5, limit)
-                dist6 = Math.Round(dist6, limit)
+                dist3 = Math.Round(dist3, roundOff)
+                dist4 = Math.Round(dist4, roundOff)
+                dist5 = Math.Round(dist5, roundOff)
+                dist6 = Math.Round(dist6, roundOff)
 
 
                 ' Differences are rounded to 4 places first, so 1e-5 means an exact match at that
@@ -428,17 +428,17 @@ Partial Public Class clsSWFunc
                 End If
             ElseIf bPointOnLine And bEndPtOnLine Then
                 Dim dist3 As Double = Math.Abs(intsectPt.X - _
-                                                CType(objSketchLineSegments(i), clsLineSegment).x1)
+                                                objSketchLineSegments(i).x1)
                 Dim dist4 As Double = Math.Abs(intsectPt.Y - _
-                                                CType(objSketchLineSegments(i), clsLineSegment).y1)
+                                                objSketchLineSegments(i).y1)
                 Dim dist5 As Double = Math.Abs(intsectPt.X - _
-                                                CType(objSketchLineSegments(i), clsLineSegment).x2)
+                                                objSketchLineSegments(i).x2)
                 Dim dist6 As Double = Math.Abs(intsectPt.Y - _
-                                                CType(objSketchLineSegments(i), clsLineSegment).y2)
-                dist3 = Math.Round(dist3, limit)
-                dist4 = Math.Round(dist4, limit)
-                dist5 = Math.Round(dist5, limit)
-                dist6 = Math.Round(dist6, limit)
+                                                objSketchLineSegments(i).y2)
+                dist3 = Math.Round(dist3, roundOff)
+                dist4 = Math.Round(dist4, roundOff)
+                dist5 = Math.Round(dist5, roundOff)
+                dist6 = Math.Round(dist6, roundOff)
 
                 If dist3 <= dTolerance And dist4 <= dTolerance Then
                     objSketchLineSegments(i).x1 = endPt.X
@@ -460,12 +460,12 @@ Partial Public Class clsSWFunc
             End If
             objFilletLine.IncludeAngle = includeangle
             objFilletLine.Diameter = radius * 2
-            a2 = a2 + 1
+            iFillet = iFillet + 1
         Else
             ' A chamfer is added as a straight line.
             objFilletLine.segType = clsLineSegment.enumsegType.Line
             objFilletLine.IncludeAngle = 0
-            a2 = a2 + 1
+            iFillet = iFillet + 1
         End If
         ' After the loop i equals the old length, so this adds exactly one slot at the end and the
         ' fillet or chamfer segment is copied into it. With 4 input segments i is 4 and the array
