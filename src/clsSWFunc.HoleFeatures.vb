@@ -35,7 +35,7 @@ Partial Public Class clsSWFunc
         Dim sbStartPtn As Double() = New Double(2) {}
         Dim sbEndPtn As Double() = New Double(2) {}
         Dim sbcentrPtn As Double() = New Double(2) {}
-        Dim sbStartPtnx, sbStarPtny, sbEndPtnx, sbEndPtny, sbCentX, sbCentY As Double
+        Dim sbStartPtnx, sbStartPtny, sbEndPtnx, sbEndPtny, sbCentX, sbCentY As Double
         Dim arrArcs As Object
         Dim objMathUtil As MathUtility
         Dim objMathPoint As MathPoint
@@ -67,7 +67,7 @@ Partial Public Class clsSWFunc
                 objMathPoint = objMathUtil.CreatePoint(sbStartPtn)
                 objMathPoint = objMathPoint.MultiplyTransform(objMathTransform)
                 sbStartPtnx = objMathPoint.ArrayData(0)
-                sbStarPtny = objMathPoint.ArrayData(1)
+                sbStartPtny = objMathPoint.ArrayData(1)
 
                 ' The highlight point is seeded from the transformed start point, so it lies on
                 ' the arc rim, not at the centre.
@@ -95,7 +95,7 @@ Partial Public Class clsSWFunc
 
                 ' Start and centre go through the same conversion before the distance is taken, so
                 ' the diameter is measured within one frame.
-                Call SketchtoGlobalCoords(InAssy, objComponent, objSketch, sbStartPtnx, sbStarPtny, 0)
+                Call SketchtoGlobalCoords(InAssy, objComponent, objSketch, sbStartPtnx, sbStartPtny, 0)
                 Call SketchtoGlobalCoords(InAssy, objComponent, objSketch, sbEndPtnx, sbEndPtny, 0)
                 Call SketchtoGlobalCoords(InAssy, objComponent, objSketch, sbCentX, sbCentY, 0)
 
@@ -107,7 +107,7 @@ Partial Public Class clsSWFunc
 
                 objLineSegment.x1 = sbCentX
                 objLineSegment.y1 = sbCentY
-                Dim objStartPt As New clsSWFunc.Point(sbStartPtnx, sbStarPtny)
+                Dim objStartPt As New clsSWFunc.Point(sbStartPtnx, sbStartPtny)
                 Dim objcenterPt As New clsSWFunc.Point(sbCentX, sbCentY)
                 ' Twice the centre-to-start distance. A start point at (0.005, 0) with centre (0,
                 ' 0) gives 0.01.
@@ -141,7 +141,7 @@ Partial Public Class clsSWFunc
         Dim lineseg() As clsLineSegment = Nothing
 
         Dim ObjSketch As Sketch
-        Dim DecimalPointBeforeDelete As Integer = 8
+        Dim DiameterDecimals As Integer = 8
 
         Dim varSketchPoints As Object
         Dim highlightPt(2) As Double
@@ -160,12 +160,12 @@ Partial Public Class clsSWFunc
             Return lineseg
         End If
 
-        Dim jkl As Integer = 0
+        Dim iPoint As Integer = 0
 
-        ReDim lineseg(jkl)
+        ReDim lineseg(iPoint)
 
         With objholeWizard
-            Dim numPois As Double = .GetSketchPointCount
+            Dim numPoints As Double = .GetSketchPointCount
             varSketchPoints = .GetSketchPoints
             ' With no sketch points, the initial ReDim leaves a one-element array holding Nothing.
             For Each ObjsketchPoint In varSketchPoints
@@ -176,9 +176,9 @@ Partial Public Class clsSWFunc
 
                 Dim objlinesegment As New clsLineSegment
 
-                ReDim Preserve lineseg(0 To jkl)
+                ReDim Preserve lineseg(0 To iPoint)
 
-                lineseg(jkl) = objlinesegment
+                lineseg(iPoint) = objlinesegment
 
                 ' The diameter is the same for every point of one feature.
                 Dim dblDiameter As Double = GetDiameterOfHoleWizard(objholeWizard)
@@ -199,7 +199,7 @@ Partial Public Class clsSWFunc
 
                 ' The SolidWorks API returns lengths in metres, so the value is scaled to
                 ' millimetres before rounding to 8 places. For example, 0.0065 m becomes 6.5.
-                objlinesegment.Diameter = Math.Round(dblDiameter, DecimalPointBeforeDelete)
+                objlinesegment.Diameter = Math.Round(dblDiameter, DiameterDecimals)
                 objlinesegment.x2 = 0
                 objlinesegment.y2 = 0
 
@@ -208,7 +208,7 @@ Partial Public Class clsSWFunc
 
                 Call SketchtoGlobalCoords(InAssy, objComponent, ObjSketch, objlinesegment.x1, objlinesegment.y1, 0)
 
-                jkl += 1
+                iPoint += 1
             Next
             Return lineseg
         End With
@@ -255,7 +255,7 @@ Partial Public Class clsSWFunc
 
 
         Dim n As Integer
-        Dim Obj() As clsBaseComponent
+        Dim objGeometries() As clsBaseComponent
         Dim strid As String
         Dim objSketchSegs() As clsLineSegment = Nothing
         Dim objcomponenttype As clsBaseComponent.ComponentType
@@ -308,12 +308,12 @@ Partial Public Class clsSWFunc
                                 ' The slot is grown before the geometry is known. If the segment
                                 ' call returns Nothing, n is not advanced, and the next accepted
                                 ' feature overwrites this slot.
-                                ReDim Preserve Obj(0 To n)
+                                ReDim Preserve objGeometries(0 To n)
 
-                                Obj(n) = New clsBaseComponent
+                                objGeometries(n) = New clsBaseComponent
 
-                                Obj(n).Type = objcomponenttype
-                                Obj(n).Shape.Source = clsBaseGeometry.SourceType.Model
+                                objGeometries(n).Type = objcomponenttype
+                                objGeometries(n).Shape.Source = clsBaseGeometry.SourceType.Model
                                 Dim holewizard As WizardHoleFeatureData2 = CType(objFeature.GetDefinition, WizardHoleFeatureData2)
 
                                 objSketchSegs = GetLineSegmentsFromHoleWizard(objFeature, objCurrentComponent, isAssy, slotdirection)
@@ -321,8 +321,8 @@ Partial Public Class clsSWFunc
                                     Exit Select
                                 End If
 
-                                Obj(n).Shape.AddAndSortLineSegments(objSketchSegs, slotdirection, False)
-                                Obj(n).Name = strname
+                                objGeometries(n).Shape.AddAndSortLineSegments(objSketchSegs, slotdirection, False)
+                                objGeometries(n).Name = strname
                                 n += 1
                             End If
 
@@ -340,22 +340,22 @@ Partial Public Class clsSWFunc
                                 '--this condition is for the pattern of holewizard.
                                 Dim slotdirection As Boolean = False
 
-                                ReDim Preserve Obj(0 To n)
+                                ReDim Preserve objGeometries(0 To n)
 
-                                Obj(n) = New clsBaseComponent
+                                objGeometries(n) = New clsBaseComponent
 
-                                Obj(n).Type = objcomponenttype
-                                Obj(n).Shape.Source = clsBaseGeometry.SourceType.Model
+                                objGeometries(n).Type = objcomponenttype
+                                objGeometries(n).Shape.Source = clsBaseGeometry.SourceType.Model
 
                                 ' The array, including the new empty entry, is passed along with
                                 ' the feature.
-                                objSketchSegs = GetLineSegmentsFromPattens(Obj, objFeature, objCurrentComponent, isAssy, slotdirection)
+                                objSketchSegs = GetLineSegmentsFromPattens(objGeometries, objFeature, objCurrentComponent, isAssy, slotdirection)
                                 If objSketchSegs Is Nothing Then
                                     Exit Select
                                 End If
 
-                                Obj(n).Shape.AddAndSortLineSegments(objSketchSegs, slotdirection, False)
-                                Obj(n).Name = strname
+                                objGeometries(n).Shape.AddAndSortLineSegments(objSketchSegs, slotdirection, False)
+                                objGeometries(n).Name = strname
                                 n += 1
                             End If
 
@@ -388,12 +388,12 @@ Partial Public Class clsSWFunc
                                     objSketch = objFeature.GetSpecificFeature2
                                 End If
 
-                                ReDim Preserve Obj(0 To n)
+                                ReDim Preserve objGeometries(0 To n)
 
-                                Obj(n) = New clsBaseComponent
+                                objGeometries(n) = New clsBaseComponent
 
-                                Obj(n).Type = objcomponenttype
-                                Obj(n).Shape.Source = clsBaseGeometry.SourceType.Model
+                                objGeometries(n).Type = objcomponenttype
+                                objGeometries(n).Shape.Source = clsBaseGeometry.SourceType.Model
 
                                 varSketchBlocks = objSketch.GetSketchBlockInstances
 
@@ -451,15 +451,15 @@ Partial Public Class clsSWFunc
 
                                 ' The component is left without geometry if neither the blocks nor
                                 ' the sketch gave segments.
-                                Obj(n).Shape.AddAndSortLineSegments(objSketchSegs, False, False)
+                                objGeometries(n).Shape.AddAndSortLineSegments(objSketchSegs, False, False)
                                 ' Only sketch-based components get an ID: the document title at
                                 ' part level, or the component's path in an assembly.
                                 If objCurrentComponent Is Nothing Then
-                                    Obj(n).ID = objSWModel.GetTitle
+                                    objGeometries(n).ID = objSWModel.GetTitle
                                 Else
-                                    Obj(n).ID = objCurrentComponent.GetPathName
+                                    objGeometries(n).ID = objCurrentComponent.GetPathName
                                 End If
-                                Obj(n).Name = strname
+                                objGeometries(n).Name = strname
                                 n += 1
                             End If
                             Exit Select
@@ -475,7 +475,7 @@ Partial Public Class clsSWFunc
         Catch
         End Try
 
-        Return Obj
+        Return objGeometries
 
     End Function
 
