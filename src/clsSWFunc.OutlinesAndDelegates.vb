@@ -343,13 +343,13 @@ Public Class DocumentEventHandler
             ' Views already in the table are skipped, so repeated calls never attach a second
             ' handler to the same view.
             If openModelViews.Contains(swModelView) = False Then
-                Dim swmvHander As New ModelViewEventHandler
+                Dim swmvHandler As New ModelViewEventHandler
 
                 ' The handler gets this object as its owner.
-                swmvHander.Init(userAddin, swModelView, Me)
-                swmvHander.AttachEventHandlers()
+                swmvHandler.Init(userAddin, swModelView, Me)
+                swmvHandler.AttachEventHandlers()
 
-                openModelViews.Add(swModelView, swmvHander)
+                openModelViews.Add(swModelView, swmvHandler)
             End If
             swModelView = swModelView.GetNext
         Loop
