@@ -276,7 +276,7 @@ Partial Public Class clsSWFunc
 
     End Function
 
-    Private Sub UnSupressedFeatures(ByRef objCurrentComponent As Component2, ByRef swFeat As Feature, ByRef FeaturesList As List(Of String))
+    Private Sub UnsuppressFeatures(ByRef objCurrentComponent As Component2, ByRef swFeat As Feature, ByRef FeaturesList As List(Of String))
         Dim ComponentName As String
         Dim BoardExtrusionFound As Boolean = False
 
@@ -353,7 +353,7 @@ Partial Public Class clsSWFunc
 
     ''' <summary>
     ''' Suppresses non-board features after the first board extrusion so the outline comes from the
-    ''' bare board silhouette. The caller must pass FeaturesList to UnSupressedFeatures afterwards.
+    ''' bare board silhouette. The caller must pass FeaturesList to UnsuppressFeatures afterwards.
     ''' </summary>
     Private Function GetSilhouetteLineSegmentsForBoardOutline(ByRef objCurrentComponent As Component2, ByRef swFeat As Feature, ByRef FeaturesList As List(Of String), _
                                                 Optional ByRef numberOfExtrusions As Integer = 0, _
@@ -402,7 +402,7 @@ Partial Public Class clsSWFunc
                 ' because BoardExtrusionFound stays True once set. Features named as Board, Hole or
                 ' Cutout are kept, so only the board's own outline shape stays in the silhouette.
                 ' Every feature suppressed here is recorded, with its children that were not
-                ' already suppressed, so that UnSupressedFeatures can restore exactly those names.
+                ' already suppressed, so that UnsuppressFeatures can restore exactly those names.
                 If Not swFeat.IsSuppressed And BoardExtrusionFound Then
                     Select Case swFeat.GetTypeName
 
