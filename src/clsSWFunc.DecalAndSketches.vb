@@ -22,14 +22,14 @@ Partial Public Class clsSWFunc
         Dim objFace As Face = Nothing
         Dim objdecal As Decal
         Dim longstatus As Long = 0
-        Dim objCalloutPropertyManager1 As Object = Nothing
+        Dim boxValues As Object = Nothing
 
         Try
 
             Dim width As Double
             Dim height As Double
             Dim bmp As Bitmap
-            Dim rat As Double
+            Dim aspectRatio As Double
 
 
             ' Attributes are reset to Normal first so a read-only or hidden bitmap can still be
@@ -39,17 +39,14 @@ Partial Public Class clsSWFunc
                 bmp = New Bitmap(tracesBMP)
                 ' This is the bitmap's width-to-height ratio, used later to size the decal without
                 ' distortion. For example, 2000 x 1000 px gives 2.0.
-                rat = bmp.Width / bmp.Height
+                aspectRatio = bmp.Width / bmp.Height
                 bmp.Dispose()
             Else
                 Dim tracesBMPTemp As String
                 Dim tempPath As String = System.IO.Path.GetTempPath()
-                Dim chsep = "\"
-                Dim x As Char
-                x = chsep
                 ' LastIndexOf returns -1 when there is no backslash, so Substring(0) keeps the
                 ' whole string as the file name.
-                Dim xpos As Integer = tracesBMP.LastIndexOf(x)
+                Dim xpos As Integer = tracesBMP.LastIndexOf("\"c)
                 tracesBMPTemp = tracesBMP.Substring(xpos + 1)
                 tracesBMPTemp = tempPath & tracesBMPTemp
                 If File.Exists(tracesBMPTemp) Then
@@ -58,7 +55,7 @@ Partial Public Class clsSWFunc
                     ' the decal always references the tracesBMP path.
                     File.Copy(tracesBMPTemp, tracesBMP, True)
                     bmp = New Bitmap(tracesBMP)
-                    rat = bmp.Width / bmp.Height
+                    aspectRatio = bmp.Width / bmp.Height
                     bmp.Dispose()
                 Else
                     Return False
@@ -132,16 +129,16 @@ Partial Public Class clsSWFunc
                 ' Without a top feature, the box of the bottom feature sizes the top decal.
                 If IsNothing(objTopFace) Then
                     'Get the faces dimension for decal projection
-                    objBottomFace.GetBox(objCalloutPropertyManager1)
+                    objBottomFace.GetBox(boxValues)
 
                 Else
                     'Get the faces dimension for decal projection
-                    objTopFace.GetBox(objCalloutPropertyManager1)
+                    objTopFace.GetBox(boxValues)
                 End If
 
             Else
                 'Get the faces dimension for decal projection
-                objBottomFace.GetBox(objCalloutPropertyManager1)
+                objBottomFace.GetBox(boxValues)
                 ' The bottom decal is mirrored across its width because that face is seen from the
                 ' opposite side.
                 rm.WidthMirror = True
@@ -149,23 +146,23 @@ Partial Public Class clsSWFunc
 
             ' GetBox fills (xmin, ymin, zmin, xmax, ymax, zmax). The decal is centred on the box,
             ' e.g. x from 0.01 to 0.11 gives XPosition 0.06.
-            rm.XPosition = (objCalloutPropertyManager1(3) - objCalloutPropertyManager1(0)) / 2 + objCalloutPropertyManager1(0)
-            rm.YPosition = (objCalloutPropertyManager1(4) - objCalloutPropertyManager1(1)) / 2 + objCalloutPropertyManager1(1)
-            width = objCalloutPropertyManager1(3) - objCalloutPropertyManager1(0)
-            height = objCalloutPropertyManager1(4) - objCalloutPropertyManager1(1)
+            rm.XPosition = (boxValues(3) - boxValues(0)) / 2 + boxValues(0)
+            rm.YPosition = (boxValues(4) - boxValues(1)) / 2 + boxValues(1)
+            width = boxValues(3) - boxValues(0)
+            height = boxValues(4) - boxValues(1)
 
             ' The longer board side is enlarged by 10% and the other side follows from the bitmap
-            ' ratio. For example, a 0.10 x 0.05 board with rat 2.0 gives Width 0.11 and Height
+            ' ratio. For example, a 0.10 x 0.05 board with aspectRatio 2.0 gives Width 0.11 and Height
             ' 0.055. A square board takes the height branch.
             If height >= width Then
 
                 rm.Height = height * 1.1
-                rm.Width = rm.Height * rat
+                rm.Width = rm.Height * aspectRatio
 
             ElseIf width > height Then
 
                 rm.Width = width * 1.1
-                rm.Height = rm.Width / rat
+                rm.Height = rm.Width / aspectRatio
 
             End If
 
@@ -257,7 +254,7 @@ Partial Public Class clsSWFunc
         Dim Found As Boolean
         Dim sketchId As Object = Nothing
 
-        Dim nxComponentStringAdded As Integer = 1
+        Dim extrusionNumber As Integer = 1
 
         Try
 
@@ -350,8 +347,8 @@ Partial Public Class clsSWFunc
                                 If GeometryIn.Shape.nExtrusions = 1 Then
                                     extrName = NameIn
                                 Else
-                                    extrName = NameIn & " " & nxComponentStringAdded
-                                    nxComponentStringAdded = nxComponentStringAdded + 1
+                                    extrName = NameIn & " " & extrusionNumber
+                                    extrusionNumber = extrusionNumber + 1
                                 End If
                                 ' The z offset is applied at extrusion, not to the sketch
                                 ' coordinates.
@@ -402,13 +399,13 @@ Partial Public Class clsSWFunc
         If h Is Nothing Then Return ""
         If h.ID = "" Then Return ""
 
-        Dim sw1 As Boolean = (h.Type = clsBaseComponent.ComponentType.Platedhole)
+        Dim isPlated As Boolean = (h.Type = clsBaseComponent.ComponentType.Platedhole)
 
         Dim sketchIdString As String
         Dim attr As SolidWorks.Interop.sldworks.Attribute
         Dim sketch As Sketch = Nothing
 
-        attr = GetSketchAttribute(sw1, sketch) ' we are looking for the naming attribute on the sketch sw1 = pad sketches 
+        attr = GetSketchAttribute(isPlated, sketch) ' we are looking for the naming attribute on the sketch isPlated = pad sketches 
 
         If attr Is Nothing Then Return ""
 
