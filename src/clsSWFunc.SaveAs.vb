@@ -223,8 +223,7 @@ Partial Public Class clsSWFunc
                 If methodAFailing And Not methodBFailing Then
                     ' Once Method A has failed on this instance and Method B has not, Method A is
                     ' skipped by throwing straight into the catch block, where Method B is tried.
-                    Dim ex As New Exception
-                    Throw ex
+                    Throw New Exception
                 End If
 
                 WriteLogFileData(" Calling SaveTo3DExperience() from Try block of SaveModelTo3DExperience() for MethodA")
@@ -271,23 +270,21 @@ Partial Public Class clsSWFunc
                 ' Once Method B has failed, it is skipped and control passes straight to Method C
                 ' in the catch below.
                 If methodBFailing Then
-                    Dim e As New Exception
-                    Throw e
+                    Throw New Exception
                 End If
 
-                Dim exRes As Boolean = True
+                Dim uploaded As Boolean = True
 
                 WriteLogFileData("Inside Try block of SaveModelTo3Dexperience(), Method B Started.")
 
-                exRes = UploadModelTo3dExperiecne(documentName, plmIDOut, IsBoard, cachePath)
+                uploaded = UploadModelTo3dExperiecne(documentName, plmIDOut, IsBoard, cachePath)
 
-                If exRes = False Then
+                If uploaded = False Then
                     ' Recording the failure makes later calls skip Method B; the throw hands this
                     ' call on to Method C.
                     methodBFailing = True
 
-                    Dim e As New Exception
-                    Throw e
+                    Throw New Exception
                 Else
                     If plmIDOut = "" Then
                         Return False
@@ -390,17 +387,17 @@ Partial Public Class clsSWFunc
                 Dim idealCachePath As String = ""
                 ' On this path CloseDoc has no effect. PathIn comes back holding the download
                 ' location, and it is empty when the platform save failed.
-                Dim resOS As Boolean = SaveModelTo3DExperience(PathIn, plmIDOut, IsBoard, idealCachePath)
+                Dim saved As Boolean = SaveModelTo3DExperience(PathIn, plmIDOut, IsBoard, idealCachePath)
                 PathIn = idealCachePath
-                Return resOS
+                Return saved
             Else
-                Dim resOS As Boolean = objSWModel.SaveAs4(PathIn, swSaveAsVersion_e.swSaveAsCurrentVersion, swSaveAsOptions_e.swSaveAsOptions_Silent, lErrors, lWarnings)
+                Dim saved As Boolean = objSWModel.SaveAs4(PathIn, swSaveAsVersion_e.swSaveAsCurrentVersion, swSaveAsOptions_e.swSaveAsOptions_Silent, lErrors, lWarnings)
                 If CloseDoc Then
                     ' Closes by PathIn, so the document saved to a new path is the one closed.
                     objSWApp.CloseDoc(PathIn)
                 End If
 
-                Return resOS
+                Return saved
             End If
 
 
@@ -435,7 +432,7 @@ Partial Public Class clsSWFunc
         Dim MathUtility As SolidWorks.Interop.sldworks.MathUtility = objSWApp.GetMathUtility
         Dim oComp As SolidWorks.Interop.sldworks.Component2
         Dim swFeature As SolidWorks.Interop.sldworks.Feature
-        Dim iIndex As Integer = 0
+        Dim componentIndex As Integer = 0
         Dim nIndex As Integer
         Dim blnIsMirroredIn As Boolean = clsOptions.Instance.IsUndersideRotationClockwise(SystemName)
         Dim LogString As String = ""
@@ -448,21 +445,21 @@ Partial Public Class clsSWFunc
             ' The progress bar counts components, not instances.
             StartSWProgressBar(UDTComponents.Count)
 
-            For Each nComponent As clsBaseComponent In UDTComponents
+            For Each udtComponent As clsBaseComponent In UDTComponents
                 LogString = cwLanguage.clsLanguage.langStr(2411, count.ToString, UDTComponents.Count.ToString)
                 RaiseEvent SendFeedback(LogString, 0)
                 RaiseEvent SendProgress(count, UDTComponents.Count)
                 UpdateSWProgressBar(count)
                 count += 1
 
-                For nIndex = 0 To nComponent.nInstances - 1
+                For nIndex = 0 To udtComponent.nInstances - 1
 
-                    If nComponent.Instances(nIndex).filterStatus = clsInstance.enmFilterStatus.FILTER_OK Then
+                    If udtComponent.Instances(nIndex).filterStatus = clsInstance.enmFilterStatus.FILTER_OK Then
                         Try
-                            ' iIndex advances only for FILTER_OK instances. ComponentsIn must
+                            ' componentIndex advances only for FILTER_OK instances. ComponentsIn must
                             ' therefore list components in the same order as the filtered
                             ' instances, walked component by component.
-                            oComp = ComponentsIn(iIndex)
+                            oComp = ComponentsIn(componentIndex)
                             swFeature = oComp.FeatureByName(clsOptions.Instance.UCSName)
                         Catch ex As Exception
                             ' If the component lookup or FeatureByName throws, the instance falls
@@ -476,12 +473,12 @@ Partial Public Class clsSWFunc
                             ' With the UCS feature, the instance transform is multiplied onto the
                             ' existing transform, so the UCS offset already on the component is
                             ' kept.
-                            nComponent.Orientation = enmOrientation.Cabinet
-                            nComponent.HasCWX = True
+                            udtComponent.Orientation = enmOrientation.Cabinet
+                            udtComponent.HasCWX = True
 
                             'Getting the transform for spy which needs to be multiplied with cwd instance transform
                             'to change the origin from cwd<version> to spy<version>
-                            pInTransform = nComponent.Instances(nIndex).GetTransform(AssemblyOrientation, blnIsMirroredIn)
+                            pInTransform = udtComponent.Instances(nIndex).GetTransform(AssemblyOrientation, blnIsMirroredIn)
 
                             'apply the transformation via the UCS that we populated into the pInTransform array so that the Spy part's can be transformed properly. 
                             oComp.Transform2 = oComp.Transform2.Multiply(MathUtility.CreateTransform(pInTransform))
@@ -490,17 +487,17 @@ Partial Public Class clsSWFunc
                             swFeature = Nothing
 
 
-                        ElseIf Not nComponent.Instances(nIndex).Changed = clsInstance.InstanceChanged.POSITION_CHANGED Then
+                        ElseIf Not udtComponent.Instances(nIndex).Changed = clsInstance.InstanceChanged.POSITION_CHANGED Then
                             ' Without the UCS feature the instance transform replaces the current
                             ' one. Instances marked POSITION_CHANGED keep their current placement.
-                            pInTransform = nComponent.Instances(nIndex).GetTransform(AssemblyOrientation, blnIsMirroredIn)
+                            pInTransform = udtComponent.Instances(nIndex).GetTransform(AssemblyOrientation, blnIsMirroredIn)
                             oComp.Transform2 = MathUtility.CreateTransform(pInTransform)
                         End If
-                        iIndex += 1
+                        componentIndex += 1
                     End If
                 Next nIndex
 
-            Next nComponent
+            Next udtComponent
             EndSWProgressBar()
             Return True
 
