@@ -42,11 +42,11 @@ Partial Public Class clsSWFunc
         Dim dblTransformationData() As Double
         Dim dblOriginTransform() As Double
         Dim nComponents As Integer = 0
-        Dim nComponentsArray As New List(Of clsBaseComponent)
+        Dim addedComponents As New List(Of clsBaseComponent)
         ' Each instance takes a block of 16 doubles in dblTransformationData, and this index
         ' always points at the last slot of the current block. The first instance fills 0..15, the
         ' second 16..31, and so on.
-        Dim indArrayStart As Integer = 15
+        Dim transformBlockEnd As Integer = 15
         Dim oldAssyUnits As Boolean = objSWApp.GetUserPreferenceToggle(18)
         Dim orientation As Byte
         Dim statusmsg As String = ""
@@ -97,15 +97,15 @@ Partial Public Class clsSWFunc
                             'Solidworks only
                             If component.CADPath.EndsWith("sldasm", StringComparison.InvariantCultureIgnoreCase) Then
                                 Dim assyDoc As ModelDoc2
-                                assyDoc = objSWApp.OpenDoc6(component.CADPath, swDocumentTypes_e.swDocASSEMBLY, 1, "", errors, Warnings)
+                                assyDoc = objSWApp.OpenDoc6(component.CADPath, swDocumentTypes_e.swDocASSEMBLY, swOpenDocOptions_e.swOpenDocOptions_Silent, "", errors, Warnings)
 
-                                Dim FeatMgr As Object
+                                Dim features As Object
                                 ' For assemblies only top-level features are scanned for the UCS.
                                 ' Parts below scan all features.
-                                FeatMgr = assyDoc.FeatureManager.GetFeatures(True)
+                                features = assyDoc.FeatureManager.GetFeatures(True)
 
-                                If FeatMgr IsNot Nothing Then
-                                    For Each objFeature As Feature In FeatMgr
+                                If features IsNot Nothing Then
+                                    For Each objFeature As Feature In features
                                         ' The coordinate system name is compared
                                         ' case-insensitively and must be unsuppressed. The first
                                         ' match is used.
@@ -124,13 +124,13 @@ Partial Public Class clsSWFunc
                             Else
                                 'Solidworks and Creo
                                 Dim SldModel As ModelDoc2
-                                SldModel = objSWApp.OpenDoc6(component.CADPath, swDocumentTypes_e.swDocPART, 1, "", errors, Warnings)
+                                SldModel = objSWApp.OpenDoc6(component.CADPath, swDocumentTypes_e.swDocPART, swOpenDocOptions_e.swOpenDocOptions_Silent, "", errors, Warnings)
 
-                                Dim FeatMgr As Object
-                                FeatMgr = SldModel.FeatureManager.GetFeatures(False)
+                                Dim features As Object
+                                features = SldModel.FeatureManager.GetFeatures(False)
 
-                                If FeatMgr IsNot Nothing Then
-                                    For Each objFeature As Feature In FeatMgr
+                                If features IsNot Nothing Then
+                                    For Each objFeature As Feature In features
                                         If objFeature.Name.ToUpper = clsOptions.Instance.UCSName.ToUpper And objFeature.IsSuppressed = False Then
                                             hasPosition = True
                                             dblOriginTransform = SldModel.GetCoordinateSystemXformByName(objFeature.Name)
@@ -156,7 +156,7 @@ Partial Public Class clsSWFunc
                         If NewInstancesOnly = False Or component.Instances(n).Changed = clsInstance.InstanceChanged.ADDED Then
 
                             'Assing to the List
-                            nComponentsArray.Add(component)
+                            addedComponents.Add(component)
 
                             'Size the transform array
                             ReDim Preserve strCADPath(nComponents)
@@ -166,9 +166,9 @@ Partial Public Class clsSWFunc
                             ReDim Preserve strCADConfig(nComponents)
                             ReDim Preserve strFrameQuad(nComponents)
                             ' This grows the flat transform array to 16 × (instances so far + 1)
-                            ' elements, so the block ending at indArrayStart exists before it is
+                            ' elements, so the block ending at transformBlockEnd exists before it is
                             ' filled.
-                            ReDim Preserve dblTransformationData(indArrayStart)
+                            ReDim Preserve dblTransformationData(transformBlockEnd)
 
                             'Get the transform
                             Dim transformData() As Double
@@ -188,42 +188,42 @@ Partial Public Class clsSWFunc
                                 ocombinedTransformArray = ocombinedTransform.ArrayData
 
                                 'Fillthe selected component row
-                                dblTransformationData(indArrayStart - 15) = ocombinedTransformArray(0)
-                                dblTransformationData(indArrayStart - 14) = ocombinedTransformArray(1)
-                                dblTransformationData(indArrayStart - 13) = ocombinedTransformArray(2)
-                                dblTransformationData(indArrayStart - 12) = ocombinedTransformArray(3)
-                                dblTransformationData(indArrayStart - 11) = ocombinedTransformArray(4)
-                                dblTransformationData(indArrayStart - 10) = ocombinedTransformArray(5)
-                                dblTransformationData(indArrayStart - 9) = ocombinedTransformArray(6)
-                                dblTransformationData(indArrayStart - 8) = ocombinedTransformArray(7)
-                                dblTransformationData(indArrayStart - 7) = ocombinedTransformArray(8)
-                                dblTransformationData(indArrayStart - 6) = ocombinedTransformArray(9)
-                                dblTransformationData(indArrayStart - 5) = ocombinedTransformArray(10)
-                                dblTransformationData(indArrayStart - 4) = ocombinedTransformArray(11)
-                                dblTransformationData(indArrayStart - 3) = ocombinedTransformArray(12)
-                                dblTransformationData(indArrayStart - 2) = ocombinedTransformArray(13)
-                                dblTransformationData(indArrayStart - 1) = ocombinedTransformArray(14)
-                                dblTransformationData(indArrayStart) = ocombinedTransformArray(15)
+                                dblTransformationData(transformBlockEnd - 15) = ocombinedTransformArray(0)
+                                dblTransformationData(transformBlockEnd - 14) = ocombinedTransformArray(1)
+                                dblTransformationData(transformBlockEnd - 13) = ocombinedTransformArray(2)
+                                dblTransformationData(transformBlockEnd - 12) = ocombinedTransformArray(3)
+                                dblTransformationData(transformBlockEnd - 11) = ocombinedTransformArray(4)
+                                dblTransformationData(transformBlockEnd - 10) = ocombinedTransformArray(5)
+                                dblTransformationData(transformBlockEnd - 9) = ocombinedTransformArray(6)
+                                dblTransformationData(transformBlockEnd - 8) = ocombinedTransformArray(7)
+                                dblTransformationData(transformBlockEnd - 7) = ocombinedTransformArray(8)
+                                dblTransformationData(transformBlockEnd - 6) = ocombinedTransformArray(9)
+                                dblTransformationData(transformBlockEnd - 5) = ocombinedTransformArray(10)
+                                dblTransformationData(transformBlockEnd - 4) = ocombinedTransformArray(11)
+                                dblTransformationData(transformBlockEnd - 3) = ocombinedTransformArray(12)
+                                dblTransformationData(transformBlockEnd - 2) = ocombinedTransformArray(13)
+                                dblTransformationData(transformBlockEnd - 1) = ocombinedTransformArray(14)
+                                dblTransformationData(transformBlockEnd) = ocombinedTransformArray(15)
 
                             Else
 
                                 'Fillthe selected component row
-                                dblTransformationData(indArrayStart - 15) = transformData(0)
-                                dblTransformationData(indArrayStart - 14) = transformData(1)
-                                dblTransformationData(indArrayStart - 13) = transformData(2)
-                                dblTransformationData(indArrayStart - 12) = transformData(3)
-                                dblTransformationData(indArrayStart - 11) = transformData(4)
-                                dblTransformationData(indArrayStart - 10) = transformData(5)
-                                dblTransformationData(indArrayStart - 9) = transformData(6)
-                                dblTransformationData(indArrayStart - 8) = transformData(7)
-                                dblTransformationData(indArrayStart - 7) = transformData(8)
-                                dblTransformationData(indArrayStart - 6) = transformData(9)
-                                dblTransformationData(indArrayStart - 5) = transformData(10)
-                                dblTransformationData(indArrayStart - 4) = transformData(11)
-                                dblTransformationData(indArrayStart - 3) = transformData(12)
-                                dblTransformationData(indArrayStart - 2) = transformData(13)
-                                dblTransformationData(indArrayStart - 1) = transformData(14)
-                                dblTransformationData(indArrayStart) = transformData(15)
+                                dblTransformationData(transformBlockEnd - 15) = transformData(0)
+                                dblTransformationData(transformBlockEnd - 14) = transformData(1)
+                                dblTransformationData(transformBlockEnd - 13) = transformData(2)
+                                dblTransformationData(transformBlockEnd - 12) = transformData(3)
+                                dblTransformationData(transformBlockEnd - 11) = transformData(4)
+                                dblTransformationData(transformBlockEnd - 10) = transformData(5)
+                                dblTransformationData(transformBlockEnd - 9) = transformData(6)
+                                dblTransformationData(transformBlockEnd - 8) = transformData(7)
+                                dblTransformationData(transformBlockEnd - 7) = transformData(8)
+                                dblTransformationData(transformBlockEnd - 6) = transformData(9)
+                                dblTransformationData(transformBlockEnd - 5) = transformData(10)
+                                dblTransformationData(transformBlockEnd - 4) = transformData(11)
+                                dblTransformationData(transformBlockEnd - 3) = transformData(12)
+                                dblTransformationData(transformBlockEnd - 2) = transformData(13)
+                                dblTransformationData(transformBlockEnd - 1) = transformData(14)
+                                dblTransformationData(transformBlockEnd) = transformData(15)
 
                             End If
 
@@ -259,7 +259,7 @@ Partial Public Class clsSWFunc
                             strFrameQuad(nComponents) = clsOptions.Instance.UCSName
 
                             nComponents = nComponents + 1
-                            indArrayStart = indArrayStart + 16
+                            transformBlockEnd = transformBlockEnd + 16
 
                         End If 'New instance filter
 
@@ -347,7 +347,7 @@ Partial Public Class clsSWFunc
                     If clsOptions.Instance.SetConfigurationToPart = True Then
                         RaiseEvent SendFeedback(clsLanguage.langStr(602, strLabel(i), strPartNumber(i)), 0)
                         swComp.ReferencedConfiguration = strPartNumber(i)
-                    ElseIf nComponentsArray(i).CADConfig <> "" Then
+                    ElseIf addedComponents(i).CADConfig <> "" Then
                         RaiseEvent SendFeedback(clsLanguage.langStr(602, strLabel(i), strCADConfig(i)), 0)
                         swComp.ReferencedConfiguration = strCADConfig(i)
                     End If
@@ -368,7 +368,7 @@ Partial Public Class clsSWFunc
 
             'Return the original conventions and position of the c/w file
             'Set the current conventions
-            SetCurrentAssyAlignment(CByte(CStr(orientation)))
+            SetCurrentAssyAlignment(orientation)
 
             'Add custom summary information to the sestupAD
             If Not CWFilename = "" Then
@@ -457,11 +457,11 @@ Partial Public Class clsSWFunc
             If FeatureName = "" Then FeatureName = "Unknown Feature"
 
             'Set the colour value
-            Dim intColourValue As Long = RVal + (GVal * 256) + (BVal * 256 * 256)
+            Dim colourValue As Long = RVal + (GVal * 256) + (BVal * 256 * 256)
             ' TVal is read as a percentage and scaled to 0–1, so 25 gives 0.25. Values above 100
             ' give more than 1.
-            Dim intTransparentValue As Double = TVal / 100.0
-            Dim intMatProperties() As Double
+            Dim transparency As Double = TVal / 100.0
+            Dim matProperties() As Double
 
             'Get the extrusion depth
             Dim dblDepth As Double = Extrude.zMin + zOffsetIn
@@ -556,10 +556,10 @@ Partial Public Class clsSWFunc
                                 ' If the extrusion returned Nothing, the bottom face stays empty,
                                 ' and the next closed boss is recorded as the bottom.
                                 objBottomFace = objSketchFeature
-                                strBottomFaceName = CStr(FeatureName)
+                                strBottomFaceName = FeatureName
                             Else
                                 objTopFace = objSketchFeature
-                                strTopFaceName = CStr(FeatureName)
+                                strTopFaceName = FeatureName
                             End If
                         End If
                     Else
@@ -743,15 +743,15 @@ Partial Public Class clsSWFunc
                 If FeatureName <> "" Then
                     ' The existing material values are reused, and only the colour and
                     ' transparency are replaced.
-                    intMatProperties = objSWModel.MaterialPropertyValues
+                    matProperties = objSWModel.MaterialPropertyValues
 
-                    objSWModel.SelectedFeatureProperties(CInt(intColourValue), _
-                                                        intMatProperties(3), _
-                                                        intMatProperties(4), _
-                                                        intMatProperties(5), _
-                                                        intMatProperties(6), _
-                                                        intTransparentValue, _
-                                                        intMatProperties(8), _
+                    objSWModel.SelectedFeatureProperties(CInt(colourValue), _
+                                                        matProperties(3), _
+                                                        matProperties(4), _
+                                                        matProperties(5), _
+                                                        matProperties(6), _
+                                                        transparency, _
+                                                        matProperties(8), _
                                                         False, _
                                                         False, _
                                                         FeatureName)
