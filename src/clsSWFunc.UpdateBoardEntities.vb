@@ -13,22 +13,22 @@ Partial Public Class clsSWFunc
     ''' document, an ambiguous alignment or no board feature.
     ''' </summary>
     Public Function UpdateBoardEntities(ByVal BoardFileName As String, ByVal objBoardChangesIn As clsBoard, ByVal objNewBoard As clsBoard, ByVal itemToUpdate As String) As Boolean
-        Dim RebuildComponent As Boolean
+        Dim BoardOutlineRedrawn As Boolean
         Dim CompFound As Boolean
-        Dim CompFeat As SolidWorks.Interop.sldworks.Component2
+        Dim BoardComp As SolidWorks.Interop.sldworks.Component2
         Dim CompSketchFeat As SolidWorks.Interop.sldworks.Feature
         Dim nErrors As Integer, nWarnings As Integer
         Dim ParentFeature As SolidWorks.Interop.sldworks.Feature
         Dim DeleteParentFeature As Boolean
         Dim ComponentType As cwUDTDEF.clsBaseComponent.ComponentType
-        Dim ModelChanged As Boolean = False
+        Dim NonPlatedHolesChanged As Boolean = False
         Dim PlatedHolesChanged As Boolean = False
-        Dim DeletedFeat As Boolean = False
-        Dim DeviceName As String
+        Dim GeometryRemodelled As Boolean = False
+        Dim NewFeatureName As String
         Dim ItemName As String
         Dim BoardFeatName As String = ""
         Dim FeatureNames As List(Of String) = New List(Of String)
-        Dim SketchFeat As Boolean = False
+        Dim BoardFeatureSeen As Boolean = False
         Dim BoardFound As Boolean = False
         Dim currentAlignment As Byte
         Dim sketchRefPlane As String
@@ -70,7 +70,7 @@ Partial Public Class clsSWFunc
         End If
 
         'Get component
-        CompFeat = GetComponentByName(BoardFileName, CompFound)
+        BoardComp = GetComponentByName(BoardFileName, CompFound)
 
         ' An unfound component skips everything below and returns False at the Else branch.
         If CompFound Then
@@ -82,7 +82,7 @@ Partial Public Class clsSWFunc
             If Not IsNothing(objModelDoc) Then
                 ' 2 is the SOLIDWORKS assembly document type. Any other active document is
                 ' replaced by objSWModel before the checks below.
-                If (objModelDoc.GetType <> 2) Then
+                If (objModelDoc.GetType <> swDocumentTypes_e.swDocASSEMBLY) Then
                     objModelDoc = objSWModel
                 End If
             End If
@@ -96,7 +96,7 @@ Partial Public Class clsSWFunc
 
             ' The rest of the function edits the part in the assembly's context, so only an
             ' assembly document is accepted.
-            If objModelDoc.GetType <> 2 Then
+            If objModelDoc.GetType <> swDocumentTypes_e.swDocASSEMBLY Then
                 UpdateBoardEntities = False
                 Exit Function
             End If
@@ -131,13 +131,13 @@ Partial Public Class clsSWFunc
 
 ' Restart point for the feature walk. Deleting a feature changes the component's feature tree, so
 ' the walk begins again from the first feature after every keep-in, keep-out or group deletion.
-' Both hole flags are reset on each restart. RebuildComponent is not reset, so the board feature
+' Both hole flags are reset on each restart. BoardOutlineRedrawn is not reset, so the board feature
 ' redrawn before the restart is passed over by its name.
-NEXT_COMPONENT:
-            ModelChanged = False
+RESTART_FEATURE_WALK:
+            NonPlatedHolesChanged = False
             PlatedHolesChanged = False
 
-            CompSketchFeat = CompFeat.FirstFeature()
+            CompSketchFeat = BoardComp.FirstFeature()
 
             While Not CompSketchFeat Is Nothing
                 ' Collects the upper-case name of every visited feature, suppressed or not. The
@@ -175,7 +175,7 @@ NEXT_COMPONENT:
                                 End If
                                 ' Set once any recognised board feature is seen. It alone is
                                 ' enough for the function to return True.
-                                SketchFeat = True
+                                BoardFeatureSeen = True
 
                                 Select Case ComponentType
                                     Case clsBaseComponent.ComponentType.SK_BOARD
@@ -186,7 +186,7 @@ NEXT_COMPONENT:
                                             If Not objBoardChangesIn.Shape Is Nothing Then
                                                 If objBoardChangesIn.Shape.nExtrusions > 0 Then
                                                     'Delete board sketch entities recreate with new entities
-                                                    If Not RebuildComponent = True Then
+                                                    If Not BoardOutlineRedrawn = True Then
                                                         DeleteActiveBoardSketchEntities()
                                                         ' The new outline is drawn with no offset, so its
                                                         ' coordinates are used as they stand.
@@ -196,7 +196,7 @@ NEXT_COMPONENT:
                                                         objSWBoardModel.SketchManager.InsertSketch(True)
                                                         ' Later outline work goes to the board part's own
                                                         ' document rather than the assembly.
-                                                        objSWBoardModel = CompFeat.GetModelDoc2
+                                                        objSWBoardModel = BoardComp.GetModelDoc2
 
                                                         Try
 
@@ -209,15 +209,15 @@ NEXT_COMPONENT:
                                                                 ' ModifyDefinition. Both get the assembly and the
                                                                 ' component because the part is edited in the
                                                                 ' assembly's context.
-                                                                swDef.AccessSelections(GetActiveModelDoc2(), CompFeat)
+                                                                swDef.AccessSelections(GetActiveModelDoc2(), BoardComp)
                                                                 ' The API takes depth in metres. Dividing by 1000
                                                                 ' treats Height as millimetres, so 1.6 gives 0.0016.
                                                                 swDef.SetDepth(True, objBoardChangesIn.Height / 1000)
-                                                                CompSketchFeat.ModifyDefinition(swDef, GetActiveModelDoc2(), CompFeat)
+                                                                CompSketchFeat.ModifyDefinition(swDef, GetActiveModelDoc2(), BoardComp)
                                                             End If
                                                         Catch
                                                         End Try
-                                                        RebuildComponent = True
+                                                        BoardOutlineRedrawn = True
                                                         BoardFeatName = CompSketchFeat.Name
                                                     ElseIf Not CompSketchFeat.Name = BoardFeatName Then
                                                         ' A further board feature, not the one redrawn above
@@ -263,7 +263,7 @@ NEXT_COMPONENT:
                                                         ' tree is read again without the deleted features.
                                                         objSWModel.EditRebuild3()
                                                         FeatureNames.Clear()
-                                                        GoTo NEXT_COMPONENT
+                                                        GoTo RESTART_FEATURE_WALK
                                                     End If
                                                 Next
                                             End If
@@ -283,7 +283,7 @@ NEXT_COMPONENT:
                                                         End If
                                                         objSWModel.EditRebuild3()
                                                         FeatureNames.Clear()
-                                                        GoTo NEXT_COMPONENT
+                                                        GoTo RESTART_FEATURE_WALK
                                                     End If
                                                 Next
                                             End If
@@ -303,7 +303,7 @@ NEXT_COMPONENT:
                                                         End If
                                                         objSWModel.EditRebuild3()
                                                         FeatureNames.Clear()
-                                                        GoTo NEXT_COMPONENT
+                                                        GoTo RESTART_FEATURE_WALK
                                                     End If
                                                 Next
                                             End If
@@ -324,7 +324,7 @@ NEXT_COMPONENT:
                                                         End If
                                                         objSWModel.EditRebuild3()
                                                         FeatureNames.Clear()
-                                                        GoTo NEXT_COMPONENT
+                                                        GoTo RESTART_FEATURE_WALK
                                                     End If
                                                 Next
                                             End If
@@ -345,7 +345,7 @@ NEXT_COMPONENT:
                                                         End If
                                                         objSWModel.EditRebuild3()
                                                         FeatureNames.Clear()
-                                                        GoTo NEXT_COMPONENT
+                                                        GoTo RESTART_FEATURE_WALK
                                                     End If
                                                 Next
                                             End If
@@ -366,7 +366,7 @@ NEXT_COMPONENT:
                                                         End If
                                                         objSWModel.EditRebuild3()
                                                         FeatureNames.Clear()
-                                                        GoTo NEXT_COMPONENT
+                                                        GoTo RESTART_FEATURE_WALK
                                                     End If
                                                 Next
                                             End If
@@ -387,7 +387,7 @@ NEXT_COMPONENT:
                                                         End If
                                                         objSWModel.EditRebuild3()
                                                         FeatureNames.Clear()
-                                                        GoTo NEXT_COMPONENT
+                                                        GoTo RESTART_FEATURE_WALK
                                                     End If
                                                 Next
                                             End If
@@ -408,7 +408,7 @@ NEXT_COMPONENT:
                                                         End If
                                                         objSWModel.EditRebuild3()
                                                         FeatureNames.Clear()
-                                                        GoTo NEXT_COMPONENT
+                                                        GoTo RESTART_FEATURE_WALK
                                                     End If
                                                 Next
                                             End If
@@ -429,7 +429,7 @@ NEXT_COMPONENT:
                                                         End If
                                                         objSWModel.EditRebuild3()
                                                         FeatureNames.Clear()
-                                                        GoTo NEXT_COMPONENT
+                                                        GoTo RESTART_FEATURE_WALK
                                                     End If
                                                 Next
                                             End If
@@ -449,7 +449,7 @@ NEXT_COMPONENT:
                                                         End If
                                                         objSWModel.EditRebuild3()
                                                         FeatureNames.Clear()
-                                                        GoTo NEXT_COMPONENT
+                                                        GoTo RESTART_FEATURE_WALK
                                                     End If
                                                 Next
                                             End If
@@ -471,7 +471,7 @@ NEXT_COMPONENT:
                                                 ' filtered out. It is also deleted when one
                                                 ' non-plated hole feature was already handled since
                                                 ' the last restart, so only one survives.
-                                                If objNewBoard.nNonPlatedHoles = 0 Or objNewBoard.AreAllHolesFilteredOut(False) Or ModelChanged Then
+                                                If objNewBoard.nNonPlatedHoles = 0 Or objNewBoard.AreAllHolesFilteredOut(False) Or NonPlatedHolesChanged Then
                                                     'delete all the holes
                                                     CompSketchFeat.Select(False)
                                                     objSWModel.EditDelete()
@@ -479,7 +479,7 @@ NEXT_COMPONENT:
                                                         ParentFeature.Select(False)
                                                         objSWModel.EditDelete()
                                                     End If
-                                                    ModelChanged = True
+                                                    NonPlatedHolesChanged = True
                                                     Exit Select
                                                 End If
                                                 'First delete the existing outlines
@@ -518,7 +518,7 @@ NEXT_COMPONENT:
                                                 ' Marks non-plated holes as handled. The walk then
                                                 ' deletes any further non-plated hole feature, and
                                                 ' the modelling step after the walk is skipped.
-                                                ModelChanged = True
+                                                NonPlatedHolesChanged = True
 
                                             End If
                                         End If
@@ -526,7 +526,7 @@ NEXT_COMPONENT:
                                         If itemToUpdate = "" Or itemToUpdate = "PH" Then
                                             If objBoardChangesIn.nPlatedHoles > 0 Then
                                                 ' Same rule as the non-plated holes, tracked by
-                                                ' PlatedHolesChanged instead of ModelChanged.
+                                                ' PlatedHolesChanged instead of NonPlatedHolesChanged.
                                                 If objNewBoard.nPlatedHoles = 0 Or objNewBoard.AreAllHolesFilteredOut(True) Or PlatedHolesChanged Then
                                                     'delete all the holes
                                                     CompSketchFeat.Select(False)
@@ -585,7 +585,7 @@ NEXT_COMPONENT:
                                                         End If
                                                         objSWModel.EditRebuild3()
                                                         FeatureNames.Clear()
-                                                        GoTo NEXT_COMPONENT
+                                                        GoTo RESTART_FEATURE_WALK
 
                                                     End If
                                                 Next
@@ -612,7 +612,7 @@ NEXT_COMPONENT:
                                                         End If
                                                         objSWModel.EditRebuild3()
                                                         FeatureNames.Clear()
-                                                        GoTo NEXT_COMPONENT
+                                                        GoTo RESTART_FEATURE_WALK
                                                     End If
                                                 Next
                                             End If
@@ -640,16 +640,16 @@ NEXT_COMPONENT:
 
             ' A sketch plane already recorded in the part is used first. Otherwise the default for
             ' the current alignment is set through SetSketchPlaneName.
-            sketchRefPlane = GetSketchPlaneNameForPart(currentAlignment, CompFeat)
+            sketchRefPlane = GetSketchPlaneNameForPart(currentAlignment, BoardComp)
             Dim stSketchPlane As String = ""
 
             If sketchRefPlane = "" Then
                 SetSketchPlaneName(currentAlignment)
                 ' Builds the select-by-name form "plane@component@assembly": the plane, the
                 ' component's Name2 and the assembly title after RemoveSuffix.
-                stSketchPlane = SketchPlaneName & "@" & CompFeat.Name2 & "@" & RemoveSuffix(objSWModel.GetTitle)
+                stSketchPlane = SketchPlaneName & "@" & BoardComp.Name2 & "@" & RemoveSuffix(objSWModel.GetTitle)
             Else
-                stSketchPlane = sketchRefPlane & "@" & CompFeat.Name2 & "@" & RemoveSuffix(objSWModel.GetTitle)
+                stSketchPlane = sketchRefPlane & "@" & BoardComp.Name2 & "@" & RemoveSuffix(objSWModel.GetTitle)
             End If
 
             ' Plated holes are modelled again only when changes exist and no plated-hole sketch
@@ -660,51 +660,51 @@ NEXT_COMPONENT:
 
                 ' Selecting the component and calling EditPart2 puts the board part into
                 ' in-context editing. The selection is cleared before geometry is modelled.
-                CompFeat.Select(False)
+                BoardComp.Select(False)
                 objSWModel.EditPart2(True, True, PlaneChanged)
 
                 objSWModel.ClearSelection2(True)
                 ' Hole features are named from the hole type alone. Area features below also pass
                 ' the item's name.
-                DeviceName = GetFeatureName(clsBaseComponent.ComponentType.SK_PLATEDHOLE, FeatureNames, "")
+                NewFeatureName = GetFeatureName(clsBaseComponent.ComponentType.SK_PLATEDHOLE, FeatureNames, "")
                 ' r, g, b and t receive the colour and transparency configured for this feature
                 ' type.
                 clsOptions.Instance.GetGeometryColour(False, clsBaseComponent.ComponentType.SK_PLATEDHOLE, r, g, b, t)
-                ModelGeometry(objBoardChangesIn.PlatedHoles, currentAlignment, DeviceName, r, g, b, t, stSketchPlane)
+                ModelGeometry(objBoardChangesIn.PlatedHoles, currentAlignment, NewFeatureName, r, g, b, t, stSketchPlane)
                 objSWModel.EditAssembly()
 
-                ' DeletedFeat records that geometry was modelled again, which makes the function
+                ' GeometryRemodelled records that geometry was modelled again, which makes the function
                 ' return True.
-                DeletedFeat = True
+                GeometryRemodelled = True
             End If
 
-            ' Same rule as plated holes, using ModelChanged as the non-plated flag.
-            If (objBoardChangesIn.nNonPlatedHoles > 0 And Not ModelChanged) AndAlso (itemToUpdate = "" Or itemToUpdate = "NH") Then
-                CompFeat.Select(False)
+            ' Same rule as plated holes, using NonPlatedHolesChanged as the non-plated flag.
+            If (objBoardChangesIn.nNonPlatedHoles > 0 And Not NonPlatedHolesChanged) AndAlso (itemToUpdate = "" Or itemToUpdate = "NH") Then
+                BoardComp.Select(False)
                 objSWModel.EditPart2(True, True, PlaneChanged)
                 objSWModel.ClearSelection2(True)
 
-                DeviceName = GetFeatureName(clsBaseComponent.ComponentType.SK_NONPLATEDHOLE, FeatureNames, "")
+                NewFeatureName = GetFeatureName(clsBaseComponent.ComponentType.SK_NONPLATEDHOLE, FeatureNames, "")
                 clsOptions.Instance.GetGeometryColour(False, clsBaseComponent.ComponentType.SK_NONPLATEDHOLE, r, g, b, t)
-                ModelGeometry(objBoardChangesIn.NonPlatedHoles, currentAlignment, DeviceName, r, g, b, t, stSketchPlane)
+                ModelGeometry(objBoardChangesIn.NonPlatedHoles, currentAlignment, NewFeatureName, r, g, b, t, stSketchPlane)
                 objSWModel.EditAssembly()
 
-                DeletedFeat = True
+                GeometryRemodelled = True
             End If
 
             'ROUTEKEEPIN
             For i = 0 To objBoardChangesIn.nRouteKeepIns - 1
                 If (itemToUpdate = "" Or itemToUpdate = "RI") Then
                     If Not objBoardChangesIn.RouteKeepIns(i).Changed = clsInstance.InstanceChanged.NOT_CHANGED Then
-                        CompFeat.Select(False)
+                        BoardComp.Select(False)
                         objSWModel.EditPart2(True, True, PlaneChanged)
                         objSWModel.ClearSelection2(True)
-                        DeviceName = GetFeatureName(clsBaseComponent.ComponentType.SK_ROUTEKEEPIN, FeatureNames, objBoardChangesIn.RouteKeepIns(i).Name)
+                        NewFeatureName = GetFeatureName(clsBaseComponent.ComponentType.SK_ROUTEKEEPIN, FeatureNames, objBoardChangesIn.RouteKeepIns(i).Name)
                         clsOptions.Instance.GetGeometryColour(False, clsBaseComponent.ComponentType.SK_ROUTEKEEPIN, r, g, b, t)
-                        ModelGeometry(objBoardChangesIn.RouteKeepIns(i), currentAlignment, DeviceName, r, g, b, t, stSketchPlane)
+                        ModelGeometry(objBoardChangesIn.RouteKeepIns(i), currentAlignment, NewFeatureName, r, g, b, t, stSketchPlane)
                         objSWModel.EditAssembly()
 
-                        DeletedFeat = True
+                        GeometryRemodelled = True
                     End If
                 End If
             Next
@@ -713,15 +713,15 @@ NEXT_COMPONENT:
             For i = 0 To objBoardChangesIn.nCompGroups - 1
                 If (itemToUpdate = "" Or itemToUpdate = "CG") Then
                     If Not objBoardChangesIn.CompGroups(i).Changed = clsInstance.InstanceChanged.NOT_CHANGED Then
-                        CompFeat.Select(False)
+                        BoardComp.Select(False)
                         objSWModel.EditPart2(True, True, PlaneChanged)
                         objSWModel.ClearSelection2(True)
-                        DeviceName = GetFeatureName(clsBaseComponent.ComponentType.SK_COMPONENTGROUP, FeatureNames, objBoardChangesIn.CompGroups(i).Name)
+                        NewFeatureName = GetFeatureName(clsBaseComponent.ComponentType.SK_COMPONENTGROUP, FeatureNames, objBoardChangesIn.CompGroups(i).Name)
                         clsOptions.Instance.GetGeometryColour(False, clsBaseComponent.ComponentType.SK_COMPONENTGROUP, r, g, b, t)
-                        ModelGeometry(objBoardChangesIn.CompGroups(i), currentAlignment, DeviceName, r, g, b, t, stSketchPlane)
+                        ModelGeometry(objBoardChangesIn.CompGroups(i), currentAlignment, NewFeatureName, r, g, b, t, stSketchPlane)
                         objSWModel.EditAssembly()
 
-                        DeletedFeat = True
+                        GeometryRemodelled = True
                     End If
                 End If
             Next
@@ -730,16 +730,16 @@ NEXT_COMPONENT:
             For i = 0 To objBoardChangesIn.nCompKeepIns - 1
                 If (itemToUpdate = "" Or itemToUpdate = "CI") Then
                     If Not objBoardChangesIn.CompKeepIns(i).Changed = clsInstance.InstanceChanged.NOT_CHANGED Then
-                        CompFeat.Select(False)
+                        BoardComp.Select(False)
                         objSWModel.EditPart2(True, True, PlaneChanged)
                         objSWModel.ClearSelection2(True)
 
-                        DeviceName = GetFeatureName(clsBaseComponent.ComponentType.SK_COMPONENTKEEPIN, FeatureNames, objBoardChangesIn.CompKeepIns(i).Name)
+                        NewFeatureName = GetFeatureName(clsBaseComponent.ComponentType.SK_COMPONENTKEEPIN, FeatureNames, objBoardChangesIn.CompKeepIns(i).Name)
                         clsOptions.Instance.GetGeometryColour(False, clsBaseComponent.ComponentType.SK_COMPONENTKEEPIN, r, g, b, t)
-                        ModelGeometry(objBoardChangesIn.CompKeepIns(i), currentAlignment, DeviceName, r, g, b, t, stSketchPlane)
+                        ModelGeometry(objBoardChangesIn.CompKeepIns(i), currentAlignment, NewFeatureName, r, g, b, t, stSketchPlane)
                         objSWModel.EditAssembly()
 
-                        DeletedFeat = True
+                        GeometryRemodelled = True
                     End If
                 End If
             Next
@@ -748,15 +748,15 @@ NEXT_COMPONENT:
             For i = 0 To objBoardChangesIn.nCompKeepOuts - 1
                 If (itemToUpdate = "" Or itemToUpdate = "CK") Then
                     If Not objBoardChangesIn.CompKeepOuts(i).Changed = clsInstance.InstanceChanged.NOT_CHANGED Then
-                        CompFeat.Select(False)
+                        BoardComp.Select(False)
                         objSWModel.EditPart2(True, True, PlaneChanged)
                         objSWModel.ClearSelection2(True)
-                        DeviceName = GetFeatureName(clsBaseComponent.ComponentType.SK_COMPONENTKEEPOUT, FeatureNames, objBoardChangesIn.CompKeepOuts(i).Name)
+                        NewFeatureName = GetFeatureName(clsBaseComponent.ComponentType.SK_COMPONENTKEEPOUT, FeatureNames, objBoardChangesIn.CompKeepOuts(i).Name)
                         clsOptions.Instance.GetGeometryColour(False, clsBaseComponent.ComponentType.SK_COMPONENTKEEPOUT, r, g, b, t)
-                        ModelGeometry(objBoardChangesIn.CompKeepOuts(i), currentAlignment, DeviceName, r, g, b, t, stSketchPlane)
+                        ModelGeometry(objBoardChangesIn.CompKeepOuts(i), currentAlignment, NewFeatureName, r, g, b, t, stSketchPlane)
                         objSWModel.EditAssembly()
 
-                        DeletedFeat = True
+                        GeometryRemodelled = True
                     End If
                 End If
             Next
@@ -765,15 +765,15 @@ NEXT_COMPONENT:
             For i = 0 To objBoardChangesIn.nHoleKeepOuts - 1
                 If (itemToUpdate = "" Or itemToUpdate = "HK") Then
                     If Not objBoardChangesIn.HoleKeepOuts(i).Changed = clsInstance.InstanceChanged.NOT_CHANGED Then
-                        CompFeat.Select(False)
+                        BoardComp.Select(False)
                         objSWModel.EditPart2(True, True, PlaneChanged)
                         objSWModel.ClearSelection2(True)
-                        DeviceName = GetFeatureName(clsBaseComponent.ComponentType.SK_HOLEKEEPOUT, FeatureNames, objBoardChangesIn.HoleKeepOuts(i).Name)
+                        NewFeatureName = GetFeatureName(clsBaseComponent.ComponentType.SK_HOLEKEEPOUT, FeatureNames, objBoardChangesIn.HoleKeepOuts(i).Name)
                         clsOptions.Instance.GetGeometryColour(False, clsBaseComponent.ComponentType.SK_HOLEKEEPOUT, r, g, b, t)
-                        ModelGeometry(objBoardChangesIn.HoleKeepOuts(i), currentAlignment, DeviceName, r, g, b, t, stSketchPlane)
+                        ModelGeometry(objBoardChangesIn.HoleKeepOuts(i), currentAlignment, NewFeatureName, r, g, b, t, stSketchPlane)
                         objSWModel.EditAssembly()
 
-                        DeletedFeat = True
+                        GeometryRemodelled = True
                     End If
                 End If
             Next
@@ -782,16 +782,16 @@ NEXT_COMPONENT:
             For i = 0 To objBoardChangesIn.nOtherOutlines - 1
                 If (itemToUpdate = "" Or itemToUpdate = "OO") Then
                     If Not objBoardChangesIn.OtherOutlines(i).Changed = clsInstance.InstanceChanged.NOT_CHANGED Then
-                        CompFeat.Select(False)
+                        BoardComp.Select(False)
                         objSWModel.EditPart2(True, True, PlaneChanged)
                         objSWModel.ClearSelection2(True)
 
-                        DeviceName = GetFeatureName(clsBaseComponent.ComponentType.SK_OUTLINEKEEPOUT, FeatureNames, objBoardChangesIn.OtherOutlines(i).Name)
+                        NewFeatureName = GetFeatureName(clsBaseComponent.ComponentType.SK_OUTLINEKEEPOUT, FeatureNames, objBoardChangesIn.OtherOutlines(i).Name)
                         clsOptions.Instance.GetGeometryColour(False, clsBaseComponent.ComponentType.SK_OUTLINEKEEPOUT, r, g, b, t)
-                        ModelGeometry(objBoardChangesIn.OtherOutlines(i), currentAlignment, DeviceName, r, g, b, t, stSketchPlane)
+                        ModelGeometry(objBoardChangesIn.OtherOutlines(i), currentAlignment, NewFeatureName, r, g, b, t, stSketchPlane)
                         objSWModel.EditAssembly()
 
-                        DeletedFeat = True
+                        GeometryRemodelled = True
                     End If
                 End If
             Next
@@ -800,15 +800,15 @@ NEXT_COMPONENT:
             For i = 0 To objBoardChangesIn.nRouteKeepOuts - 1
                 If (itemToUpdate = "" Or itemToUpdate = "RK") Then
                     If Not objBoardChangesIn.RouteKeepOuts(i).Changed = clsInstance.InstanceChanged.NOT_CHANGED Then
-                        CompFeat.Select(False)
+                        BoardComp.Select(False)
                         objSWModel.EditPart2(True, True, PlaneChanged)
                         objSWModel.ClearSelection2(True)
-                        DeviceName = GetFeatureName(clsBaseComponent.ComponentType.SK_ROUTEKEEPOUT, FeatureNames, objBoardChangesIn.RouteKeepOuts(i).Name)
+                        NewFeatureName = GetFeatureName(clsBaseComponent.ComponentType.SK_ROUTEKEEPOUT, FeatureNames, objBoardChangesIn.RouteKeepOuts(i).Name)
                         clsOptions.Instance.GetGeometryColour(False, clsBaseComponent.ComponentType.SK_ROUTEKEEPOUT, r, g, b, t)
-                        ModelGeometry(objBoardChangesIn.RouteKeepOuts(i), currentAlignment, DeviceName, r, g, b, t, stSketchPlane)
+                        ModelGeometry(objBoardChangesIn.RouteKeepOuts(i), currentAlignment, NewFeatureName, r, g, b, t, stSketchPlane)
                         objSWModel.EditAssembly()
 
-                        DeletedFeat = True
+                        GeometryRemodelled = True
                     End If
                 End If
             Next
@@ -817,15 +817,15 @@ NEXT_COMPONENT:
             For i = 0 To objBoardChangesIn.nSilkKeepOuts - 1
                 If (itemToUpdate = "" Or itemToUpdate = "SK") Then
                     If Not objBoardChangesIn.SilkKeepOuts(i).Changed = clsInstance.InstanceChanged.NOT_CHANGED Then
-                        CompFeat.Select(False)
+                        BoardComp.Select(False)
                         objSWModel.EditPart2(True, True, PlaneChanged)
                         objSWModel.ClearSelection2(True)
-                        DeviceName = GetFeatureName(clsBaseComponent.ComponentType.SK_SILKSCREENKEEPOUT, FeatureNames, objBoardChangesIn.SilkKeepOuts(i).Name)
+                        NewFeatureName = GetFeatureName(clsBaseComponent.ComponentType.SK_SILKSCREENKEEPOUT, FeatureNames, objBoardChangesIn.SilkKeepOuts(i).Name)
                         clsOptions.Instance.GetGeometryColour(False, clsBaseComponent.ComponentType.SK_SILKSCREENKEEPOUT, r, g, b, t)
-                        ModelGeometry(objBoardChangesIn.SilkKeepOuts(i), currentAlignment, DeviceName, r, g, b, t, stSketchPlane)
+                        ModelGeometry(objBoardChangesIn.SilkKeepOuts(i), currentAlignment, NewFeatureName, r, g, b, t, stSketchPlane)
                         objSWModel.EditAssembly()
 
-                        DeletedFeat = True
+                        GeometryRemodelled = True
                     End If
                 End If
             Next
@@ -834,16 +834,16 @@ NEXT_COMPONENT:
             For i = 0 To objBoardChangesIn.nTestPKeepOuts - 1
                 If (itemToUpdate = "" Or itemToUpdate = "PK") Then
                     If Not objBoardChangesIn.TestPKeepOuts(i).Changed = clsInstance.InstanceChanged.NOT_CHANGED Then
-                        CompFeat.Select(False)
+                        BoardComp.Select(False)
                         objSWModel.EditPart2(True, True, PlaneChanged)
                         objSWModel.ClearSelection2(True)
-                        DeviceName = GetFeatureName(clsBaseComponent.ComponentType.SK_TESTPOINTKEEPOUT, FeatureNames, objBoardChangesIn.TestPKeepOuts(i).Name)
+                        NewFeatureName = GetFeatureName(clsBaseComponent.ComponentType.SK_TESTPOINTKEEPOUT, FeatureNames, objBoardChangesIn.TestPKeepOuts(i).Name)
 
                         clsOptions.Instance.GetGeometryColour(False, clsBaseComponent.ComponentType.SK_TESTPOINTKEEPOUT, r, g, b, t)
-                        ModelGeometry(objBoardChangesIn.TestPKeepOuts(i), currentAlignment, DeviceName, r, g, b, t, stSketchPlane)
+                        ModelGeometry(objBoardChangesIn.TestPKeepOuts(i), currentAlignment, NewFeatureName, r, g, b, t, stSketchPlane)
                         objSWModel.EditAssembly()
 
-                        DeletedFeat = True
+                        GeometryRemodelled = True
                     End If
                 End If
             Next
@@ -852,16 +852,16 @@ NEXT_COMPONENT:
             For i = 0 To objBoardChangesIn.nTraceKeepOuts - 1
                 If (itemToUpdate = "" Or itemToUpdate = "TK") Then
                     If Not objBoardChangesIn.TraceKeepOuts(i).Changed = clsInstance.InstanceChanged.NOT_CHANGED Then
-                        CompFeat.Select(False)
+                        BoardComp.Select(False)
                         objSWModel.EditPart2(True, True, PlaneChanged)
                         objSWModel.ClearSelection2(True)
-                        DeviceName = GetFeatureName(clsBaseComponent.ComponentType.SK_TRACEKEEPOUT, FeatureNames, objBoardChangesIn.TraceKeepOuts(i).Name)
+                        NewFeatureName = GetFeatureName(clsBaseComponent.ComponentType.SK_TRACEKEEPOUT, FeatureNames, objBoardChangesIn.TraceKeepOuts(i).Name)
 
                         clsOptions.Instance.GetGeometryColour(False, clsBaseComponent.ComponentType.SK_TRACEKEEPOUT, r, g, b, t)
-                        ModelGeometry(objBoardChangesIn.TraceKeepOuts(i), currentAlignment, DeviceName, r, g, b, t, stSketchPlane)
+                        ModelGeometry(objBoardChangesIn.TraceKeepOuts(i), currentAlignment, NewFeatureName, r, g, b, t, stSketchPlane)
                         objSWModel.EditAssembly()
 
-                        DeletedFeat = True
+                        GeometryRemodelled = True
                     End If
                 End If
             Next
@@ -870,15 +870,15 @@ NEXT_COMPONENT:
             For i = 0 To objBoardChangesIn.nViaKeepOuts - 1
                 If (itemToUpdate = "" Or itemToUpdate = "VK") Then
                     If Not objBoardChangesIn.ViaKeepOuts(i).Changed = clsInstance.InstanceChanged.NOT_CHANGED Then
-                        CompFeat.Select(False)
+                        BoardComp.Select(False)
                         objSWModel.EditPart2(True, True, PlaneChanged)
                         objSWModel.ClearSelection2(True)
-                        DeviceName = GetFeatureName(clsBaseComponent.ComponentType.SK_VIAKEEPOUT, FeatureNames, objBoardChangesIn.ViaKeepOuts(i).Name)
+                        NewFeatureName = GetFeatureName(clsBaseComponent.ComponentType.SK_VIAKEEPOUT, FeatureNames, objBoardChangesIn.ViaKeepOuts(i).Name)
                         clsOptions.Instance.GetGeometryColour(False, clsBaseComponent.ComponentType.SK_VIAKEEPOUT, r, g, b, t)
-                        ModelGeometry(objBoardChangesIn.ViaKeepOuts(i), currentAlignment, DeviceName, r, g, b, t, stSketchPlane)
+                        ModelGeometry(objBoardChangesIn.ViaKeepOuts(i), currentAlignment, NewFeatureName, r, g, b, t, stSketchPlane)
                         objSWModel.EditAssembly()
 
-                        DeletedFeat = True
+                        GeometryRemodelled = True
                     End If
                 End If
             Next
@@ -887,15 +887,15 @@ NEXT_COMPONENT:
             For i = 0 To objBoardChangesIn.nSoldermaskKeepOuts - 1
                 If (itemToUpdate = "" Or itemToUpdate = "SM") Then
                     If Not objBoardChangesIn.SoldermaskKeepOuts(i).Changed = clsInstance.InstanceChanged.NOT_CHANGED Then
-                        CompFeat.Select(False)
+                        BoardComp.Select(False)
                         objSWModel.EditPart2(True, True, PlaneChanged)
                         objSWModel.ClearSelection2(True)
-                        DeviceName = GetFeatureName(clsBaseComponent.ComponentType.SK_SOLDERMASKKEEPOUT, FeatureNames, objBoardChangesIn.SoldermaskKeepOuts(i).Name)
+                        NewFeatureName = GetFeatureName(clsBaseComponent.ComponentType.SK_SOLDERMASKKEEPOUT, FeatureNames, objBoardChangesIn.SoldermaskKeepOuts(i).Name)
                         clsOptions.Instance.GetGeometryColour(False, clsBaseComponent.ComponentType.SK_SOLDERMASKKEEPOUT, r, g, b, t)
-                        ModelGeometry(objBoardChangesIn.SoldermaskKeepOuts(i), currentAlignment, DeviceName, r, g, b, t, stSketchPlane)
+                        ModelGeometry(objBoardChangesIn.SoldermaskKeepOuts(i), currentAlignment, NewFeatureName, r, g, b, t, stSketchPlane)
                         objSWModel.EditAssembly()
 
-                        DeletedFeat = True
+                        GeometryRemodelled = True
                     End If
                 End If
             Next
@@ -906,7 +906,7 @@ NEXT_COMPONENT:
 
             ' True if any recognised board feature was visited or any geometry was modelled, even
             ' when nothing was deleted.
-            If DeletedFeat Or SketchFeat Then
+            If GeometryRemodelled Or BoardFeatureSeen Then
                 UpdateBoardEntities = True
                 Exit Function
             Else
