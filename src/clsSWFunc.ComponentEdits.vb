@@ -21,7 +21,7 @@ Partial Public Class clsSWFunc
     Private Function GetFeatureName(ByVal featureType As cwUDTDEF.clsBaseComponent.ComponentType, ByVal featureNames As List(Of String), ByVal nameSuffix As String) As String
         'AllFeatureNames contains all features names created so far - new ones are passed back in for appending to AllFeatures list
         Dim stName As String
-        Dim lngCounter As Integer = 1
+        Dim suffixNumber As Integer = 1
         stName = cwOPTDEF.clsOptions.Instance.GetCADFeatureName(featureType)
         If nameSuffix <> "" Then
             stName = stName & " " & nameSuffix
@@ -29,8 +29,8 @@ Partial Public Class clsSWFunc
         'Check if already used
         GetFeatureName = stName
         Do While featureNames.Contains(GetFeatureName.ToUpper)
-            GetFeatureName = stName & "_" & lngCounter
-            lngCounter = lngCounter + 1
+            GetFeatureName = stName & "_" & suffixNumber
+            suffixNumber = suffixNumber + 1
         Loop
     End Function
     ''' <summary>
@@ -88,8 +88,8 @@ Partial Public Class clsSWFunc
         'Purpose : For each shape in the baseComponents
         '          Set its shape Ypos and Xpos to the base component Ypos Xpos
         Dim bSuccess As Boolean
-        Dim bcbc As Boolean = False
-        Dim baseOne As cwUDTDEF.clsBaseComponent
+        Dim anyDrawn As Boolean = False
+        Dim baseComponent As cwUDTDEF.clsBaseComponent
 
         Try
             bSuccess = Me.objSWModel.Extension.SelectByID2(fullPlaneName, "PLANE", 0, 0, 0, False, 0, Nothing, 0)
@@ -98,24 +98,24 @@ Partial Public Class clsSWFunc
             Me.objSWModel.ClearSelection2(True)
 
             For ic As Integer = 0 To UBound(baseComponentsIn)
-                baseOne = baseComponentsIn(ic)
+                baseComponent = baseComponentsIn(ic)
                 ' A failure on one component is shown to the user and the loop goes on with the
                 ' next one.
-                If Not baseOne.IsFilteredOut Then
+                If Not baseComponent.IsFilteredOut Then
                     Try
-                        bSuccess = Me.ModelGeometry(baseOne, 0, orientationIn, baseComponentsIn(ic).Name, rVal, gVal, bVal, tVal, baseOne.Xpos, baseOne.Ypos, 0, False, "", "")
+                        bSuccess = Me.ModelGeometry(baseComponent, 0, orientationIn, baseComponentsIn(ic).Name, rVal, gVal, bVal, tVal, baseComponent.Xpos, baseComponent.Ypos, 0, False, "", "")
                     Catch ex As Exception
                         MsgBox(ex.ToString)
                     End Try
 
-                    If bSuccess Then bcbc = True
+                    If bSuccess Then anyDrawn = True
                 End If
             Next
             ' The extrusion depth and Z height are always taken from element 0, even when that
             ' element was filtered out.
-            If bcbc Then
+            If anyDrawn Then
                 'Sketch is still open - assuming last shape has the correct z height
-                Me.ExtrudeAndColour(nameIn, baseComponentsIn(0).Shape.Extrusions(0), rVal, gVal, bVal, tVal, CType(baseComponentsIn(0).Shape, cwUDTDEF.clsLocation).Zpos, False)
+                Me.ExtrudeAndColour(nameIn, baseComponentsIn(0).Shape.Extrusions(0), rVal, gVal, bVal, tVal, baseComponentsIn(0).Shape.Zpos, False)
                 Return True
             Else
                 ' Nothing was drawn, so the open sketch is closed instead of being extruded.
@@ -192,10 +192,10 @@ Partial Public Class clsSWFunc
                     ' Shape coordinates are in millimetres and the sketch calls take metres. For
                     ' example, x1 = 5, xOffset = 10 and Xpos = 2.5 give 17.5 mm, which is passed
                     ' as 0.0175.
-                    x1 = (CType(seg, clsLineSegment).x1 + xOffset + CType(shapeIn, cwUDTDEF.clsLocation).Xpos) / 1000
-                    y1 = (CType(seg, clsLineSegment).y1 + yOffset + CType(shapeIn, cwUDTDEF.clsLocation).Ypos) / 1000
-                    x2 = (CType(seg, clsLineSegment).x2 + xOffset + CType(shapeIn, cwUDTDEF.clsLocation).Xpos) / 1000
-                    y2 = (CType(seg, clsLineSegment).y2 + yOffset + CType(shapeIn, cwUDTDEF.clsLocation).Ypos) / 1000
+                    x1 = (seg.x1 + xOffset + shapeIn.Xpos) / 1000
+                    y1 = (seg.y1 + yOffset + shapeIn.Ypos) / 1000
+                    x2 = (seg.x2 + xOffset + shapeIn.Xpos) / 1000
+                    y2 = (seg.y2 + yOffset + shapeIn.Ypos) / 1000
 
                     Select Case seg.segType
                         Case cwUDTDEF.clsLineSegment.enumsegType.Line
@@ -205,18 +205,18 @@ Partial Public Class clsSWFunc
                             ' The sign of IncludeAngle picks the arc direction. ArcCentre always
                             ' gets the angle's magnitude, with the sign passed separately as -1 or
                             ' 1.
-                            If CType(seg, cwUDTDEF.clsLineSegment).IncludeAngle < 0 Then
-                                Me.ArcCentre(x1, y1, x2, y2, System.Math.Abs(CType(seg, cwUDTDEF.clsLineSegment).IncludeAngle), -1, centreX, centreY)
+                            If seg.IncludeAngle < 0 Then
+                                Me.ArcCentre(x1, y1, x2, y2, System.Math.Abs(seg.IncludeAngle), -1, centreX, centreY)
                                 Me.DrawArc(x1, y1, x2, y2, centreX, centreY, True, addConstraints)
                             Else
-                                Me.ArcCentre(x1, y1, x2, y2, System.Math.Abs(CType(seg, cwUDTDEF.clsLineSegment).IncludeAngle), 1, centreX, centreY)
+                                Me.ArcCentre(x1, y1, x2, y2, System.Math.Abs(seg.IncludeAngle), 1, centreX, centreY)
                                 Me.DrawArc(x1, y1, x2, y2, centreX, centreY, False, addConstraints)
                             End If
 
                         Case cwUDTDEF.clsLineSegment.enumsegType.Circle
                             ' Circles with a zero or negative diameter are skipped.
-                            If CType(seg, cwUDTDEF.clsLineSegment).Diameter > 0 Then
-                                Me.DrawCircle(x1, y1, CType(seg, cwUDTDEF.clsLineSegment).Diameter, addConstraints, Nothing)
+                            If seg.Diameter > 0 Then
+                                Me.DrawCircle(x1, y1, seg.Diameter, addConstraints, Nothing)
                             End If
                     End Select
                 Next
@@ -274,7 +274,7 @@ Partial Public Class clsSWFunc
     ''' </summary>
     Public Function ChangeConfigurationByRefDes(ByRef ComponentIn As cwUDTDEF.clsComponent, ByVal instanceNo As Integer, ByVal desiredInstanceHeight As Double) As Boolean
         Dim bFound As Boolean = False
-        Dim bAllowHook As Boolean = Me.objSWApp.GetDocumentVisible(swDocumentTypes_e.swDocPART)
+        Dim partDocsVisible As Boolean = Me.objSWApp.GetDocumentVisible(swDocumentTypes_e.swDocPART)
         Dim bHideDoc As Boolean = False
         Dim lngErrors As Long
         Dim lngWarnings As Long
@@ -314,13 +314,13 @@ Partial Public Class clsSWFunc
                 For j As Integer = 0 To valNames.Count - 1
                     If valNames(j) = "D1@Component_Outline" Then
                         Dim currentInstanceHeight As Double = Convert.ToDouble(valValues(j))
-                        If CType(units(0), Int32) = swUnitsLinear_e.swMM Then 'Millimeters 
+                        If units(0) = swUnitsLinear_e.swMM Then 'Millimeters 
                             currentInstanceHeight = currentInstanceHeight
-                        ElseIf CType(units(0), Int32) = swUnitsLinear_e.swCM Then 'Centimeters 
+                        ElseIf units(0) = swUnitsLinear_e.swCM Then 'Centimeters 
                             currentInstanceHeight = currentInstanceHeight / 0.1
-                        ElseIf CType(units(0), Int32) = swUnitsLinear_e.swMETER Then 'Meters
+                        ElseIf units(0) = swUnitsLinear_e.swMETER Then 'Meters
                             currentInstanceHeight = currentInstanceHeight / 0.001
-                        ElseIf CType(units(0), Int32) = swUnitsLinear_e.swINCH Then 'Inches
+                        ElseIf units(0) = swUnitsLinear_e.swINCH Then 'Inches
                             currentInstanceHeight = currentInstanceHeight * 25.4
                         End If
 
@@ -341,7 +341,7 @@ Partial Public Class clsSWFunc
                 ' the same name does not block the add. When DisplayUnits is not 0, the value
                 ' stored is the height in inches.
                 swConfig.CustomPropertyManager.Delete(cwOPTDEF.clsOptions.Instance.PropCompHeight)
-                If cwOPTDEF.clsOptions.Instance.DisplayUnits = 0 Then 'metric
+                If cwOPTDEF.clsOptions.Instance.DisplayUnits = cwOPTDEF.clsOptions.enumDisplayUnits.enDisplayUnitsMetric Then 'metric
                     swCompModel.AddCustomInfo3(swConfig.Name, cwOPTDEF.clsOptions.Instance.PropCompHeight,
                                     swCustomInfoType_e.swCustomInfoDouble,
                                     desiredInstanceHeight)
@@ -366,7 +366,7 @@ Partial Public Class clsSWFunc
                 swComp.ReferencedConfiguration = desiredInstanceHeight.ToString
 
                 swNewConfig.CustomPropertyManager.Delete(cwOPTDEF.clsOptions.Instance.PropCompHeight)
-                If cwOPTDEF.clsOptions.Instance.DisplayUnits = 0 Then 'metric
+                If cwOPTDEF.clsOptions.Instance.DisplayUnits = cwOPTDEF.clsOptions.enumDisplayUnits.enDisplayUnitsMetric Then 'metric
                     swCompModel.AddCustomInfo3(desiredInstanceHeight.ToString, cwOPTDEF.clsOptions.Instance.PropCompHeight,
                                     swCustomInfoType_e.swCustomInfoDouble,
                                     desiredInstanceHeight)
@@ -437,15 +437,15 @@ Partial Public Class clsSWFunc
         'Inputs  : NameIn
         Dim swComp As Component2 = Nothing
         Dim swModel As ModelDoc2
-        Dim nComps As Object
+        Dim children As Object
 
         Try
             swModel = CType(Me.objSWApp.ActiveDoc, ModelDoc2)
             If swModel.GetType = swDocumentTypes_e.swDocASSEMBLY Then
-                nComps = CType(CType(swModel.GetActiveConfiguration, Configuration).GetRootComponent, Component2).GetChildren
-                For i As Integer = 1 To UBound(nComps) + 1
-                    swComp = CType(nComps(i - 1), Component2)
-                    If CType(swComp, Component2).Name = NameIn Then
+                children = CType(CType(swModel.GetActiveConfiguration, Configuration).GetRootComponent, Component2).GetChildren
+                For i As Integer = 1 To UBound(children) + 1
+                    swComp = CType(children(i - 1), Component2)
+                    If swComp.Name = NameIn Then
                         Found = True
                         Return swComp
                     End If
@@ -471,7 +471,7 @@ Partial Public Class clsSWFunc
         'Inputs  : RefDes
         Dim swComp As Component2 = Nothing
         Dim swModel As ModelDoc2
-        Dim nComps As Object
+        Dim children As Object
         Dim ID As String = ""
         Dim Name As String = ""
         Dim RefDes As String = ""
@@ -482,9 +482,9 @@ Partial Public Class clsSWFunc
             swModel = CType(Me.objSWApp.ActiveDoc, ModelDoc2)
             If swModel.GetType = swDocumentTypes_e.swDocASSEMBLY Then
 
-                nComps = CType(CType(swModel.GetActiveConfiguration, Configuration).GetRootComponent, Component2).GetChildren
-                For i As Integer = 1 To UBound(nComps) + 1
-                    swComp = CType(nComps(i - 1), Component2)
+                children = CType(CType(swModel.GetActiveConfiguration, Configuration).GetRootComponent, Component2).GetChildren
+                For i As Integer = 1 To UBound(children) + 1
+                    swComp = CType(children(i - 1), Component2)
                     GetComponentAttribute(swComp, ID, Name, RefDes, Numb)
                     If RefDes = RefDesIn Then
                         Found = True
@@ -514,7 +514,7 @@ Partial Public Class clsSWFunc
         Try
             Me.objSWModel = CType(Me.objSWApp.ActiveDoc, ModelDoc2)
 
-            If CType(Me.objSWModel, ModelDoc2).GetType = swDocumentTypes_e.swDocASSEMBLY Then
+            If Me.objSWModel.GetType = swDocumentTypes_e.swDocASSEMBLY Then
                 Me.objSWAssy = CType(Me.objSWApp.ActiveDoc, AssemblyDoc)
 
                 Dim selectionMgr As SelectionMgr = Me.objSWAssy.SelectionManager
@@ -545,7 +545,7 @@ Partial Public Class clsSWFunc
         Try
             Me.objSWModel = CType(Me.objSWApp.ActiveDoc, ModelDoc2)
 
-            If CType(Me.objSWModel, ModelDoc2).GetType = swDocumentTypes_e.swDocASSEMBLY Then
+            If Me.objSWModel.GetType = swDocumentTypes_e.swDocASSEMBLY Then
                 Me.objSWAssy = CType(Me.objSWApp.ActiveDoc, AssemblyDoc)
                 Dim selectionMgr As SelectionMgr = Me.objSWAssy.SelectionManager
                 Dim selectedObject As Object = selectionMgr.GetSelectedObject5(1)
