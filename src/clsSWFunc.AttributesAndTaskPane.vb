@@ -138,8 +138,8 @@ Partial Public Class clsSWFunc
     Private Function AddComponentAttribute(ByRef objSWAssy As AssemblyDoc, ByRef CurrentComponent As Component2, ByVal PackageName As String, PartNo As String, RefDes As String, Identifier As String) As Boolean
         'This function will check if the attributes are there
         'In event they have been Deleted the Attributes will be added (again)
-        Dim CleanAttribute As Attribute = Nothing
-        Dim CleanName As String = "CWX"
+        Dim NewAttribute As Attribute = Nothing
+        Dim AttNamePrefix As String = "CWX"
         Dim AttName As String = ""
         ' Register the CAD Works parameters
         Try
@@ -154,21 +154,21 @@ Partial Public Class clsSWFunc
                 ' Successive names CWX_0, CWX_1 and so on are tried until CreateInstance5
                 ' returns an instance, as long as each failure is a name already taken. AttID is
                 ' a class field, so the numbering carries on across calls and components.
-                While CleanAttribute Is Nothing
-                    AttName = CleanName & "_" & Me.AttID
+                While NewAttribute Is Nothing
+                    AttName = AttNamePrefix & "_" & Me.AttID
                     If Me.AttributeType = 3 Then
-                        CleanAttribute = swAttDef2010.CreateInstance5(objSWAssy, CurrentComponent, AttName, 1, 1)
+                        NewAttribute = swAttDef2010.CreateInstance5(objSWAssy, CurrentComponent, AttName, 1, 1)
                     Else
-                        CleanAttribute = swAttDef.CreateInstance5(objSWAssy, CurrentComponent, AttName, 1, 1)
+                        NewAttribute = swAttDef.CreateInstance5(objSWAssy, CurrentComponent, AttName, 1, 1)
                     End If
                     ' AttID is advanced after a success too, so the next call starts at a new
                     ' name.
                     Me.AttID += 1
                     ' A failure with a free name is not cured by the next name.
-                    If CleanAttribute Is Nothing AndAlso CType(objSWAssy, ModelDoc2).FeatureByName(AttName) Is Nothing Then Return False
+                    If NewAttribute Is Nothing AndAlso CType(objSWAssy, ModelDoc2).FeatureByName(AttName) Is Nothing Then Return False
                 End While
                 'Get the att parameters
-                AttRefDesValue = CleanAttribute.GetParameter(Me.AttRefDesName)
+                AttRefDesValue = NewAttribute.GetParameter(Me.AttRefDesName)
                 ' An empty RefDes leaves the attribute's designator parameter as it is.
                 If RefDes <> "" Then
                     AttRefDesValue.SetStringValue2(RefDes, swInConfigurationOpts_e.swAllConfiguration, "")
@@ -183,12 +183,12 @@ Partial Public Class clsSWFunc
                         End If
                     End If
                 End If
-                AttPackValue = CleanAttribute.GetParameter(Me.AttPackName)
+                AttPackValue = NewAttribute.GetParameter(Me.AttPackName)
                 If PackageName <> "" Then AttPackValue.SetStringValue2(PackageName, swInConfigurationOpts_e.swAllConfiguration, "")
-                AttPartNoValue = CleanAttribute.GetParameter(Me.AttPartNoName)
+                AttPartNoValue = NewAttribute.GetParameter(Me.AttPartNoName)
                 If PartNo <> "" Then AttPartNoValue.SetStringValue2(PartNo, swInConfigurationOpts_e.swAllConfiguration, "")
                 If Me.AttributeType = 3 Then
-                    AttIdentifierValue = CleanAttribute.GetParameter(Me.AttIdentifier)
+                    AttIdentifierValue = NewAttribute.GetParameter(Me.AttIdentifier)
                     If Identifier <> "" Then
                         AttIdentifierValue.SetStringValue2(Identifier, swInConfigurationOpts_e.swAllConfiguration, "")
                     End If
@@ -217,7 +217,7 @@ Partial Public Class clsSWFunc
         End If
         ' Only a return value of 2 lets the update proceed. ActiveDoc is then taken as an
         ' AssemblyDoc.
-        If CurrentlyOpenDocument2() <> 2 Then
+        If CurrentlyOpenDocument2() <> swDocumentTypes_e.swDocASSEMBLY Then
             Return False
         End If
 
@@ -228,14 +228,14 @@ Partial Public Class clsSWFunc
                 Dim filename As String = itemDict.Key
                 Dim refDes As String = itemDict.Value
 
-                Dim runningNumber As Boolean = False
+                Dim refDesApplied As Boolean = False
 
                 ' Only Boards(0) is searched. Components whose Buildstatus is not 1 are
                 ' skipped.
                 For i As Integer = 0 To objRevisions.latest.objECAD.Boards(0).nComponents - 1
-                    ' Once runningNumber is set, the remaining components are skipped. Each
+                    ' Once refDesApplied is set, the remaining components are skipped. Each
                     ' designator is therefore applied to at most one instance.
-                    If runningNumber Or Not (objRevisions.latest.objECAD.Boards(0).Components(i).Buildstatus = 1) Then Continue For
+                    If refDesApplied Or Not (objRevisions.latest.objECAD.Boards(0).Components(i).Buildstatus = 1) Then Continue For
 
                     For j As Integer = 0 To objRevisions.latest.objECAD.Boards(0).Components(i).nInstances - 1
                         If Not (objRevisions.latest.objECAD.Boards(0).Components(i).Instances(j).RefDes = refDes) Then Continue For
@@ -243,23 +243,22 @@ Partial Public Class clsSWFunc
                         Dim componentPath As String = objRevisions.latest.objECAD.Boards(0).Components(i).CADPath
 
                         If componentPath.Length > 0 Then
-                            Dim sepPosition As Char = "\"c
                             ' The instance name is the file's base name, a dash and the
                             ' one-based instance index. For example, CADPath
                             ' "C:\lib\R0603.SLDPRT" with j = 0 gives "R0603-1".
-                            Dim newFileName As String = componentPath.Substring(componentPath.LastIndexOfAny({sepPosition, "/"c}) + 1)
+                            Dim newFileName As String = componentPath.Substring(componentPath.LastIndexOfAny({"\"c, "/"c}) + 1)
                             Dim extensionStartPos As Integer = -1
                             extensionStartPos = newFileName.LastIndexOf(".")
                             ' A file name without a "." makes LastIndexOf return -1 and
                             ' Substring throw. The whole update then returns False and
                             ' RebuildAssembly is not called.
-                            Dim filterFileName As String = newFileName.Substring(0, extensionStartPos)
-                            filterFileName = filterFileName & "-" & (j + 1).ToString
+                            Dim instanceName As String = newFileName.Substring(0, extensionStartPos)
+                            instanceName = instanceName & "-" & (j + 1).ToString
 
 
                             ' No component with that name leaves assyComponent as Nothing, and
                             ' the designator is skipped without error.
-                            Dim assyComponent As Component2 = objSWAssy.GetComponentByName(filterFileName)
+                            Dim assyComponent As Component2 = objSWAssy.GetComponentByName(instanceName)
 
 
                             If Not IsNothing(assyComponent) Then
@@ -269,7 +268,7 @@ Partial Public Class clsSWFunc
 
                         ' This is set even when CADPath was empty, so the designator still
                         ' counts as handled.
-                        runningNumber = True
+                        refDesApplied = True
                         Exit For
                     Next
                 Next
@@ -509,12 +508,12 @@ Partial Public Class clsSWFunc
         Dim AlignString As String = ""
         Dim IsAlignmentVariable As Boolean
 
-        Dim onOrientation As Byte = 0
+        Dim storedAlignment As Byte = 0
 
         Try
             'get the orientation used by the assembly file
             If Not objSWModel Is Nothing Then
-                If objSWModel.GetType = 2 Then
+                If objSWModel.GetType = swDocumentTypes_e.swDocASSEMBLY Then
                     'gets the lightweight components to be resolved
                     CObj(objSWModel).ResolveAllLightWeightComponents(False)
                 End If
@@ -522,29 +521,29 @@ Partial Public Class clsSWFunc
                 AlignString = GetCustomProperty("", "CW_Orientation", IsAlignmentVariable)
 
                 If AlignString = "" Then
-                    onOrientation = 0
+                    storedAlignment = 0
                 Else
                     ' A value that is not numeric or is above 255 throws here and is treated
                     ' as 0.
-                    onOrientation = CByte(AlignString)
+                    storedAlignment = CByte(AlignString)
                 End If
                 'No align config so just be default
                 If Not IsAlignmentVariable Then
-                    onOrientation = 0
+                    storedAlignment = 0
                 End If
 
             End If
         Catch
-            onOrientation = 0
+            storedAlignment = 0
         End Try
 
         Try
-            If onOrientation = 0 Then
+            If storedAlignment = 0 Then
                 ' This replaces the class-level objSWModel with the active document as a side
                 ' effect.
                 objSWModel = GetActiveModelDoc2()
                 If Not objSWModel Is Nothing Then
-                    If objSWModel.GetType = 2 Then
+                    If objSWModel.GetType = swDocumentTypes_e.swDocASSEMBLY Then
                         'gets the lightweight components to be resolved
                         CObj(objSWModel).ResolveAllLightWeightComponents(False)
                     End If
@@ -552,19 +551,19 @@ Partial Public Class clsSWFunc
                     AlignString = GetCustomProperty("", "CW_Orientation", IsAlignmentVariable)
 
                     If AlignString = "" Then
-                        onOrientation = 0
+                        storedAlignment = 0
                     Else
-                        onOrientation = CByte(AlignString)
+                        storedAlignment = CByte(AlignString)
                     End If
                     'No align config so just be default
                     If Not IsAlignmentVariable Then
-                        onOrientation = 0
+                        storedAlignment = 0
                     End If
 
                 End If
 
             End If
-            Return onOrientation
+            Return storedAlignment
         Catch ex As Exception
             Return 0
         End Try
