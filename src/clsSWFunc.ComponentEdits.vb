@@ -76,9 +76,9 @@ Partial Public Class clsSWFunc
         Return blnFound
     End Function
     Private Function ModelGeometry(ByRef baseComponentIn As cwUDTDEF.clsBaseComponent, ByVal orientationIn As Byte, ByVal nameIn As String, ByVal rVal As Byte, ByVal gVal As Byte, ByVal bVal As Byte, ByVal tVal As Byte, ByVal fullPlaneName As String) As Boolean
-        Dim bc(0) As cwUDTDEF.clsBaseComponent
-        bc(0) = baseComponentIn
-        Return ModelGeometry(bc, orientationIn, nameIn, rVal, gVal, bVal, tVal, fullPlaneName)
+        Dim baseComponents(0) As cwUDTDEF.clsBaseComponent
+        baseComponents(0) = baseComponentIn
+        Return ModelGeometry(baseComponents, orientationIn, nameIn, rVal, gVal, bVal, tVal, fullPlaneName)
     End Function
     ''' <summary>
     ''' Opens a sketch on the named plane and draws every component that is not filtered out at its

@@ -46,8 +46,8 @@ Partial Public Class clsSWFunc
                 Dim tempPath As String = System.IO.Path.GetTempPath()
                 ' LastIndexOf returns -1 when there is no backslash, so Substring(0) keeps the
                 ' whole string as the file name.
-                Dim xpos As Integer = tracesBMP.LastIndexOf("\"c)
-                tracesBMPTemp = tracesBMP.Substring(xpos + 1)
+                Dim lastSeparator As Integer = tracesBMP.LastIndexOf("\"c)
+                tracesBMPTemp = tracesBMP.Substring(lastSeparator + 1)
                 tracesBMPTemp = tempPath & tracesBMPTemp
                 If File.Exists(tracesBMPTemp) Then
                     File.SetAttributes(tracesBMPTemp, FileAttributes.Normal)
