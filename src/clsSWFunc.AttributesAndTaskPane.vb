@@ -46,7 +46,7 @@ Partial Public Class clsSWFunc
         ' AttributeType is 1 for the three-parameter definition, 3 for the four-parameter one
         ' and 0 when neither registered. It is reset here so that an exception, which the
         ' empty Catch swallows, leaves it at 0 and callers run this again next time.
-        Me.AttributeType = 0
+        Me.AttributeType = swAttributeType_e.Nothing
 
         Try
             Cursor.Current = Cursors.WaitCursor
@@ -100,7 +100,7 @@ Partial Public Class clsSWFunc
                         Me.AttributeType = 3
                     Else
                         'Somethings gone badly wrong attribute settings are off
-                        Me.AttributeType = 0
+                        Me.AttributeType = swAttributeType_e.Nothing
                     End If
                 End If
 
@@ -117,7 +117,7 @@ Partial Public Class clsSWFunc
                     Me.AttributeType = 3
                 Else
                     'Somethings gone badly wrong attribute settings are off
-                    Me.AttributeType = 0
+                    Me.AttributeType = swAttributeType_e.Nothing
                 End If
 
             End If
@@ -145,7 +145,7 @@ Partial Public Class clsSWFunc
         Try
 
             'if unknown then set type      
-            If Me.AttributeType = 0 Then
+            If Me.AttributeType = swAttributeType_e.Nothing Then
                 DefineAttributeDef()
             End If
 
@@ -366,7 +366,7 @@ Partial Public Class clsSWFunc
         ' Register the CAD Works parameters
         Try
             'if unknown then set type      
-            If Me.AttributeType = 0 Then
+            If Me.AttributeType = swAttributeType_e.Nothing Then
                 DefineAttributeDef()
             End If
 
@@ -586,7 +586,7 @@ Partial Public Class clsSWFunc
                     Return True
 
                     'Look for an input axis
-                ElseIf objSWModel.GetType = swDocumentTypes_e.swDocASSEMBLY And GetCurrentAssyAlignment() <> 0 And FoundBoardComponent() And clsOptions.Instance.SelectBoardFace = ctlBoardFace.etlBoardFace.swUnknown Then
+                ElseIf objSWModel.GetType = swDocumentTypes_e.swDocASSEMBLY And GetCurrentAssyAlignment() <> assyAlignmentUDF.NotDefined And FoundBoardComponent() And clsOptions.Instance.SelectBoardFace = ctlBoardFace.etlBoardFace.swUnknown Then
                     RaiseEvent WizardCompleted()
                     Return True
                 End If

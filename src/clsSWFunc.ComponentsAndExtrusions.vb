@@ -68,7 +68,7 @@ Partial Public Class clsSWFunc
             orientation = GetCurrentAssyAlignment()
             ' An alignment of 0 means none is stored in the assembly, so the configured default
             ' orientation is used.
-            If orientation = 0 Then
+            If orientation = assyAlignmentUDF.NotDefined Then
                 orientation = clsOptions.Instance.Orientation
             End If
 
@@ -913,11 +913,11 @@ Partial Public Class clsSWFunc
             ' Alignments 1, 2 and 3 show Front, Top and Right. Any other value leaves the view
             ' unchanged but still zooms to fit.
             Select Case AssyAlignment
-                Case 1
+                Case eASSYAlignment.eA90DegreeRotation
                     objSWModel.ShowNamedView2("*Front", swStandardViews_e.swFrontView)
-                Case 2
+                Case eASSYAlignment.eBOARDALIGNY
                     objSWModel.ShowNamedView2("*Top", swStandardViews_e.swTopView)
-                Case 3
+                Case eASSYAlignment.eBOARDALIGNX
                     objSWModel.ShowNamedView2("*Right", swStandardViews_e.swRightView)
             End Select
 
@@ -941,11 +941,11 @@ Partial Public Class clsSWFunc
 
             ' These are the opposite views to ZoomToFront for the same alignment values.
             Select Case AssyAlignment
-                Case 1
+                Case eASSYAlignment.eA90DegreeRotation
                     objSWModel.ShowNamedView2("*Back", swStandardViews_e.swBackView)
-                Case 2
+                Case eASSYAlignment.eBOARDALIGNY
                     objSWModel.ShowNamedView2("*Bottom", swStandardViews_e.swBottomView)
-                Case 3
+                Case eASSYAlignment.eBOARDALIGNX
                     objSWModel.ShowNamedView2("*Left", swStandardViews_e.swLeftView)
             End Select
 

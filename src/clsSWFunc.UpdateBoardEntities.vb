@@ -109,7 +109,7 @@ Partial Public Class clsSWFunc
             currentAlignment = GetCurrentAssyAlignment()
 
             'Return if the assembly is ambiguously located or in error
-            If currentAlignment = 0 Then
+            If currentAlignment = assyAlignmentUDF.NotDefined Then
                 UpdateBoardEntities = False
                 Exit Function
 
