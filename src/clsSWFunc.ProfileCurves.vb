@@ -88,8 +88,8 @@ Partial Public Class clsSWFunc
         Dim startPt(2) As Double
         Dim ctrPt(2) As Double
         Dim endPt(2) As Double
-        Dim z_axis(2) As Double
         Dim x_axis(2) As Double
+        Dim z_axis(2) As Double
         Dim swMathPt As MathPoint
         Dim swMathVect As MathVector
         Dim shapeCtrPtX As Double, shapeCtrPtY As Double
@@ -138,20 +138,19 @@ Partial Public Class clsSWFunc
                         Continue For
                     End If
 
-                    ' The caller passes x_axis and z_axis in the opposite order to the parameter
-                    ' list. The caller's x_axis therefore receives the extrusion vector scaled by
-                    ' height (e.g. height 1.6 gives 0,0,0.0016 in orientation 1). Its z_axis
+                    ' z_axis receives the extrusion vector scaled by
+                    ' height (e.g. height 1.6 gives 0,0,0.0016 in orientation 1). Its x_axis
                     ' receives the in-plane unit direction. CreatePlanarSurface2 and CreateArc
                     ' below rely on this.
-                    GetPointsFromLineSegment(lineSegment, clsOptions.Instance.Orientation, ZOffset, height, startPt, ctrPt, endPt, x_axis, z_axis, xPos, yPos)
+                    GetPointsFromLineSegment(lineSegment, clsOptions.Instance.Orientation, ZOffset, height, startPt, ctrPt, endPt, z_axis, x_axis, xPos, yPos)
 
                     'If swSurface haven't been created. create it
                     If IsNothing(swSurface) = True Then
-                        ' x_axis here is the height vector, so no surface is made when height is 0
+                        ' z_axis here is the height vector, so no surface is made when height is 0
                         ' or the orientation is not 1, 2 or 3. GetProfileBody then returns
                         ' Nothing.
-                        If x_axis(0) <> 0# Or x_axis(1) <> 0# Or x_axis(2) <> 0# Then
-                            swSurface = swModeler.CreatePlanarSurface2(startPt, x_axis, z_axis)
+                        If z_axis(0) <> 0# Or z_axis(1) <> 0# Or z_axis(2) <> 0# Then
+                            swSurface = swModeler.CreatePlanarSurface2(startPt, z_axis, x_axis)
                         End If
                     End If
 
@@ -172,13 +171,13 @@ Partial Public Class clsSWFunc
                         Case clsLineSegment.enumsegType.arc
 
                             lineSegment.GetCentre(shapeCtrPtX, shapeCtrPtY)
-                            Dim shapeCtrPt As clsSWFunc.Point = New clsSWFunc.Point(lineSegment.x1, lineSegment.y1)
+                            Dim arcStartPt As clsSWFunc.Point = New clsSWFunc.Point(lineSegment.x1, lineSegment.y1)
                             Dim centrePt As clsSWFunc.Point = New clsSWFunc.Point(shapeCtrPtX, shapeCtrPtY)
                             ' The radius is the distance from the segment start to its centre in
                             ' board units. It is scaled to metres only when passed to CreateArc.
-                            radius = shapeCtrPt.GetDistance(centrePt)
+                            radius = arcStartPt.GetDistance(centrePt)
 
-                            curveArray(curveCount) = swModeler.CreateArc(ctrPt, x_axis, radius / 1000#, endPt, endPt)
+                            curveArray(curveCount) = swModeler.CreateArc(ctrPt, z_axis, radius / 1000#, endPt, endPt)
 
                             If IsNothing(curveArray(curveCount)) = False Then
                                 ' A negative included angle trims from end to start, so the arc
@@ -200,7 +199,7 @@ Partial Public Class clsSWFunc
                         Case Else
                             If lineSegment.Diameter <> 0# Then
                                 'Create the circle
-                                curveArray(curveCount) = swModeler.CreateArc(ctrPt, x_axis, lineSegment.Diameter / 2000, endPt, endPt)
+                                curveArray(curveCount) = swModeler.CreateArc(ctrPt, z_axis, lineSegment.Diameter / 2000, endPt, endPt)
                                 curveArray(curveCount) = curveArray(curveCount).CreateTrimmedCurve2(endPt(0), endPt(1), endPt(2), endPt(0), endPt(1), endPt(2))
                             Else
                                 'Remove the last entry of the array that represents the Diameter
@@ -224,12 +223,12 @@ Partial Public Class clsSWFunc
 
                     If (ls.segType = clsLineSegment.enumsegType.line) And (Abs(ls.x1 - ls.x2) < tol) And (Abs(ls.y1 - ls.y2) < tol) Then Continue For
 
-                    GetPointsFromLineSegment(ls, clsOptions.Instance.Orientation, ZOffset, height, startPt, ctrPt, endPt, x_axis, z_axis, xPos, yPos)
+                    GetPointsFromLineSegment(ls, clsOptions.Instance.Orientation, ZOffset, height, startPt, ctrPt, endPt, z_axis, x_axis, xPos, yPos)
 
                     'If swSurface haven't been created. create it
                     If IsNothing(swSurface) = True Then
-                        If x_axis(0) <> 0# Or x_axis(1) <> 0# Or x_axis(2) <> 0# Then
-                            swSurface = swModeler.CreatePlanarSurface2(startPt, x_axis, z_axis)
+                        If z_axis(0) <> 0# Or z_axis(1) <> 0# Or z_axis(2) <> 0# Then
+                            swSurface = swModeler.CreatePlanarSurface2(startPt, z_axis, x_axis)
                         End If
                     End If
 
@@ -250,11 +249,11 @@ Partial Public Class clsSWFunc
                         Case clsLineSegment.enumsegType.arc
 
                             ls.GetCentre(shapeCtrPtX, shapeCtrPtY)
-                            Dim shapeCtrPt As clsSWFunc.Point = New clsSWFunc.Point(ls.x1, ls.y1)
+                            Dim arcStartPt As clsSWFunc.Point = New clsSWFunc.Point(ls.x1, ls.y1)
                             Dim centrePt As clsSWFunc.Point = New clsSWFunc.Point(shapeCtrPtX, shapeCtrPtY)
-                            radius = shapeCtrPt.GetDistance(centrePt)
+                            radius = arcStartPt.GetDistance(centrePt)
 
-                            curveArray(curveCount) = swModeler.CreateArc(ctrPt, x_axis, radius / 1000#, endPt, endPt)
+                            curveArray(curveCount) = swModeler.CreateArc(ctrPt, z_axis, radius / 1000#, endPt, endPt)
                             If IsNothing(curveArray(curveCount)) = False Then
 
 
@@ -276,7 +275,7 @@ Partial Public Class clsSWFunc
                         Case Else
                             If ls.Diameter <> 0# Then
                                 'Create the circle
-                                curveArray(curveCount) = swModeler.CreateArc(ctrPt, x_axis, ls.Diameter / 2000, endPt, endPt)
+                                curveArray(curveCount) = swModeler.CreateArc(ctrPt, z_axis, ls.Diameter / 2000, endPt, endPt)
                                 curveArray(curveCount) = curveArray(curveCount).CreateTrimmedCurve2(endPt(0), endPt(1), endPt(2), endPt(0), endPt(1), endPt(2))
                             Else
                                 'Remove the last entry of the array that represents the Diameter
