@@ -14,10 +14,10 @@ Partial Public Class clsSWFunc
 
 #Region "Private Functions"
     Private Function GetSurfaceSegment(ByVal lineSegment As clsLineSegment, ByVal Orientation As Byte, ByVal zOffset As Double, ByVal height As Double, ByRef swModeler As Modeler, ByRef swMath As MathUtility) As Body2
-        Dim linePoint() As Double = New Double(2) {}
         Dim startPoint() As Double = New Double(2) {}
+        Dim endPoint() As Double = New Double(2) {}
         Dim centerPoint() As Double = New Double(2) {}
-        Dim axisPoint() As Double = New Double(2) {}
+        Dim axisVector() As Double = New Double(2) {}
         Dim normalVector() As Double = New Double(2) {}
         Dim edgePoint() As Double = New Double(2) {}
 
@@ -32,20 +32,20 @@ Partial Public Class clsSWFunc
             Return Nothing
         End If
 
-        GetPointsFromLineSegment(lineSegment, Orientation, zOffset, height, linePoint, centerPoint, startPoint, normalVector, axisPoint, 0.0, 0.0)
-        startMP = swMath.CreatePoint(linePoint)
-        endMP = swMath.CreatePoint(startPoint)
+        GetPointsFromLineSegment(lineSegment, Orientation, zOffset, height, startPoint, centerPoint, endPoint, normalVector, axisVector, 0.0, 0.0)
+        startMP = swMath.CreatePoint(startPoint)
+        endMP = swMath.CreatePoint(endPoint)
         Dim linevector As MathVector = endMP.Subtract(startMP)
 
         Dim lineCurve As Curve
         Dim planeSurface As Surface
         Dim resultBody As Body2
         If lineSegment.segType = clsLineSegment.enumsegType.segTypeLine Then
-            lineCurve = swModeler.CreateLine(linePoint, linevector.ArrayData)
+            lineCurve = swModeler.CreateLine(startPoint, linevector.ArrayData)
             planeSurface = swModeler.CreateSweptSurface(lineCurve, normalVector)
         ElseIf lineSegment.segType = clsLineSegment.enumsegType.segTypeArc Then
             ' The radius is Diameter / 2000. For example, Diameter 2 gives 0.001.
-            lineCurve = swModeler.CreateArc(CType(centerPoint, Object), CType(normalVector, Object), lineSegment.Diameter / 2000, CType(startPoint, Object), CType(startPoint, Object))
+            lineCurve = swModeler.CreateArc(CType(centerPoint, Object), CType(normalVector, Object), lineSegment.Diameter / 2000, CType(endPoint, Object), CType(endPoint, Object))
             If Not lineCurve Is Nothing Then
                 planeSurface = swModeler.CreateSweptSurface(lineCurve, normalVector)
             Else
@@ -56,41 +56,41 @@ Partial Public Class clsSWFunc
                 lineCurve = swModeler.CreateArc(CType(centerPoint, Object), CType(normalVector, Object), lineSegment.Diameter / 2000, CType(edgePoint, Object), CType(edgePoint, Object))
                 If lineCurve Is Nothing Then
                     ' Create line instead
-                    lineCurve = swModeler.CreateLine(linePoint, linevector.ArrayData)
+                    lineCurve = swModeler.CreateLine(startPoint, linevector.ArrayData)
                 Else
-                    Dim point As Object
-                    Dim point1 As Object
+                    Dim closestStart As Object
+                    Dim closestEnd As Object
                     ' Both ends are moved onto the arc so that the trim curves built below lie on
                     ' the swept surface. startMP and endMP are rebuilt from these snapped ends.
-                    point = lineCurve.GetClosestPointOn(linePoint(0), linePoint(1), linePoint(2))
-                    point1 = lineCurve.GetClosestPointOn(startPoint(0), startPoint(1), startPoint(2))
-                    trimStartPt(0) = point(0)
-                    trimStartPt(1) = point(1)
-                    trimStartPt(2) = point(2)
-                    trimEndPt(0) = point1(0)
-                    trimEndPt(1) = point1(1)
-                    trimEndPt(2) = point1(2)
-                    linePoint(0) = point(0)
-                    linePoint(1) = point(1)
-                    linePoint(2) = point(2)
-                    startPoint(0) = point1(0)
-                    startPoint(1) = point1(1)
-                    startPoint(2) = point1(2)
-                    startMP = swMath.CreatePoint(linePoint)
-                    endMP = swMath.CreatePoint(startPoint)
+                    closestStart = lineCurve.GetClosestPointOn(startPoint(0), startPoint(1), startPoint(2))
+                    closestEnd = lineCurve.GetClosestPointOn(endPoint(0), endPoint(1), endPoint(2))
+                    trimStartPt(0) = closestStart(0)
+                    trimStartPt(1) = closestStart(1)
+                    trimStartPt(2) = closestStart(2)
+                    trimEndPt(0) = closestEnd(0)
+                    trimEndPt(1) = closestEnd(1)
+                    trimEndPt(2) = closestEnd(2)
+                    startPoint(0) = closestStart(0)
+                    startPoint(1) = closestStart(1)
+                    startPoint(2) = closestStart(2)
+                    endPoint(0) = closestEnd(0)
+                    endPoint(1) = closestEnd(1)
+                    endPoint(2) = closestEnd(2)
+                    startMP = swMath.CreatePoint(startPoint)
+                    endMP = swMath.CreatePoint(endPoint)
                 End If
                 planeSurface = swModeler.CreateSweptSurface(lineCurve, normalVector)
             End If
         Else
-            planeSurface = swModeler.CreatePlanarSurface2(CType(centerPoint, Object), CType(normalVector, Object), CType(axisPoint, Object))
+            planeSurface = swModeler.CreatePlanarSurface2(CType(centerPoint, Object), CType(normalVector, Object), CType(axisVector, Object))
         End If
 
         'Trim Surface
         Dim normalMVector As MathVector = swMath.CreateVector(normalVector)
         ' Calculate offset of start and end points by line height for normal direction
-        Dim lineStartHoriz() As Double = CType(CType(endMP.AddVector(normalMVector), MathPoint).ArrayData, Double())
+        Dim raisedEndPt() As Double = CType(CType(endMP.AddVector(normalMVector), MathPoint).ArrayData, Double())
         ' Calculate offset of start and end points by line height for normal direction (on other side)
-        Dim lineEndHoriz() As Double = CType(CType(startMP.AddVector(normalMVector), MathPoint).ArrayData, Double())
+        Dim raisedStartPt() As Double = CType(CType(startMP.AddVector(normalMVector), MathPoint).ArrayData, Double())
         'Create lines for trimming using LineTracks
         Dim trimCurves() As Curve = Nothing
         Try
@@ -99,16 +99,16 @@ Partial Public Class clsSWFunc
                 ' the reversed line, then down to the start. Each curve starts where the previous
                 ' one ends, so their order must be kept.
                 ReDim trimCurves(3)
-                trimCurves(0) = swModeler.CreateLine(CType(linePoint, Double()), linevector.ArrayData)
-                trimCurves(0) = trimCurves(0).CreateTrimmedCurve2(linePoint(0), linePoint(1), linePoint(2), startPoint(0), startPoint(1), startPoint(2))
-                trimCurves(1) = swModeler.CreateLine(startPoint, normalMVector.ArrayData)
-                trimCurves(1) = trimCurves(1).CreateTrimmedCurve2(startPoint(0), startPoint(1), startPoint(2), lineStartHoriz(0), lineStartHoriz(1), lineStartHoriz(2))
+                trimCurves(0) = swModeler.CreateLine(CType(startPoint, Double()), linevector.ArrayData)
+                trimCurves(0) = trimCurves(0).CreateTrimmedCurve2(startPoint(0), startPoint(1), startPoint(2), endPoint(0), endPoint(1), endPoint(2))
+                trimCurves(1) = swModeler.CreateLine(endPoint, normalMVector.ArrayData)
+                trimCurves(1) = trimCurves(1).CreateTrimmedCurve2(endPoint(0), endPoint(1), endPoint(2), raisedEndPt(0), raisedEndPt(1), raisedEndPt(2))
 
-                trimCurves(2) = swModeler.CreateLine(lineStartHoriz, linevector.Scale(-1).ArrayData)
-                trimCurves(2) = trimCurves(2).CreateTrimmedCurve2(lineStartHoriz(0), lineStartHoriz(1), lineStartHoriz(2), lineEndHoriz(0), lineEndHoriz(1), lineEndHoriz(2))
+                trimCurves(2) = swModeler.CreateLine(raisedEndPt, linevector.Scale(-1).ArrayData)
+                trimCurves(2) = trimCurves(2).CreateTrimmedCurve2(raisedEndPt(0), raisedEndPt(1), raisedEndPt(2), raisedStartPt(0), raisedStartPt(1), raisedStartPt(2))
 
-                trimCurves(3) = swModeler.CreateLine(lineEndHoriz, normalMVector.Scale(-1).ArrayData)
-                trimCurves(3) = trimCurves(3).CreateTrimmedCurve2(lineEndHoriz(0), lineEndHoriz(1), lineEndHoriz(2), linePoint(0), linePoint(1), linePoint(2))
+                trimCurves(3) = swModeler.CreateLine(raisedStartPt, normalMVector.Scale(-1).ArrayData)
+                trimCurves(3) = trimCurves(3).CreateTrimmedCurve2(raisedStartPt(0), raisedStartPt(1), raisedStartPt(2), startPoint(0), startPoint(1), startPoint(2))
 
             End If
             ' Create trimmed surface
