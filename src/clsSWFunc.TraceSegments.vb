@@ -45,7 +45,7 @@ Partial Public Class clsSWFunc
             planeSurface = swModeler.CreateSweptSurface(lineCurve, normalVector)
         ElseIf lineSegment.segType = clsLineSegment.enumsegType.segTypeArc Then
             ' The radius is Diameter / 2000. For example, Diameter 2 gives 0.001.
-            lineCurve = swModeler.CreateArc(CType(centerPoint, Object), CType(normalVector, Object), lineSegment.Diameter / 2000, CType(endPoint, Object), CType(endPoint, Object))
+            lineCurve = swModeler.CreateArc(centerPoint, normalVector, lineSegment.Diameter / 2000, endPoint, endPoint)
             If Not lineCurve Is Nothing Then
                 planeSurface = swModeler.CreateSweptSurface(lineCurve, normalVector)
             Else
@@ -53,7 +53,7 @@ Partial Public Class clsSWFunc
                 edgePoint = GetEdgePt(centerPoint, lineSegment.Diameter / 2000, Orientation)
                 ' Second attempt at the arc through the point returned by GetEdgePt. If this also
                 ' fails, a straight line is swept instead.
-                lineCurve = swModeler.CreateArc(CType(centerPoint, Object), CType(normalVector, Object), lineSegment.Diameter / 2000, CType(edgePoint, Object), CType(edgePoint, Object))
+                lineCurve = swModeler.CreateArc(centerPoint, normalVector, lineSegment.Diameter / 2000, edgePoint, edgePoint)
                 If lineCurve Is Nothing Then
                     ' Create line instead
                     lineCurve = swModeler.CreateLine(startPoint, linevector.ArrayData)
@@ -82,7 +82,7 @@ Partial Public Class clsSWFunc
                 planeSurface = swModeler.CreateSweptSurface(lineCurve, normalVector)
             End If
         Else
-            planeSurface = swModeler.CreatePlanarSurface2(CType(centerPoint, Object), CType(normalVector, Object), CType(axisVector, Object))
+            planeSurface = swModeler.CreatePlanarSurface2(centerPoint, normalVector, axisVector)
         End If
 
         'Trim Surface
@@ -99,7 +99,7 @@ Partial Public Class clsSWFunc
                 ' the reversed line, then down to the start. Each curve starts where the previous
                 ' one ends, so their order must be kept.
                 ReDim trimCurves(3)
-                trimCurves(0) = swModeler.CreateLine(CType(startPoint, Double()), linevector.ArrayData)
+                trimCurves(0) = swModeler.CreateLine(startPoint, linevector.ArrayData)
                 trimCurves(0) = trimCurves(0).CreateTrimmedCurve2(startPoint(0), startPoint(1), startPoint(2), endPoint(0), endPoint(1), endPoint(2))
                 trimCurves(1) = swModeler.CreateLine(endPoint, normalMVector.ArrayData)
                 trimCurves(1) = trimCurves(1).CreateTrimmedCurve2(endPoint(0), endPoint(1), endPoint(2), raisedEndPt(0), raisedEndPt(1), raisedEndPt(2))
