@@ -160,9 +160,8 @@ Partial Public Class clsSWFunc
     Private Function AddViasToBody(ByVal baseBody As Body2, ByVal tc As clsTrace, ByVal layerNoMax As Integer, ByVal layerNoMin As Integer, ByVal offset As Double, ByVal feedbackfunc As ShowFeedback, ByVal onlyTopAndBottom As Boolean, ByRef swModeler As Modeler, ByRef swMathUtility As MathUtility) As Body2
         Dim colBodies As Object = Nothing
         Dim vias() As clsVia = tc.Vias()
-        Dim markedForDeath As Boolean = False
-        Dim extr As clsExtrusion
-        Dim lExtr() As clsExtrusion
+        Dim openingAdded As Boolean = False
+        Dim openings() As clsExtrusion
 
         Dim resultBody As Body2
         ' This copy is returned when no via opening produces bodies.
@@ -173,27 +172,21 @@ Partial Public Class clsSWFunc
                 ' Openings are taken from the layer just outside the trace: one above layerNoMax
                 ' for top traces, one below layerNoMin otherwise. Only exact bound matches count.
                 If tc.Shape.OnTop Then
-                    lExtr = GetExtrusionsByLayerNo(via.Shape.Extrusions, layerNoMax + 1, True)
+                    openings = GetExtrusionsByLayerNo(via.Shape.Extrusions, layerNoMax + 1, True)
                 Else
-                    lExtr = GetExtrusionsByLayerNo(via.Shape.Extrusions, layerNoMin - 1, True)
+                    openings = GetExtrusionsByLayerNo(via.Shape.Extrusions, layerNoMin - 1, True)
                 End If
-                If lExtr Is Nothing Then Continue For
+                If openings Is Nothing Then Continue For
 
-                For Each opening As clsExtrusion In lExtr
+                For Each opening As clsExtrusion In openings
                     ' Unless onlyTopAndBottom is set, only solid extrusions are used as openings.
                     If opening.ExtrudeType <> clsExtrusion.enmExtrudeType.SolidExtrude And Not onlyTopAndBottom Then Continue For
                     If opening.LineSegments IsNot Nothing Then
-                        If onlyTopAndBottom Then
-                            extr = opening
-                        Else
-                            extr = opening
-                        End If
-
-                        colBodies = If(AddExtrusionsToBody(baseBody, New clsExtrusion() {extr}, via.Xpos, via.Ypos, offset, False, tc.Shape.OnTop, markedForDeath, 0.0, 0.0, Nothing, False, swModeler, swMathUtility), colBodies)
-                        If Not markedForDeath Then
+                        colBodies = If(AddExtrusionsToBody(baseBody, New clsExtrusion() {opening}, via.Xpos, via.Ypos, offset, False, tc.Shape.OnTop, openingAdded, 0.0, 0.0, Nothing, False, swModeler, swMathUtility), colBodies)
+                        If Not openingAdded Then
                             feedbackfunc(langStr(1547, via.Name, tc.Name), 0)
                         Else
-                            ' With teardrops off, a marked result ends the remaining openings of
+                            ' With teardrops off, an added opening ends the remaining openings of
                             ' this via only. The outer loop continues with the next via.
                             If Not cwOPTDEF.clsOptions.Instance.PADSCreateTeardrops Then Exit For
                         End If
