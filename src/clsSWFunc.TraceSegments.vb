@@ -245,7 +245,7 @@ Partial Public Class clsSWFunc
         Dim thinBody As Body2 = Nothing
         Dim outBodies() As Body2 = Nothing
         Dim ctrOut As Integer = 0
-        Dim success As Integer = 0
+        Dim errorCode As Integer = 0
 
 
         If Not thinBodies Is Nothing Then
@@ -253,7 +253,7 @@ Partial Public Class clsSWFunc
                 If thinBody Is Nothing Then
                     thinBody = tb.Copy
                 Else
-                    Dim added As Object = thinBody.Operations2(swBodyOperationType_e.SWBODYADD, tb.Copy, success)
+                    Dim added As Object = thinBody.Operations2(swBodyOperationType_e.SWBODYADD, tb.Copy, errorCode)
                     If Not added Is Nothing Then thinBody = added(0)
                 End If
 
@@ -346,8 +346,8 @@ Partial Public Class clsSWFunc
         Dim ctr As Integer = 0
         Dim lastSegment As clsLineSegment = Nothing
         Dim bAdd As Boolean = False
-        Dim newX1 As Double
-        Dim newY1 As Double
+        Dim yBound As Double
+        Dim xBound As Double
         ' Tolerance in the same units as the segment coordinates, used both for axis alignment and
         ' for endpoint proximity.
         Dim snapDist As Double = 0.005
@@ -372,31 +372,31 @@ Partial Public Class clsSWFunc
                             ' the last segment's x and stretching its y from the lowest to the
                             ' highest of the four y values. Example: y 0..2 followed by y 2..5
                             ' becomes one segment 0..5, now always running upward.
-                            newX1 = lastSegment.y1
-                            If newX1 > lastSegment.y2 Then newX1 = lastSegment.y2
-                            If newX1 > segment.y1 Then newX1 = segment.y1
-                            If newX1 > segment.y2 Then newX1 = segment.y2
-                            lastSegment.y1 = newX1
-                            newX1 = lastSegment.y1
-                            If newX1 < lastSegment.y2 Then newX1 = lastSegment.y2
-                            If newX1 < segment.y1 Then newX1 = segment.y1
-                            If newX1 < segment.y2 Then newX1 = segment.y2
-                            lastSegment.y2 = newX1
+                            yBound = lastSegment.y1
+                            If yBound > lastSegment.y2 Then yBound = lastSegment.y2
+                            If yBound > segment.y1 Then yBound = segment.y1
+                            If yBound > segment.y2 Then yBound = segment.y2
+                            lastSegment.y1 = yBound
+                            yBound = lastSegment.y1
+                            If yBound < lastSegment.y2 Then yBound = lastSegment.y2
+                            If yBound < segment.y1 Then yBound = segment.y1
+                            If yBound < segment.y2 Then yBound = segment.y2
+                            lastSegment.y2 = yBound
                             bAdd = False
                         ElseIf Math.Round(lastSegment.AbsAngle, 6) = Math.Round(segment.AbsAngle, 6) _
                         Or (Math.Abs(lastSegment.y1 - lastSegment.y2) < snapDist And Math.Abs(segment.y1 - segment.y2) < snapDist And Math.Abs(lastSegment.y2 - segment.y1) < snapDist) Then
                             ' Same as above with the axes swapped for near horizontal segments: y
                             ' is kept and x spans the minimum to the maximum of the four x values.
-                            newY1 = lastSegment.x1
-                            If newY1 > lastSegment.x2 Then newY1 = lastSegment.x2
-                            If newY1 > segment.x1 Then newY1 = segment.x1
-                            If newY1 > segment.x2 Then newY1 = segment.x2
-                            lastSegment.x1 = newY1
-                            newY1 = lastSegment.x1
-                            If newY1 < lastSegment.x2 Then newY1 = lastSegment.x2
-                            If newY1 < segment.x1 Then newY1 = segment.x1
-                            If newY1 < segment.x2 Then newY1 = segment.x2
-                            lastSegment.x2 = newY1
+                            xBound = lastSegment.x1
+                            If xBound > lastSegment.x2 Then xBound = lastSegment.x2
+                            If xBound > segment.x1 Then xBound = segment.x1
+                            If xBound > segment.x2 Then xBound = segment.x2
+                            lastSegment.x1 = xBound
+                            xBound = lastSegment.x1
+                            If xBound < lastSegment.x2 Then xBound = lastSegment.x2
+                            If xBound < segment.x1 Then xBound = segment.x1
+                            If xBound < segment.x2 Then xBound = segment.x2
+                            lastSegment.x2 = xBound
                             bAdd = False
                         ElseIf (Math.Abs(lastSegment.x1 - segment.x1) > snapDist Or Math.Abs(lastSegment.y1 - segment.y1) > snapDist) _
                         And (Math.Abs(lastSegment.x1 - segment.x2) > snapDist Or Math.Abs(lastSegment.y1 - segment.y2) > snapDist) _
