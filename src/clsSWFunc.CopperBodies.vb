@@ -25,7 +25,7 @@ Partial Public Class clsSWFunc
                                     ByRef swMathUtility As SolidWorks.Interop.sldworks.MathUtility) _
         As Object
 
-        Dim testBody As Body2 = Nothing
+        Dim segmentSheet As Body2 = Nothing
         Dim traceBody As Body2 = Nothing
         Dim thickenedBody As Body2 = Nothing
         Dim extrusions As cwUDTDEF.clsExtrusion()
@@ -87,17 +87,17 @@ Partial Public Class clsSWFunc
                 'this method works
                 Dim segIdx As Integer = 0
                 For Each seg In ext.LineSegments
-                    testBody = GetSurfaceSegment(seg, cwOPTDEF.clsOptions.Instance.Orientation, _
+                    segmentSheet = GetSurfaceSegment(seg, cwOPTDEF.clsOptions.Instance.Orientation, _
                                         relativeZOffset, zHeight, swModeler, swMathUtility)
 
 
-                    If Not testBody Is Nothing Then
+                    If Not segmentSheet Is Nothing Then
 
                         ' Copies of every segment sheet are kept apart from the merged traceBody,
                         ' so ThickenTrace can retry on the separate pieces if the merged sheet
                         ' will not thicken.
                         ReDim Preserve bodies(bodyCount)
-                        bodies(bodyCount) = testBody.Copy
+                        bodies(bodyCount) = segmentSheet.Copy
                         bodyCount += 1
 
                         If traceBody Is Nothing Then
@@ -108,13 +108,13 @@ Partial Public Class clsSWFunc
                                 If Not ext.variableLineWidth Then
                                     ' Thickness is half the line width scaled by 1/1000. For
                                     ' example, a width of 0.254 gives 0.000127.
-                                    thickenedBody = swModeler.ThickenSheet(testBody, _
+                                    thickenedBody = swModeler.ThickenSheet(segmentSheet, _
                                                                            ext.LineWidth/2000, 2)
                                 Else
                                     ' LineWidths is indexed by segIdx in step with LineSegments,
                                     ' which is why segIdx advances for every segment, including
                                     ' ones that give no sheet.
-                                    thickenedBody = swModeler.ThickenSheet(testBody, _
+                                    thickenedBody = swModeler.ThickenSheet(segmentSheet, _
                                                                            ext.LineWidths(segIdx)/2000, 2)
                                 End If
                                 If Not thickenedBody Is Nothing Then
@@ -136,13 +136,13 @@ Partial Public Class clsSWFunc
                             Else
                                 ' The first usable segment becomes the sheet that later segments
                                 ' are merged onto.
-                                traceBody = testBody
+                                traceBody = segmentSheet
                             End If
                         Else
                             ' A failed sheet merge is ignored, and that segment is left out of the
                             ' thickened trace.
                             Try
-                                Dim added As Object = traceBody.Operations2(swBodyOperationType_e.SWBODYADD, testBody, boolstatus)
+                                Dim added As Object = traceBody.Operations2(swBodyOperationType_e.SWBODYADD, segmentSheet, boolstatus)
                                 If Not added Is Nothing Then traceBody = added(0)
                             Catch ex As Exception
                             End Try
@@ -229,7 +229,7 @@ Partial Public Class clsSWFunc
         Dim selectedPartNames() As String = Nothing
         ' This is a copy of the board before any traces, so a restart can begin again from the
         ' untouched body.
-        Dim testBody As Body2 = baseBody.Copy()
+        Dim untouchedBase As Body2 = baseBody.Copy()
         Dim traceAdded As Boolean = False
         Dim bSuccess As Boolean
         Dim bTraceAdded As Boolean
@@ -282,7 +282,7 @@ RestartTraces:
             'export to PCAD check
             If Not selectedPartNames Is Nothing And Not traceAdded Then
                 If Marshal.IsComObject(baseBody) Then Marshal.ReleaseComObject(baseBody)
-                baseBody = testBody
+                baseBody = untouchedBase
                 traceAdded = True
                 idx = 0
                 GoTo RestartTraces
@@ -483,14 +483,14 @@ RestartTraces:
                                        ByRef toolBody As Body, _
                                        ByRef iErr As Integer) As Object
 
-        Dim firstFace1 As Object 'sw sheet body already exists
-        Dim firstFace2 As Object 'current sw model body
+        Dim baseFace As Object 'sw sheet body already exists
+        Dim toolFace As Object 'current sw model body
 
-        firstFace1 = baseBody.GetFirstFace()
-        firstFace2 = toolBody.GetFirstFace()
+        baseFace = baseBody.GetFirstFace()
+        toolFace = toolBody.GetFirstFace()
 
-        If Not firstFace1 Is Nothing And Not firstFace2 Is Nothing Then
-            Return (baseBody.MatchedBoolean(operationType, toolBody, 0, firstFace1, firstFace2, iErr))
+        If Not baseFace Is Nothing And Not toolFace Is Nothing Then
+            Return (baseBody.MatchedBoolean(operationType, toolBody, 0, baseFace, toolFace, iErr))
         Else
             Return (baseBody.Operations2(operationType, toolBody, iErr))
         End If
