@@ -46,7 +46,7 @@ Partial Public Class clsSWFunc
 
         ' Top traces take the extrusions for the layer above layerNoMax, and bottom traces take
         ' the layer below layerNoMin.
-        If CType(trace.Shape, cwUDTDEF.clsLocation).OnTop Then
+        If trace.Shape.OnTop Then
             extrusions = GetExtrusionsByLayerNo(trace.Shape.Extrusions, layerNoMax + 1, True, False)
         Else
             extrusions = GetExtrusionsByLayerNo(trace.Shape.Extrusions, layerNoMin - 1, True, False)
@@ -64,7 +64,7 @@ Partial Public Class clsSWFunc
 
             ' The board offset shifts the sheet base only for top traces, but zHeight is reduced
             ' by it on both sides. Example: zMin 1.6, zMax 1.635, offset 0.005 gives height 0.03.
-            If CType(trace.Shape, cwUDTDEF.clsLocation).OnTop Then relativeZOffset += offsetFromBoard
+            If trace.Shape.OnTop Then relativeZOffset += offsetFromBoard
 
             zHeight = ext.zMax - ext.zMin - offsetFromBoard
 
@@ -109,13 +109,13 @@ Partial Public Class clsSWFunc
                                     ' Thickness is half the line width scaled by 1/1000. For
                                     ' example, a width of 0.254 gives 0.000127.
                                     thickenedBody = swModeler.ThickenSheet(segmentSheet, _
-                                                                           ext.LineWidth/2000, 2)
+                                                                           ext.LineWidth/2000, swThickenDirection_e.swThickenDirection_Both)
                                 Else
                                     ' LineWidths is indexed by segIdx in step with LineSegments,
                                     ' which is why segIdx advances for every segment, including
                                     ' ones that give no sheet.
                                     thickenedBody = swModeler.ThickenSheet(segmentSheet, _
-                                                                           ext.LineWidths(segIdx)/2000, 2)
+                                                                           ext.LineWidths(segIdx)/2000, swThickenDirection_e.swThickenDirection_Both)
                                 End If
                                 If Not thickenedBody Is Nothing Then
                                     thickenedBody = AddViasToBody(thickenedBody, trace, layerNoMax, layerNoMin, _
@@ -165,7 +165,7 @@ Partial Public Class clsSWFunc
 
                 ' The merged sheet is thickened with the single ext.LineWidth, so per-segment
                 ' widths are not used on this path.
-                thickenedBody = swModeler.ThickenSheet(traceBody, ext.LineWidth/2000, 2)
+                thickenedBody = swModeler.ThickenSheet(traceBody, ext.LineWidth/2000, swThickenDirection_e.swThickenDirection_Both)
                 If Not thickenedBody Is Nothing Then
                     thickenedBody = AddViasToBody(thickenedBody, trace, layerNoMax, layerNoMin, _
                                            offsetFromBoard, feedbackfunc, onlyTopAndBottom, swModeler, swMathUtility)
@@ -258,7 +258,7 @@ RestartTraces:
                     End If
                 End If
 
-                If Not DirectCast(trace, cwUDTDEF.clsBaseComponent).IsFilteredOut Then
+                If Not trace.IsFilteredOut Then
 
                     ' GetBuildStage pumps UI messages, so a cancel is noticed before each trace.
                     iRet = GetBuildStage(objRevisions)
@@ -273,7 +273,7 @@ RestartTraces:
 
                     If Not bSuccess Then
                         feedbackfunc.Invoke(cwLanguage.clsLanguage.langStr(1544, _
-                            idx.ToString, DirectCast(trace, cwUDTDEF.clsBaseComponent).Name), 0)
+                            idx.ToString, trace.Name), 0)
                     End If
                     idx += 1
                     progbarfunc.Invoke(idx, traceBodyCount)
@@ -396,7 +396,7 @@ RestartTraces:
                 'create a total body from every last added extrusion definition
                 For Each ext In extrusions
 
-                    If ext.ExtrudeType <> 0 And Not cutHoles Then Continue For 'only want add holes at this stage
+                    If ext.ExtrudeType <> cwUDTDEF.clsExtrusion.enmExtrudeType.enmAdd And Not cutHoles Then Continue For 'only want add holes at this stage
 
                     retObjs = Nothing
                     If Not lastExt Is Nothing Then
@@ -422,7 +422,7 @@ RestartTraces:
 
                     If Not totalAddBody Is Nothing And Not ProfileBody Is Nothing Then
 
-                        If modifiedExtrusion.ExtrudeType = 0 Then
+                        If modifiedExtrusion.ExtrudeType = cwUDTDEF.clsExtrusion.enmExtrudeType.enmAdd Then
                             retObjs = doBooleanOnBodies(swBodyOperationType_e.SWBODYADD, totalAddBody, ProfileBody, swBoolOperationErr)
                         Else
                             ' A failed or exception-raising cut leaves totalAddBody as it was,
@@ -451,7 +451,7 @@ RestartTraces:
             'and add it or cut from the totalBody
             If Not totalAddBody Is Nothing Then
                 If Not baseBody Is Nothing Then
-                    If extrusions.Length = 1 And extrusions(0).ExtrudeType <> 0 Then
+                    If extrusions.Length = 1 And extrusions(0).ExtrudeType <> cwUDTDEF.clsExtrusion.enmExtrudeType.enmAdd Then
                         retObjs = doBooleanOnBodies(swBodyOperationType_e.SWBODYCUT, baseBody, totalAddBody, swBoolOperationErr)
                     Else
                         retObjs = doBooleanOnBodies(swBodyOperationType_e.SWBODYADD, baseBody, totalAddBody, swBoolOperationErr)
