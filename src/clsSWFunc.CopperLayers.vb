@@ -16,14 +16,14 @@ Partial Public Class clsSWFunc
                                 createHoles As Boolean, ByRef zHeight As Double, ByRef swModeler As Modeler, ByRef swMathUtility As MathUtility,
                                 Optional baseToIntersect As Body2 = Nothing, Optional zHeightOverride As Double = 0, Optional zOffsetOverride As Double = 0) As Body2
         Dim errorcode As Integer
-        Dim extrusion() As clsExtrusion = GetExtrusionsByLayerNo(board.Shape.Extrusions, layerNo, False, False)
+        Dim extrusions() As clsExtrusion = GetExtrusionsByLayerNo(board.Shape.Extrusions, layerNo, False, False)
         Dim addedBase As Body2 = Nothing
         Dim swBodies() As Object = Nothing
-        Dim bOutOfBounds As Boolean
+        Dim addSuccess As Boolean
         Dim zOffset As Double = zOffsetOverride
         zHeight = zHeightOverride
-        If Not extrusion Is Nothing Then
-            swBodies = AddExtrusionsToBody(addedBase, extrusion, board.Xpos, board.Ypos, offset, True, True, bOutOfBounds, zHeight, zOffset, Nothing, createHoles, swModeler, swMathUtility)
+        If Not extrusions Is Nothing Then
+            swBodies = AddExtrusionsToBody(addedBase, extrusions, board.Xpos, board.Ypos, offset, True, True, addSuccess, zHeight, zOffset, Nothing, createHoles, swModeler, swMathUtility)
             ' Because And does not short-circuit, both operands are evaluated.
             If Not baseToIntersect Is Nothing And Not swBodies Is Nothing Then
                 addedBase = swBodies(0)
@@ -43,14 +43,14 @@ Partial Public Class clsSWFunc
                 For Each pad As clsPad In board.Pads
                     If Not pad.IsFilteredOut Then
                         If pad.OnTop Then
-                            extrusion = GetExtrusionsByLayerNo(pad.Shape.Extrusions, layerNo + 1, True, True)
+                            extrusions = GetExtrusionsByLayerNo(pad.Shape.Extrusions, layerNo + 1, True, True)
                         Else
-                            extrusion = GetExtrusionsByLayerNo(pad.Shape.Extrusions, layerNo - 1, True, True)
+                            extrusions = GetExtrusionsByLayerNo(pad.Shape.Extrusions, layerNo - 1, True, True)
                         End If
-                        If Not extrusion Is Nothing Then
-                            swBodies = AddExtrusionsToBody(addedBase, extrusion, pad.Xpos, pad.Ypos, offset, True, True, bOutOfBounds, zHeight, zOffset, Nothing, createHoles, swModeler, swMathUtility)
-                            If Not bOutOfBounds Then
-                                bOutOfBounds = bOutOfBounds
+                        If Not extrusions Is Nothing Then
+                            swBodies = AddExtrusionsToBody(addedBase, extrusions, pad.Xpos, pad.Ypos, offset, True, True, addSuccess, zHeight, zOffset, Nothing, createHoles, swModeler, swMathUtility)
+                            If Not addSuccess Then
+                                addSuccess = addSuccess
                             End If
                         End If
                     End If
@@ -61,9 +61,9 @@ Partial Public Class clsSWFunc
             If Not board.Vias Is Nothing And clsOptions.Instance.PADSCreateViaHoles Then
                 For Each via As clsVia In board.Vias
                     If Not via.IsFilteredOut Then
-                        extrusion = GetExtrusionsByLayerNo(via.Shape.Extrusions, layerNo + 1, True, True)
-                        If Not extrusion Is Nothing Then
-                            swBodies = AddExtrusionsToBody(addedBase, extrusion, via.Xpos, via.Ypos, offset, True, True, bOutOfBounds, zHeight, zOffset, Nothing, createHoles, swModeler, swMathUtility)
+                        extrusions = GetExtrusionsByLayerNo(via.Shape.Extrusions, layerNo + 1, True, True)
+                        If Not extrusions Is Nothing Then
+                            swBodies = AddExtrusionsToBody(addedBase, extrusions, via.Xpos, via.Ypos, offset, True, True, addSuccess, zHeight, zOffset, Nothing, createHoles, swModeler, swMathUtility)
                         End If
                     End If
                 Next
@@ -71,9 +71,9 @@ Partial Public Class clsSWFunc
             If Not board.NonPlatedHoles Is Nothing Then
                 For Each hole As clsHole In board.NonPlatedHoles
                     If Not hole.IsFilteredOut Then
-                        extrusion = GetExtrusionsByLayerNo(hole.Shape.Extrusions, layerNo + 1, True, True)
-                        If Not extrusion Is Nothing Then
-                            swBodies = AddExtrusionsToBody(addedBase, extrusion, hole.Xpos, hole.Ypos, offset, True, True, bOutOfBounds, zHeight, zOffset, Nothing, createHoles, swModeler, swMathUtility)
+                        extrusions = GetExtrusionsByLayerNo(hole.Shape.Extrusions, layerNo + 1, True, True)
+                        If Not extrusions Is Nothing Then
+                            swBodies = AddExtrusionsToBody(addedBase, extrusions, hole.Xpos, hole.Ypos, offset, True, True, addSuccess, zHeight, zOffset, Nothing, createHoles, swModeler, swMathUtility)
                         End If
                     End If
                 Next
@@ -81,9 +81,9 @@ Partial Public Class clsSWFunc
             If Not board.PlatedHoles Is Nothing Then
                 For Each hole As clsHole In board.PlatedHoles
                     If Not hole.IsFilteredOut Then
-                        extrusion = GetExtrusionsByLayerNo(hole.Shape.Extrusions, layerNo + 1, True, True)
-                        If Not extrusion Is Nothing Then
-                            swBodies = AddExtrusionsToBody(addedBase, extrusion, hole.Xpos, hole.Ypos, offset, True, True, bOutOfBounds, zHeight, zOffset, Nothing, createHoles, swModeler, swMathUtility)
+                        extrusions = GetExtrusionsByLayerNo(hole.Shape.Extrusions, layerNo + 1, True, True)
+                        If Not extrusions Is Nothing Then
+                            swBodies = AddExtrusionsToBody(addedBase, extrusions, hole.Xpos, hole.Ypos, offset, True, True, addSuccess, zHeight, zOffset, Nothing, createHoles, swModeler, swMathUtility)
                         End If
                     End If
                 Next
@@ -311,7 +311,7 @@ Partial Public Class clsSWFunc
     ''' exception is shown, the Double result falls back to 0.
     ''' </summary>
     Private Function GetPercentageCoverageOfBody(body As Body, zPos As Double, baseHeight As Double, orientation As Byte, viaArea As Double) As Double
-        Dim zCoodinate As Integer
+        Dim zIndex As Integer
         Dim normal As Double()
         Dim bottomFace As Face2 = Nothing
         Dim topFace As Face2 = Nothing
@@ -326,11 +326,11 @@ Partial Public Class clsSWFunc
             ' reads element 5, 2 reads element 4 and anything else reads element 3.
             Select Case orientation
                 Case 1
-                    zCoodinate = 5
+                    zIndex = 5
                 Case 2
-                    zCoodinate = 4
+                    zIndex = 4
                 Case Else
-                    zCoodinate = 3
+                    zIndex = 3
             End Select
 
             Dim face As Face2 = body.GetFirstFace
@@ -346,10 +346,10 @@ Partial Public Class clsSWFunc
                         Or (planeParams(0) = normal(0) And planeParams(1) = normal(1) And planeParams(2) = normal(2)) Then
                         ' Rounding to 6 decimals lets the plane position match zPos despite
                         ' floating-point noise. Several faces at one height add up.
-                        If Math.Round(planeParams(zCoodinate), 6) = Math.Round(zPos, 6) Then
+                        If Math.Round(planeParams(zIndex), 6) = Math.Round(zPos, 6) Then
                             bottomFace = face
                             area1 += face.GetArea
-                        ElseIf Math.Round(planeParams(zCoodinate), 6) = Math.Round(zPos + baseHeight, 6) Then
+                        ElseIf Math.Round(planeParams(zIndex), 6) = Math.Round(zPos + baseHeight, 6) Then
                             area2 += face.GetArea
                             topFace = face
                         End If
@@ -378,41 +378,41 @@ Partial Public Class clsSWFunc
     ''' are its height.
     ''' </summary>
     Private Sub GetFaceZs(body As Body2, ByRef zMin As Double, ByRef zMax As Double, orientation As Byte)
-        Dim stopper As Boolean
+        Dim faceFound As Boolean
         Dim temp As Double
-        Dim face As Object
+        Dim faces As Object
         Dim normal As Double() = GetNormalFromOrientation(orientation)
-        Dim zCoodinate As Integer
+        Dim zIndex As Integer
 
         zMin = 0
         zMax = 0
 
         Select Case orientation
             Case 1
-                zCoodinate = 5
+                zIndex = 5
             Case 2
-                zCoodinate = 4
+                zIndex = 4
             Case Else
-                zCoodinate = 3
+                zIndex = 3
         End Select
 
         If Not body Is Nothing Then
-            face = body.GetFaces
+            faces = body.GetFaces
 
-            If Not face Is Nothing Then
-                For Each f As Face2 In face
+            If Not faces Is Nothing Then
+                For Each f As Face2 In faces
                     Dim planeParams As Object = CType(f.GetSurface, Surface).PlaneParams
 
                     If (planeParams(0) = -normal(0) And planeParams(1) = -normal(1) And planeParams(2) = -normal(2)) _
                             Or (planeParams(0) = normal(0) And planeParams(1) = normal(1) And planeParams(2) = normal(2)) Then
-                        If Not stopper Then
-                            zMin = planeParams(zCoodinate)
+                        If Not faceFound Then
+                            zMin = planeParams(zIndex)
                             zMax = zMin
-                            stopper = True
-                        ElseIf planeParams(zCoodinate) < zMin Then
-                            zMin = planeParams(zCoodinate)
-                        ElseIf planeParams(zCoodinate) > zMax Then
-                            zMax = planeParams(zCoodinate)
+                            faceFound = True
+                        ElseIf planeParams(zIndex) < zMin Then
+                            zMin = planeParams(zIndex)
+                        ElseIf planeParams(zIndex) > zMax Then
+                            zMax = planeParams(zIndex)
                         End If
                     End If
                 Next
