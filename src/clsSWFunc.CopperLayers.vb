@@ -49,9 +49,6 @@ Partial Public Class clsSWFunc
                         End If
                         If Not extrusions Is Nothing Then
                             swBodies = AddExtrusionsToBody(addedBase, extrusions, pad.Xpos, pad.Ypos, offset, True, True, addSuccess, zHeight, zOffset, Nothing, createHoles, swModeler, swMathUtility)
-                            If Not addSuccess Then
-                                addSuccess = addSuccess
-                            End If
                         End If
                     End If
                 Next
