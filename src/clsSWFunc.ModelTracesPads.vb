@@ -14,8 +14,8 @@ Partial Public Class clsSWFunc
     ByVal progbarFunc As ProgressBarValue, _
     ByVal OnlyTopAndBottom As Boolean) As Integer
 
-        Dim ButtonPressed As Boolean
-        Dim objBoard As cwUDTDEF.clsUDTDEF = objRevisions.objECAD
+        Dim addSuccess As Boolean
+        Dim objECAD As cwUDTDEF.clsUDTDEF = objRevisions.objECAD
 
         Dim aExtrusions() As cwUDTDEF.clsExtrusion
 
@@ -23,14 +23,14 @@ Partial Public Class clsSWFunc
         Dim objPadsBody As SolidWorks.Interop.sldworks.Body2 = Nothing
         Dim objCopperBody As SolidWorks.Interop.sldworks.Body2 = Nothing
         Dim objFillBody As SolidWorks.Interop.sldworks.Body2 = Nothing
-        Dim dOverallCopperVolume As Double = 0#
+        Dim dLayerStackHeight As Double = 0#
         Dim aTracesDef() As cwUDTDEF.clsTrace = Nothing
         Dim aPadsDef() As cwUDTDEF.clsPad = Nothing
         Dim aFillDef() As cwUDTDEF.clsFilledArea = Nothing
         Dim aCombinedBodies As Object = Nothing
         Dim selMgr As SolidWorks.Interop.sldworks.SelectionMgr
         selMgr = objSWModel.SelectionManager
-        Dim BodyOperationID As Integer = 0
+        Dim bodyOpError As Integer = 0
         Dim retValue As cwUDTDEF.clsECADRevisions.eBuildStage
         Dim pdoc As PartDoc = objSWModel
 
@@ -47,20 +47,20 @@ Partial Public Class clsSWFunc
 
         retValue = cwUDTDEF.clsECADRevisions.eBuildStage.committed
 
-        Dim numLayers As Integer = objBoard.nLayers
+        Dim numLayers As Integer = objECAD.nLayers
         Dim dCuHeight As Double = 0.0
-        Dim counter As Integer
-        Dim cumCounter As Integer = 0
-        Dim LayerVia As Integer = 0
-        Dim lastLayerVia As Integer = 0
+        Dim copperLayerNo As Integer
+        Dim itemCount As Integer = 0
+        Dim itemNo As Integer = 0
+        Dim addedCount As Integer = 0
         Dim LastLayerFill As Integer
         Dim FirstLayerFill As Integer
         Dim acceptFill As Boolean = True
 
         Dim fillSheet As Body2 = Nothing
 
-        Dim vBaseCoordinates As Double
-        Dim baseVolume As Double = 0.0
+        Dim traceZHeight As Double
+        Dim baseHeight As Double = 0.0
         Dim objCopperFill As Body = Nothing
         Dim vCopperLayerVolume As Double = 0
         Dim vCopperLayerZMin As Double = 0
@@ -70,14 +70,14 @@ Partial Public Class clsSWFunc
         If numLayers = 0 Then numLayers = 1
 
         ' Calculate step increments by layer.  Each section of layer has a trace pattern and pad copper fill at that layer.
-        Dim tempDepth As Integer = CInt(numLayers / 2)
+        Dim halfLayers As Integer = CInt(numLayers / 2)
         ' The step is the board extrusion count divided by the upper half of the layers. CInt
         ' rounds halves to even, so 4 layers give 2 (8 extrusions, step 4), 5 layers give 3, and 3
         ' layers give 1.
-        Dim tempNumLayers As Integer
-        tempNumLayers = numLayers - tempDepth
-        Dim layerStepIncrements As Integer = CInt(objBoard.Boards(0).Shape.Extrusions.Count / tempNumLayers)
-        Dim layerExtrustionCounter As Integer = 0
+        Dim upperHalfLayers As Integer
+        upperHalfLayers = numLayers - halfLayers
+        Dim layerStepIncrements As Integer = CInt(objECAD.Boards(0).Shape.Extrusions.Count / upperHalfLayers)
+        Dim layerExtrusionIdx As Integer = 0
 
         Dim dontExit As Boolean = True
 
@@ -126,7 +126,7 @@ Partial Public Class clsSWFunc
                             ' whatever dCuHeight holds at that time, which is 0 on the first
                             ' layer.
                             If objCopperFill Is Nothing Then
-                                objCopperFill = CreateBase(objBoard.Boards(0), 1, dCuHeight, ButtonPressed, False, baseVolume, swModeler, swMathUtility, Nothing, 0.0, 0.0)
+                                objCopperFill = CreateBase(objECAD.Boards(0), 1, dCuHeight, addSuccess, False, baseHeight, swModeler, swMathUtility, Nothing, 0.0, 0.0)
                             End If
                             ' Index 3 of the Body2 mass property array is the volume, and the
                             ' density argument does not change it.
@@ -134,8 +134,8 @@ Partial Public Class clsSWFunc
                             ' A zero volume would divide by zero in the next line, so only signal
                             ' layers with copper are computed.
                             If objRevisions.objECAD.Layers(nLayerLoop).type = cwUDTDEF.clsLayer.layerType.eSignal AndAlso (vCopperLayerVolume <> 0) Then
-                                Dim computedZthickness As Double = (vCopperLayerVolume / (baseVolume / 1000))
-                                objRevisions.objECAD.Layers(nLayerLoop).conductivePercentage = System.Math.Round((GetSurfaceAreaOfLayer(objRevisions.objECAD, nLayerLoop, swModeler, swMathUtility) / computedZthickness) * 100, 2).ToString
+                                Dim boardArea As Double = (vCopperLayerVolume / (baseHeight / 1000))
+                                objRevisions.objECAD.Layers(nLayerLoop).conductivePercentage = System.Math.Round((GetSurfaceAreaOfLayer(objRevisions.objECAD, nLayerLoop, swModeler, swMathUtility) / boardArea) * 100, 2).ToString
                             End If
                         End If
                     End If
@@ -164,7 +164,7 @@ Partial Public Class clsSWFunc
             End If
 
             Dim CoreBoardHeight As Double = conductiveBaseHeight
-            aExtrusions = GetExtrusionsByLayerNo(objBoard.Boards(0).Shape.Extrusions, nLayerLoop, False, False)
+            aExtrusions = GetExtrusionsByLayerNo(objECAD.Boards(0).Shape.Extrusions, nLayerLoop, False, False)
             If aExtrusions Is Nothing Then
                 Continue For
             End If
@@ -184,14 +184,14 @@ Partial Public Class clsSWFunc
 
                 ' Back at index 1 after the rewind, the extrusion walk restarts from the first
                 ' board extrusion so the signal pass pairs with the same extrusions.
-                If nLayerLoop = 1 And layerExtrustionCounter > 0 Then
-                    layerExtrustionCounter = 0
+                If nLayerLoop = 1 And layerExtrusionIdx > 0 Then
+                    layerExtrusionIdx = 0
                 End If
-                LastLayerFill = objBoard.Boards(0).Shape.Extrusions(layerExtrustionCounter).zMinLayer
-                FirstLayerFill = objBoard.Boards(0).Shape.Extrusions(layerExtrustionCounter).zMaxLayer
+                LastLayerFill = objECAD.Boards(0).Shape.Extrusions(layerExtrusionIdx).zMinLayer
+                FirstLayerFill = objECAD.Boards(0).Shape.Extrusions(layerExtrusionIdx).zMaxLayer
                 ' Advances through the board extrusions in fixed steps, one step per layer
                 ' processed.
-                layerExtrustionCounter = layerExtrustionCounter + layerStepIncrements
+                layerExtrusionIdx = layerExtrusionIdx + layerStepIncrements
             End If
 
             ' no traces on fill layer (track with trace cut)
@@ -207,24 +207,24 @@ Partial Public Class clsSWFunc
             ' The content comes from the layer below, or from the layer above when at index 0.
             If acceptFill Then
                 dCuHeight = (aExtrusions(0).zMax - aExtrusions(0).zMin) / 2 - conductiveBaseHeight ' put centre of fill layer at center of core - conductive base
-                counter = nLayerLoop - 1
-                If counter < 0 Then counter = nLayerLoop + 1
+                copperLayerNo = nLayerLoop - 1
+                If copperLayerNo < 0 Then copperLayerNo = nLayerLoop + 1
 
             Else
                 ' In the signal pass the content comes from the layer above. There is nothing
                 ' above the last layer, so it is skipped.
                 dCuHeight = (aExtrusions(0).zMax - aExtrusions(0).zMin) / 2 ' put centre of signal layer at center of core
 
-                counter = nLayerLoop + 1
-                If counter >= objBoard.Layers.Length Then Continue For
+                copperLayerNo = nLayerLoop + 1
+                If copperLayerNo >= objECAD.Layers.Length Then Continue For
             End If
 
 
-            feedbackfunc.Invoke(cwLanguage.clsLanguage.langStr(1561, counter.ToString), eFeedback.ePercentProgress)
+            feedbackfunc.Invoke(cwLanguage.clsLanguage.langStr(1561, copperLayerNo.ToString), eFeedback.ePercentProgress)
 
-            aTracesDef = GetTracesFromLayer2(objBoard.Layers, counter)
-            aPadsDef = GetPadsFromLayer2(objBoard.Layers, counter)
-            aFillDef = GetFilledAreasFromLayer2(objBoard.Layers, counter)
+            aTracesDef = GetTracesFromLayer2(objECAD.Layers, copperLayerNo)
+            aPadsDef = GetPadsFromLayer2(objECAD.Layers, copperLayerNo)
+            aFillDef = GetFilledAreasFromLayer2(objECAD.Layers, copperLayerNo)
             ' A layer with no traces, pads or fills ends the fill pass, so every later layer uses
             ' the signal offset.
             If (aTracesDef Is Nothing) And (aPadsDef Is Nothing) And (aFillDef Is Nothing) Then
@@ -236,14 +236,14 @@ Partial Public Class clsSWFunc
 
                 ' objCopperBody is made once per call and kept for the intersections further down.
                 ' This sum holds layer heights, not a volume, and is doubled when passed in.
-                If objBoard.nLayers > 1 Then
-                    For Each ll As cwUDTDEF.clsLayer In objBoard.Layers
-                        dOverallCopperVolume = dOverallCopperVolume + ll.height
+                If objECAD.nLayers > 1 Then
+                    For Each ll As cwUDTDEF.clsLayer In objECAD.Layers
+                        dLayerStackHeight = dLayerStackHeight + ll.height
                     Next
                 Else
-                    dOverallCopperVolume = objBoard.Boards(0).Height
+                    dLayerStackHeight = objECAD.Boards(0).Height
                 End If
-                objCopperBody = CreateBase(objBoard.Boards(0), nLayerLoop, 0#, ButtonPressed, insertCopperAsSheet, baseVolume, swModeler, swMathUtility, Nothing, dOverallCopperVolume * 2, 0.0)
+                objCopperBody = CreateBase(objECAD.Boards(0), nLayerLoop, 0#, addSuccess, insertCopperAsSheet, baseHeight, swModeler, swMathUtility, Nothing, dLayerStackHeight * 2, 0.0)
 
             End If
 
@@ -265,7 +265,7 @@ Partial Public Class clsSWFunc
                             End If
                         End If
                     End If
-                    objTracesBody = CreateBase(objBoard.Boards(0), nLayerLoop, dCuHeight, ButtonPressed, True, baseVolume, swModeler, swMathUtility, Nothing, 0.0, 0.0)
+                    objTracesBody = CreateBase(objECAD.Boards(0), nLayerLoop, dCuHeight, addSuccess, True, baseHeight, swModeler, swMathUtility, Nothing, 0.0, 0.0)
                     If Not objTracesBody Is Nothing Then
                         ' The volume and z extents recorded here feed the coverage calculation
                         ' when features are combined.
@@ -274,14 +274,14 @@ Partial Public Class clsSWFunc
                     End If
 
                     aCombinedBodies = New Body2() {objTracesBody}
-                    If Not ButtonPressed Then feedbackfunc.Invoke(cwLanguage.clsLanguage.langStr(1543), eFeedback.ePercentProgress)
+                    If Not addSuccess Then feedbackfunc.Invoke(cwLanguage.clsLanguage.langStr(1543), eFeedback.ePercentProgress)
 
                 End If
                 ' Without a base body the layer's copper cannot be built.
                 If objTracesBody Is Nothing Then Continue For
                 ' A cancelled or failed build returns at once. Features already created on earlier
                 ' layers are left in the part.
-                objTracesBody = AddTracesToBody(objRevisions, objTracesBody, aTracesDef, FirstLayerFill, LastLayerFill, -dCuHeight, retValue, feedbackfunc, progbarFunc, OnlyTopAndBottom, vBaseCoordinates, counter, swModeler, swMathUtility)
+                objTracesBody = AddTracesToBody(objRevisions, objTracesBody, aTracesDef, FirstLayerFill, LastLayerFill, -dCuHeight, retValue, feedbackfunc, progbarFunc, OnlyTopAndBottom, traceZHeight, copperLayerNo, swModeler, swMathUtility)
                 If retValue <> cwUDTDEF.clsECADRevisions.eBuildStage.committed Then Return retValue
 
                 If aCombinedBodies Is Nothing Then Continue For
@@ -289,7 +289,7 @@ Partial Public Class clsSWFunc
                     For Each objTB As Body2 In aCombinedBodies
                         ' These feature names must match the names selected for colouring at the
                         ' end of the layer.
-                        pdoc.CreateFeatureFromBody3(objTB, True, swCreateFeatureBodyOpts_e.swCreateFeatureBodySimplify).Name = "TRACES" & counter.ToString
+                        pdoc.CreateFeatureFromBody3(objTB, True, swCreateFeatureBodyOpts_e.swCreateFeatureBodySimplify).Name = "TRACES" & copperLayerNo.ToString
                     Next
                 End If
             End If
@@ -297,18 +297,18 @@ Partial Public Class clsSWFunc
             'Add pads
             If Not (aPadsDef Is Nothing) Then
                 If (objTracesBody Is Nothing) Then
-                    objTracesBody = CreateBase(objBoard.Boards(0), nLayerLoop, dCuHeight, ButtonPressed, True, baseVolume, swModeler, swMathUtility, Nothing, 0.0, 0.0)
+                    objTracesBody = CreateBase(objECAD.Boards(0), nLayerLoop, dCuHeight, addSuccess, True, baseHeight, swModeler, swMathUtility, Nothing, 0.0, 0.0)
                     If Not objTracesBody Is Nothing Then
                         vCopperLayerVolume = objTracesBody.GetMassProperties(0.001)(3)
                         GetFaceZs(objTracesBody, vCopperLayerZMin, vCopperLayerZMax, cwOPTDEF.clsOptions.Instance.Orientation)
                     End If
                     aCombinedBodies = New Body2() {objTracesBody}
-                    If Not ButtonPressed Then feedbackfunc.Invoke(cwLanguage.clsLanguage.langStr(1543), eFeedback.ePercentProgress)
+                    If Not addSuccess Then feedbackfunc.Invoke(cwLanguage.clsLanguage.langStr(1543), eFeedback.ePercentProgress)
                 End If
-                lastLayerVia = 0
-                LayerVia = 0
-                cumCounter = aPadsDef.Length
-                feedbackfunc.Invoke(cwLanguage.clsLanguage.langStr(4, CStr(cumCounter), False), eFeedback.ePercentProgress)
+                addedCount = 0
+                itemNo = 0
+                itemCount = aPadsDef.Length
+                feedbackfunc.Invoke(cwLanguage.clsLanguage.langStr(4, CStr(itemCount), False), eFeedback.ePercentProgress)
 
                 ' As one feature, pads are added into the traces body itself. Otherwise they go
                 ' into a copy so the traces body stays unchanged.
@@ -325,9 +325,9 @@ Partial Public Class clsSWFunc
                     aCombinedBodies = Nothing
                     For Each padDef As cwUDTDEF.clsPad In aPadsDef
                         ' Filtered pads still advance the count so the progress bar reaches
-                        ' cumCounter.
+                        ' itemCount.
                         If padDef.IsFilteredOut Then
-                            LayerVia = LayerVia + 1
+                            itemNo = itemNo + 1
                             Continue For
                         End If
                         ' The build stage is polled per pad so a cancel stops the loop between
@@ -335,25 +335,25 @@ Partial Public Class clsSWFunc
                         retValue = GetBuildStage(objRevisions)
                         If retValue <> cwUDTDEF.clsECADRevisions.eBuildStage.committed Then Exit For
 
-                        aExtrusions = GetExtrusionsByLayerNo(padDef.Shape.Extrusions, counter, True, False)
+                        aExtrusions = GetExtrusionsByLayerNo(padDef.Shape.Extrusions, copperLayerNo, True, False)
                         If Not aExtrusions Is Nothing Then
                             'if combining bodies 
-                            aCombinedBodies = AddExtrusionsToBody(objPadsBody, aExtrusions, padDef.Xpos, padDef.Ypos, -dCuHeight, False, counter <> 0, ButtonPressed, 0.0, 0.0, fillSheet, insertCopperAsSheet, swModeler, swMathUtility)
+                            aCombinedBodies = AddExtrusionsToBody(objPadsBody, aExtrusions, padDef.Xpos, padDef.Ypos, -dCuHeight, False, copperLayerNo <> 0, addSuccess, 0.0, 0.0, fillSheet, insertCopperAsSheet, swModeler, swMathUtility)
                             ' A returned sheet becomes its own feature, named after the layer and
                             ' the pad.
                             If Not fillSheet Is Nothing Then
-                                CreateFeatureFromBody(swmodel, fillSheet, objBoard.Layers(counter).name & "_" & padDef.Name, MatProps, lColor, TBrightness, insertCopperAsSheet)
+                                CreateFeatureFromBody(swmodel, fillSheet, objECAD.Layers(copperLayerNo).name & "_" & padDef.Name, MatProps, lColor, TBrightness, insertCopperAsSheet)
                             End If
-                            If Not ButtonPressed Then
-                                feedbackfunc.Invoke(cwLanguage.clsLanguage.langStr(1545, LayerVia.ToString, padDef.Name), eFeedback.ePercentProgress)
+                            If Not addSuccess Then
+                                feedbackfunc.Invoke(cwLanguage.clsLanguage.langStr(1545, itemNo.ToString, padDef.Name), eFeedback.ePercentProgress)
                             Else
-                                lastLayerVia = lastLayerVia + 1
+                                addedCount = addedCount + 1
                             End If
                         Else
-                            lastLayerVia = lastLayerVia + 1
+                            addedCount = addedCount + 1
                         End If
-                        LayerVia = LayerVia + 1
-                        progbarFunc.Invoke(LayerVia, cumCounter)
+                        itemNo = itemNo + 1
+                        progbarFunc.Invoke(itemNo, itemCount)
                     Next
 
 
@@ -361,7 +361,7 @@ Partial Public Class clsSWFunc
                     ' layers are still attempted. Only a cancel stops the whole call.
                     Select Case retValue
                         Case cwUDTDEF.clsECADRevisions.eBuildStage.committed
-                            feedbackfunc.Invoke(cwLanguage.clsLanguage.langStr(49, lastLayerVia.ToString, False), eFeedback.eTickered)
+                            feedbackfunc.Invoke(cwLanguage.clsLanguage.langStr(49, addedCount.ToString, False), eFeedback.eTickered)
                         Case cwUDTDEF.clsECADRevisions.eBuildStage.failed
                             feedbackfunc.Invoke(cwLanguage.clsLanguage.langStr(53, False), eFeedback.ePercentProgress)
                             objRevisions.BuildStage = cwUDTDEF.clsECADRevisions.eBuildStage.committed
@@ -373,7 +373,7 @@ Partial Public Class clsSWFunc
                     If Not (aCombinedBodies Is Nothing) Then
                         If Not asOneFeature Then
                             For Each objPB As Body2 In aCombinedBodies
-                                pdoc.CreateFeatureFromBody3(objPB, True, swCreateFeatureBodyOpts_e.swCreateFeatureBodySimplify).Name = "PADS" & counter.ToString
+                                pdoc.CreateFeatureFromBody3(objPB, True, swCreateFeatureBodyOpts_e.swCreateFeatureBodySimplify).Name = "PADS" & copperLayerNo.ToString
                             Next
                         End If
                     End If
@@ -383,19 +383,19 @@ Partial Public Class clsSWFunc
             If Not (aFillDef Is Nothing) Then
 
                 If objTracesBody Is Nothing Then
-                    objTracesBody = CreateBase(objBoard.Boards(0), nLayerLoop, dCuHeight, ButtonPressed, True, baseVolume, swModeler, swMathUtility, Nothing, 0.0, 0.0)
+                    objTracesBody = CreateBase(objECAD.Boards(0), nLayerLoop, dCuHeight, addSuccess, True, baseHeight, swModeler, swMathUtility, Nothing, 0.0, 0.0)
                     If Not objTracesBody Is Nothing Then
                         vCopperLayerVolume = objTracesBody.GetMassProperties(0.001)(3)
                         GetFaceZs(objTracesBody, vCopperLayerZMin, vCopperLayerZMax, cwOPTDEF.clsOptions.Instance.Orientation)
                     End If
                     aCombinedBodies = New Body2() {objTracesBody}
-                    If Not ButtonPressed Then feedbackfunc.Invoke(cwLanguage.clsLanguage.langStr(1543), eFeedback.ePercentProgress)
+                    If Not addSuccess Then feedbackfunc.Invoke(cwLanguage.clsLanguage.langStr(1543), eFeedback.ePercentProgress)
                 End If
 
-                LayerVia = 0
-                lastLayerVia = 0
-                cumCounter = aFillDef.Length
-                feedbackfunc.Invoke(cwLanguage.clsLanguage.langStr(35, CStr(cumCounter), False), eFeedback.ePercentProgress)
+                itemNo = 0
+                addedCount = 0
+                itemCount = aFillDef.Length
+                feedbackfunc.Invoke(cwLanguage.clsLanguage.langStr(35, CStr(itemCount), False), eFeedback.ePercentProgress)
 
 
                 If asOneFeature Then
@@ -411,33 +411,33 @@ Partial Public Class clsSWFunc
                         ' Same rules as the pad loop: filtered fills count towards progress, and
                         ' the stage is polled per fill.
                         If fillDef.IsFilteredOut Then
-                            LayerVia = LayerVia + 1
+                            itemNo = itemNo + 1
                             Continue For
                         End If
                         retValue = GetBuildStage(objRevisions)
                         If retValue <> cwUDTDEF.clsECADRevisions.eBuildStage.committed Then Exit For
-                        aExtrusions = GetExtrusionsByLayerNo(fillDef.Shape.Extrusions, counter, False, False)
+                        aExtrusions = GetExtrusionsByLayerNo(fillDef.Shape.Extrusions, copperLayerNo, False, False)
                         If Not aExtrusions Is Nothing Then
                             'if combining bodies 
-                            aCombinedBodies = AddExtrusionsToBody(objFillBody, aExtrusions, fillDef.Xpos, fillDef.Ypos, -dCuHeight, False, counter <> 0, ButtonPressed, 0.0, 0.0, fillSheet, insertCopperAsSheet, swModeler, swMathUtility)
+                            aCombinedBodies = AddExtrusionsToBody(objFillBody, aExtrusions, fillDef.Xpos, fillDef.Ypos, -dCuHeight, False, copperLayerNo <> 0, addSuccess, 0.0, 0.0, fillSheet, insertCopperAsSheet, swModeler, swMathUtility)
                             If Not fillSheet Is Nothing Then
-                                CreateFeatureFromBody(swmodel, fillSheet, objBoard.Layers(counter).name & "_" & fillDef.Name, MatProps, lColor, TBrightness, insertCopperAsSheet)
+                                CreateFeatureFromBody(swmodel, fillSheet, objECAD.Layers(copperLayerNo).name & "_" & fillDef.Name, MatProps, lColor, TBrightness, insertCopperAsSheet)
                             End If
-                            If Not ButtonPressed Then
-                                feedbackfunc.Invoke(cwLanguage.clsLanguage.langStr(1546, LayerVia.ToString, fillDef.Name), eFeedback.ePercentProgress)
+                            If Not addSuccess Then
+                                feedbackfunc.Invoke(cwLanguage.clsLanguage.langStr(1546, itemNo.ToString, fillDef.Name), eFeedback.ePercentProgress)
                             Else
-                                lastLayerVia = lastLayerVia + 1
+                                addedCount = addedCount + 1
                             End If
 
                         End If
 
-                        LayerVia = LayerVia + 1
-                        progbarFunc.Invoke(LayerVia, cumCounter)
+                        itemNo = itemNo + 1
+                        progbarFunc.Invoke(itemNo, itemCount)
                     Next
                     ' As with pads, a failure is reset to committed and a cancel returns at once.
                     Select Case retValue
                         Case cwUDTDEF.clsECADRevisions.eBuildStage.committed
-                            feedbackfunc.Invoke(cwLanguage.clsLanguage.langStr(36, CStr(lastLayerVia), False), eFeedback.eTickeredInfo)
+                            feedbackfunc.Invoke(cwLanguage.clsLanguage.langStr(36, CStr(addedCount), False), eFeedback.eTickeredInfo)
                         Case cwUDTDEF.clsECADRevisions.eBuildStage.failed
                             feedbackfunc.Invoke(cwLanguage.clsLanguage.langStr(38, False), eFeedback.ePercentProgress)
                             objRevisions.BuildStage = cwUDTDEF.clsECADRevisions.eBuildStage.committed
@@ -449,7 +449,7 @@ Partial Public Class clsSWFunc
                     If Not (aCombinedBodies Is Nothing) Then
                         If Not asOneFeature Then
                             For Each objPB As Body2 In aCombinedBodies
-                                pdoc.CreateFeatureFromBody3(objPB, True, swCreateFeatureBodyOpts_e.swCreateFeatureBodySimplify).Name = "COPPERS" & counter.ToString
+                                pdoc.CreateFeatureFromBody3(objPB, True, swCreateFeatureBodyOpts_e.swCreateFeatureBodySimplify).Name = "COPPERS" & copperLayerNo.ToString
                             Next
                         End If
                     End If
@@ -465,20 +465,20 @@ Partial Public Class clsSWFunc
                 ' Each named feature is selected and recoloured in turn. lColor and TBrightness
                 ' are used, while the other material values come from the part. VIAS features are
                 ' not created in this method.
-                swmodel.Extension.SelectByID2("TRACES" & counter.ToString, "REFSURFACE", 0, 0, 0, False, 0, Nothing, 0)
-                swmodel.SelectedFeatureProperties(lColor, MatProps(3), MatProps(4), MatProps(5), MatProps(6), TBrightness, MatProps(8), False, False, "TRACES" & counter.ToString)
+                swmodel.Extension.SelectByID2("TRACES" & copperLayerNo.ToString, "REFSURFACE", 0, 0, 0, False, 0, Nothing, 0)
+                swmodel.SelectedFeatureProperties(lColor, MatProps(3), MatProps(4), MatProps(5), MatProps(6), TBrightness, MatProps(8), False, False, "TRACES" & copperLayerNo.ToString)
                 swmodel.ClearSelection2(True)
 
-                swmodel.Extension.SelectByID2("COPPERS" & counter.ToString, "REFSURFACE", 0, 0, 0, False, 0, Nothing, 0)
-                swmodel.SelectedFeatureProperties(lColor, MatProps(3), MatProps(4), MatProps(5), MatProps(6), TBrightness, MatProps(8), False, False, "COPPERS" & counter.ToString)
+                swmodel.Extension.SelectByID2("COPPERS" & copperLayerNo.ToString, "REFSURFACE", 0, 0, 0, False, 0, Nothing, 0)
+                swmodel.SelectedFeatureProperties(lColor, MatProps(3), MatProps(4), MatProps(5), MatProps(6), TBrightness, MatProps(8), False, False, "COPPERS" & copperLayerNo.ToString)
                 swmodel.ClearSelection2(True)
 
-                swmodel.Extension.SelectByID2("VIAS" & counter.ToString, "REFSURFACE", 0, 0, 0, False, 0, Nothing, 0)
-                swmodel.SelectedFeatureProperties(lColor, MatProps(3), MatProps(4), MatProps(5), MatProps(6), TBrightness, MatProps(8), False, False, "VIAS" & counter.ToString)
+                swmodel.Extension.SelectByID2("VIAS" & copperLayerNo.ToString, "REFSURFACE", 0, 0, 0, False, 0, Nothing, 0)
+                swmodel.SelectedFeatureProperties(lColor, MatProps(3), MatProps(4), MatProps(5), MatProps(6), TBrightness, MatProps(8), False, False, "VIAS" & copperLayerNo.ToString)
                 swmodel.ClearSelection2(True)
 
-                swmodel.Extension.SelectByID2("PADS" & counter.ToString, "REFSURFACE", 0, 0, 0, False, 0, Nothing, 0)
-                swmodel.SelectedFeatureProperties(lColor, MatProps(3), MatProps(4), MatProps(5), MatProps(6), TBrightness, MatProps(8), False, False, "PADS" & counter.ToString)
+                swmodel.Extension.SelectByID2("PADS" & copperLayerNo.ToString, "REFSURFACE", 0, 0, 0, False, 0, Nothing, 0)
+                swmodel.SelectedFeatureProperties(lColor, MatProps(3), MatProps(4), MatProps(5), MatProps(6), TBrightness, MatProps(8), False, False, "PADS" & copperLayerNo.ToString)
                 swmodel.ClearSelection2(True)
             Else
 
@@ -487,14 +487,14 @@ Partial Public Class clsSWFunc
                         ' The intersection uses a copy so objCopperBody stays intact for later
                         ' layers. If that fails, the reverse order is tried. If both fail, the
                         ' traces body is used on its own.
-                        aCombinedBodies = objCopperBody.Copy.Operations2(swBodyOperationType_e.SWBODYINTERSECT, objTracesBody, BodyOperationID)
+                        aCombinedBodies = objCopperBody.Copy.Operations2(swBodyOperationType_e.SWBODYINTERSECT, objTracesBody, bodyOpError)
                     Catch ex As Exception
                         aCombinedBodies = Nothing
                     End Try
 
                     If (aCombinedBodies Is Nothing) Then
                         Try
-                            aCombinedBodies = objTracesBody.Operations2(swBodyOperationType_e.SWBODYINTERSECT, objCopperBody, BodyOperationID)
+                            aCombinedBodies = objTracesBody.Operations2(swBodyOperationType_e.SWBODYINTERSECT, objCopperBody, bodyOpError)
                         Catch ex As Exception
                             aCombinedBodies = Nothing
                         End Try
@@ -510,11 +510,11 @@ Partial Public Class clsSWFunc
                     For Each bdy As Body2 In aCombinedBodies 'go through all combined bodies, including the trace one above, this will save trace first
 
 
-                        Dim layerName As String = objBoard.Layers(counter).name
+                        Dim layerName As String = objECAD.Layers(copperLayerNo).name
                         Try
                             ' The percentage for this layer is overwritten for each body, so the
                             ' last body wins. On an exception the previous value is kept.
-                            objRevisions.objECAD.Layers(counter).conductivePercentage = System.Math.Round(GetPercentageCoverageOfBody(bdy, vCopperLayerZMin, vCopperLayerZMax - vCopperLayerZMin, cwOPTDEF.clsOptions.Instance.Orientation, GetSurfaceAreaOfVias(objBoard, counter)), 2)
+                            objRevisions.objECAD.Layers(copperLayerNo).conductivePercentage = System.Math.Round(GetPercentageCoverageOfBody(bdy, vCopperLayerZMin, vCopperLayerZMax - vCopperLayerZMin, cwOPTDEF.clsOptions.Instance.Orientation, GetSurfaceAreaOfVias(objECAD, copperLayerNo)), 2)
                         Catch ex As Exception
 
                         End Try
