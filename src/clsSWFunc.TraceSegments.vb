@@ -24,9 +24,6 @@ Partial Public Class clsSWFunc
         Dim startMP As MathPoint
         Dim endMP As MathPoint
 
-        Dim trimStartPt() As Double = New Double(2) {}
-        Dim trimEndPt() As Double = New Double(2) {}
-
         ''Check for zero length
         If lineSegment.x1 = lineSegment.x2 And lineSegment.y1 = lineSegment.y2 Then
             Return Nothing
@@ -64,12 +61,6 @@ Partial Public Class clsSWFunc
                     ' the swept surface. startMP and endMP are rebuilt from these snapped ends.
                     closestStart = lineCurve.GetClosestPointOn(startPoint(0), startPoint(1), startPoint(2))
                     closestEnd = lineCurve.GetClosestPointOn(endPoint(0), endPoint(1), endPoint(2))
-                    trimStartPt(0) = closestStart(0)
-                    trimStartPt(1) = closestStart(1)
-                    trimStartPt(2) = closestStart(2)
-                    trimEndPt(0) = closestEnd(0)
-                    trimEndPt(1) = closestEnd(1)
-                    trimEndPt(2) = closestEnd(2)
                     startPoint(0) = closestStart(0)
                     startPoint(1) = closestStart(1)
                     startPoint(2) = closestStart(2)
