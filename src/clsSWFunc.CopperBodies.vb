@@ -224,7 +224,7 @@ Partial Public Class clsSWFunc
         As Body2
 
         Dim idx As Integer
-        Dim traceBodyCount As Integer
+        Dim traceCount As Integer
         Dim addedTraceCount As Integer = 0
         Dim selectedPartNames() As String = Nothing
         ' This is a copy of the board before any traces, so a restart can begin again from the
@@ -237,7 +237,7 @@ Partial Public Class clsSWFunc
         If Not traces Is Nothing Then
 RestartTraces:
             idx = 0
-            traceBodyCount = traces.Length
+            traceCount = traces.Length
 
 
             If useTracesDecal Then
@@ -276,7 +276,7 @@ RestartTraces:
                             idx.ToString, trace.Name), 0)
                     End If
                     idx += 1
-                    progbarfunc.Invoke(idx, traceBodyCount)
+                    progbarfunc.Invoke(idx, traceCount)
                 End If
             Next
             'export to PCAD check

@@ -313,8 +313,8 @@ Partial Public Class clsSWFunc
         Dim bottomFace As Face2 = Nothing
         Dim topFace As Face2 = Nothing
         Dim surface As Surface = Nothing
-        Dim area1 As Double = 0
-        Dim area2 As Double = 0
+        Dim bottomArea As Double = 0
+        Dim topArea As Double = 0
 
         Try
             normal = GetNormalFromOrientation(orientation)
@@ -345,9 +345,9 @@ Partial Public Class clsSWFunc
                         ' floating-point noise. Several faces at one height add up.
                         If Math.Round(planeParams(zIndex), 6) = Math.Round(zPos, 6) Then
                             bottomFace = face
-                            area1 += face.GetArea
+                            bottomArea += face.GetArea
                         ElseIf Math.Round(planeParams(zIndex), 6) = Math.Round(zPos + baseHeight, 6) Then
-                            area2 += face.GetArea
+                            topArea += face.GetArea
                             topFace = face
                         End If
                     End If
@@ -359,10 +359,10 @@ Partial Public Class clsSWFunc
 
             If Not bottomFace Is Nothing And Not topFace Is Nothing Then
                 ' Example: bottom 100, top 70, viaArea 5 gives (100 - 70 + 5) / 100 * 100 = 35.
-                If area1 > area2 Then
-                    Return ((area1 - area2 + viaArea) / area1) * 100
+                If bottomArea > topArea Then
+                    Return ((bottomArea - topArea + viaArea) / bottomArea) * 100
                 Else
-                    Return ((area2 - area1 + viaArea) / area2) * 100
+                    Return ((topArea - bottomArea + viaArea) / topArea) * 100
                 End If
             End If
         Catch ex As Exception

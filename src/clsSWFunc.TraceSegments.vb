@@ -115,8 +115,8 @@ Partial Public Class clsSWFunc
     Private Function GetExtrusionsByLayerNo(ByVal extrusionsIn() As clsExtrusion, ByVal layerNo As Integer, Optional ByVal getExact As Boolean = False, Optional ByVal onlyHoles As Boolean = False) As clsExtrusion()
         Dim extrusionOut() As clsExtrusion = Nothing
         Dim counter As Integer = 0
-        Dim foundItem As Integer
-        foundItem = 0
+        Dim matchCount As Integer
+        matchCount = 0
         If extrusionsIn Is Nothing Then Return Nothing
 
         For ctr As Integer = 0 To extrusionsIn.Length - 1
@@ -125,7 +125,7 @@ Partial Public Class clsSWFunc
             If onlyHoles AndAlso extrusionsIn(ctr).ExtrudeType = clsExtrusion.enmExtrudeType.SolidExtrude Then Continue For
 
             ' Thickness-defined and through extrusions match every layer. They do not count toward
-            ' foundItem, so if nothing else matches, Nothing is returned.
+            ' matchCount, so if nothing else matches, Nothing is returned.
             If extrusionsIn(ctr).zMaxDef = clsExtrusion.enmZdefinition.ZdefinitionThickness Or extrusionsIn(ctr).ExtrudeType = clsExtrusion.enmExtrudeType.Through Then
                 ReDim Preserve extrusionOut(counter)
                 extrusionOut(counter) = extrusionsIn(ctr)
@@ -136,13 +136,13 @@ Partial Public Class clsSWFunc
                 ReDim Preserve extrusionOut(counter)
                 extrusionOut(counter) = extrusionsIn(ctr)
                 counter = counter + 1
-                foundItem = foundItem + 1
+                matchCount = matchCount + 1
             End If
         Next
         If onlyHoles Then
             Return extrusionOut
         End If
-        If foundItem = 0 Then
+        If matchCount = 0 Then
             Return Nothing
         End If
         Return extrusionOut
