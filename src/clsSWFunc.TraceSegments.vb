@@ -14,38 +14,35 @@ Partial Public Class clsSWFunc
 
 #Region "Private Functions"
     Private Function GetSurfaceSegment(ByVal lineSegment As clsLineSegment, ByVal Orientation As Byte, ByVal zOffset As Double, ByVal height As Double, ByRef swModeler As Modeler, ByRef swMath As MathUtility) As Body2
-        Dim linePoint() As Double = New Double(2) {}
         Dim startPoint() As Double = New Double(2) {}
+        Dim endPoint() As Double = New Double(2) {}
         Dim centerPoint() As Double = New Double(2) {}
-        Dim axisPoint() As Double = New Double(2) {}
+        Dim axisVector() As Double = New Double(2) {}
         Dim normalVector() As Double = New Double(2) {}
         Dim edgePoint() As Double = New Double(2) {}
 
         Dim startMP As MathPoint
         Dim endMP As MathPoint
 
-        Dim trimStartPt() As Double = New Double(2) {}
-        Dim trimEndPt() As Double = New Double(2) {}
-
         ''Check for zero length
         If lineSegment.x1 = lineSegment.x2 And lineSegment.y1 = lineSegment.y2 Then
             Return Nothing
         End If
 
-        GetPointsFromLineSegment(lineSegment, Orientation, zOffset, height, linePoint, centerPoint, startPoint, normalVector, axisPoint, 0.0, 0.0)
-        startMP = swMath.CreatePoint(linePoint)
-        endMP = swMath.CreatePoint(startPoint)
+        GetPointsFromLineSegment(lineSegment, Orientation, zOffset, height, startPoint, centerPoint, endPoint, normalVector, axisVector, 0.0, 0.0)
+        startMP = swMath.CreatePoint(startPoint)
+        endMP = swMath.CreatePoint(endPoint)
         Dim linevector As MathVector = endMP.Subtract(startMP)
 
         Dim lineCurve As Curve
         Dim planeSurface As Surface
         Dim resultBody As Body2
         If lineSegment.segType = clsLineSegment.enumsegType.segTypeLine Then
-            lineCurve = swModeler.CreateLine(linePoint, linevector.ArrayData)
+            lineCurve = swModeler.CreateLine(startPoint, linevector.ArrayData)
             planeSurface = swModeler.CreateSweptSurface(lineCurve, normalVector)
         ElseIf lineSegment.segType = clsLineSegment.enumsegType.segTypeArc Then
             ' The radius is Diameter / 2000. For example, Diameter 2 gives 0.001.
-            lineCurve = swModeler.CreateArc(CType(centerPoint, Object), CType(normalVector, Object), lineSegment.Diameter / 2000, CType(startPoint, Object), CType(startPoint, Object))
+            lineCurve = swModeler.CreateArc(centerPoint, normalVector, lineSegment.Diameter / 2000, endPoint, endPoint)
             If Not lineCurve Is Nothing Then
                 planeSurface = swModeler.CreateSweptSurface(lineCurve, normalVector)
             Else
@@ -53,44 +50,38 @@ Partial Public Class clsSWFunc
                 edgePoint = GetEdgePt(centerPoint, lineSegment.Diameter / 2000, Orientation)
                 ' Second attempt at the arc through the point returned by GetEdgePt. If this also
                 ' fails, a straight line is swept instead.
-                lineCurve = swModeler.CreateArc(CType(centerPoint, Object), CType(normalVector, Object), lineSegment.Diameter / 2000, CType(edgePoint, Object), CType(edgePoint, Object))
+                lineCurve = swModeler.CreateArc(centerPoint, normalVector, lineSegment.Diameter / 2000, edgePoint, edgePoint)
                 If lineCurve Is Nothing Then
                     ' Create line instead
-                    lineCurve = swModeler.CreateLine(linePoint, linevector.ArrayData)
+                    lineCurve = swModeler.CreateLine(startPoint, linevector.ArrayData)
                 Else
-                    Dim point As Object
-                    Dim point1 As Object
+                    Dim closestStart As Object
+                    Dim closestEnd As Object
                     ' Both ends are moved onto the arc so that the trim curves built below lie on
                     ' the swept surface. startMP and endMP are rebuilt from these snapped ends.
-                    point = lineCurve.GetClosestPointOn(linePoint(0), linePoint(1), linePoint(2))
-                    point1 = lineCurve.GetClosestPointOn(startPoint(0), startPoint(1), startPoint(2))
-                    trimStartPt(0) = point(0)
-                    trimStartPt(1) = point(1)
-                    trimStartPt(2) = point(2)
-                    trimEndPt(0) = point1(0)
-                    trimEndPt(1) = point1(1)
-                    trimEndPt(2) = point1(2)
-                    linePoint(0) = point(0)
-                    linePoint(1) = point(1)
-                    linePoint(2) = point(2)
-                    startPoint(0) = point1(0)
-                    startPoint(1) = point1(1)
-                    startPoint(2) = point1(2)
-                    startMP = swMath.CreatePoint(linePoint)
-                    endMP = swMath.CreatePoint(startPoint)
+                    closestStart = lineCurve.GetClosestPointOn(startPoint(0), startPoint(1), startPoint(2))
+                    closestEnd = lineCurve.GetClosestPointOn(endPoint(0), endPoint(1), endPoint(2))
+                    startPoint(0) = closestStart(0)
+                    startPoint(1) = closestStart(1)
+                    startPoint(2) = closestStart(2)
+                    endPoint(0) = closestEnd(0)
+                    endPoint(1) = closestEnd(1)
+                    endPoint(2) = closestEnd(2)
+                    startMP = swMath.CreatePoint(startPoint)
+                    endMP = swMath.CreatePoint(endPoint)
                 End If
                 planeSurface = swModeler.CreateSweptSurface(lineCurve, normalVector)
             End If
         Else
-            planeSurface = swModeler.CreatePlanarSurface2(CType(centerPoint, Object), CType(normalVector, Object), CType(axisPoint, Object))
+            planeSurface = swModeler.CreatePlanarSurface2(centerPoint, normalVector, axisVector)
         End If
 
         'Trim Surface
         Dim normalMVector As MathVector = swMath.CreateVector(normalVector)
         ' Calculate offset of start and end points by line height for normal direction
-        Dim lineStartHoriz() As Double = CType(CType(endMP.AddVector(normalMVector), MathPoint).ArrayData, Double())
+        Dim raisedEndPt() As Double = CType(CType(endMP.AddVector(normalMVector), MathPoint).ArrayData, Double())
         ' Calculate offset of start and end points by line height for normal direction (on other side)
-        Dim lineEndHoriz() As Double = CType(CType(startMP.AddVector(normalMVector), MathPoint).ArrayData, Double())
+        Dim raisedStartPt() As Double = CType(CType(startMP.AddVector(normalMVector), MathPoint).ArrayData, Double())
         'Create lines for trimming using LineTracks
         Dim trimCurves() As Curve = Nothing
         Try
@@ -99,16 +90,16 @@ Partial Public Class clsSWFunc
                 ' the reversed line, then down to the start. Each curve starts where the previous
                 ' one ends, so their order must be kept.
                 ReDim trimCurves(3)
-                trimCurves(0) = swModeler.CreateLine(CType(linePoint, Double()), linevector.ArrayData)
-                trimCurves(0) = trimCurves(0).CreateTrimmedCurve2(linePoint(0), linePoint(1), linePoint(2), startPoint(0), startPoint(1), startPoint(2))
-                trimCurves(1) = swModeler.CreateLine(startPoint, normalMVector.ArrayData)
-                trimCurves(1) = trimCurves(1).CreateTrimmedCurve2(startPoint(0), startPoint(1), startPoint(2), lineStartHoriz(0), lineStartHoriz(1), lineStartHoriz(2))
+                trimCurves(0) = swModeler.CreateLine(startPoint, linevector.ArrayData)
+                trimCurves(0) = trimCurves(0).CreateTrimmedCurve2(startPoint(0), startPoint(1), startPoint(2), endPoint(0), endPoint(1), endPoint(2))
+                trimCurves(1) = swModeler.CreateLine(endPoint, normalMVector.ArrayData)
+                trimCurves(1) = trimCurves(1).CreateTrimmedCurve2(endPoint(0), endPoint(1), endPoint(2), raisedEndPt(0), raisedEndPt(1), raisedEndPt(2))
 
-                trimCurves(2) = swModeler.CreateLine(lineStartHoriz, linevector.Scale(-1).ArrayData)
-                trimCurves(2) = trimCurves(2).CreateTrimmedCurve2(lineStartHoriz(0), lineStartHoriz(1), lineStartHoriz(2), lineEndHoriz(0), lineEndHoriz(1), lineEndHoriz(2))
+                trimCurves(2) = swModeler.CreateLine(raisedEndPt, linevector.Scale(-1).ArrayData)
+                trimCurves(2) = trimCurves(2).CreateTrimmedCurve2(raisedEndPt(0), raisedEndPt(1), raisedEndPt(2), raisedStartPt(0), raisedStartPt(1), raisedStartPt(2))
 
-                trimCurves(3) = swModeler.CreateLine(lineEndHoriz, normalMVector.Scale(-1).ArrayData)
-                trimCurves(3) = trimCurves(3).CreateTrimmedCurve2(lineEndHoriz(0), lineEndHoriz(1), lineEndHoriz(2), linePoint(0), linePoint(1), linePoint(2))
+                trimCurves(3) = swModeler.CreateLine(raisedStartPt, normalMVector.Scale(-1).ArrayData)
+                trimCurves(3) = trimCurves(3).CreateTrimmedCurve2(raisedStartPt(0), raisedStartPt(1), raisedStartPt(2), startPoint(0), startPoint(1), startPoint(2))
 
             End If
             ' Create trimmed surface
@@ -124,8 +115,8 @@ Partial Public Class clsSWFunc
     Private Function GetExtrusionsByLayerNo(ByVal extrusionsIn() As clsExtrusion, ByVal layerNo As Integer, Optional ByVal getExact As Boolean = False, Optional ByVal onlyHoles As Boolean = False) As clsExtrusion()
         Dim extrusionOut() As clsExtrusion = Nothing
         Dim counter As Integer = 0
-        Dim foundItem As Integer
-        foundItem = 0
+        Dim matchCount As Integer
+        matchCount = 0
         If extrusionsIn Is Nothing Then Return Nothing
 
         For ctr As Integer = 0 To extrusionsIn.Length - 1
@@ -134,7 +125,7 @@ Partial Public Class clsSWFunc
             If onlyHoles AndAlso extrusionsIn(ctr).ExtrudeType = clsExtrusion.enmExtrudeType.SolidExtrude Then Continue For
 
             ' Thickness-defined and through extrusions match every layer. They do not count toward
-            ' foundItem, so if nothing else matches, Nothing is returned.
+            ' matchCount, so if nothing else matches, Nothing is returned.
             If extrusionsIn(ctr).zMaxDef = clsExtrusion.enmZdefinition.ZdefinitionThickness Or extrusionsIn(ctr).ExtrudeType = clsExtrusion.enmExtrudeType.Through Then
                 ReDim Preserve extrusionOut(counter)
                 extrusionOut(counter) = extrusionsIn(ctr)
@@ -145,13 +136,13 @@ Partial Public Class clsSWFunc
                 ReDim Preserve extrusionOut(counter)
                 extrusionOut(counter) = extrusionsIn(ctr)
                 counter = counter + 1
-                foundItem = foundItem + 1
+                matchCount = matchCount + 1
             End If
         Next
         If onlyHoles Then
             Return extrusionOut
         End If
-        If foundItem = 0 Then
+        If matchCount = 0 Then
             Return Nothing
         End If
         Return extrusionOut
@@ -160,9 +151,8 @@ Partial Public Class clsSWFunc
     Private Function AddViasToBody(ByVal baseBody As Body2, ByVal tc As clsTrace, ByVal layerNoMax As Integer, ByVal layerNoMin As Integer, ByVal offset As Double, ByVal feedbackfunc As ShowFeedback, ByVal onlyTopAndBottom As Boolean, ByRef swModeler As Modeler, ByRef swMathUtility As MathUtility) As Body2
         Dim colBodies As Object = Nothing
         Dim vias() As clsVia = tc.Vias()
-        Dim markedForDeath As Boolean = False
-        Dim extr As clsExtrusion
-        Dim lExtr() As clsExtrusion
+        Dim openingAdded As Boolean = False
+        Dim openings() As clsExtrusion
 
         Dim resultBody As Body2
         ' This copy is returned when no via opening produces bodies.
@@ -173,27 +163,21 @@ Partial Public Class clsSWFunc
                 ' Openings are taken from the layer just outside the trace: one above layerNoMax
                 ' for top traces, one below layerNoMin otherwise. Only exact bound matches count.
                 If tc.Shape.OnTop Then
-                    lExtr = GetExtrusionsByLayerNo(via.Shape.Extrusions, layerNoMax + 1, True)
+                    openings = GetExtrusionsByLayerNo(via.Shape.Extrusions, layerNoMax + 1, True)
                 Else
-                    lExtr = GetExtrusionsByLayerNo(via.Shape.Extrusions, layerNoMin - 1, True)
+                    openings = GetExtrusionsByLayerNo(via.Shape.Extrusions, layerNoMin - 1, True)
                 End If
-                If lExtr Is Nothing Then Continue For
+                If openings Is Nothing Then Continue For
 
-                For Each opening As clsExtrusion In lExtr
+                For Each opening As clsExtrusion In openings
                     ' Unless onlyTopAndBottom is set, only solid extrusions are used as openings.
                     If opening.ExtrudeType <> clsExtrusion.enmExtrudeType.SolidExtrude And Not onlyTopAndBottom Then Continue For
                     If opening.LineSegments IsNot Nothing Then
-                        If onlyTopAndBottom Then
-                            extr = opening
-                        Else
-                            extr = opening
-                        End If
-
-                        colBodies = If(AddExtrusionsToBody(baseBody, New clsExtrusion() {extr}, via.Xpos, via.Ypos, offset, False, tc.Shape.OnTop, markedForDeath, 0.0, 0.0, Nothing, False, swModeler, swMathUtility), colBodies)
-                        If Not markedForDeath Then
+                        colBodies = If(AddExtrusionsToBody(baseBody, New clsExtrusion() {opening}, via.Xpos, via.Ypos, offset, False, tc.Shape.OnTop, openingAdded, 0.0, 0.0, Nothing, False, swModeler, swMathUtility), colBodies)
+                        If Not openingAdded Then
                             feedbackfunc(langStr(1547, via.Name, tc.Name), 0)
                         Else
-                            ' With teardrops off, a marked result ends the remaining openings of
+                            ' With teardrops off, an added opening ends the remaining openings of
                             ' this via only. The outer loop continues with the next via.
                             If Not cwOPTDEF.clsOptions.Instance.PADSCreateTeardrops Then Exit For
                         End If
@@ -252,7 +236,7 @@ Partial Public Class clsSWFunc
         Dim thinBody As Body2 = Nothing
         Dim outBodies() As Body2 = Nothing
         Dim ctrOut As Integer = 0
-        Dim success As Integer = 0
+        Dim errorCode As Integer = 0
 
 
         If Not thinBodies Is Nothing Then
@@ -260,7 +244,7 @@ Partial Public Class clsSWFunc
                 If thinBody Is Nothing Then
                     thinBody = tb.Copy
                 Else
-                    Dim added As Object = thinBody.Operations2(swBodyOperationType_e.SWBODYADD, tb.Copy, success)
+                    Dim added As Object = thinBody.Operations2(swBodyOperationType_e.SWBODYADD, tb.Copy, errorCode)
                     If Not added Is Nothing Then thinBody = added(0)
                 End If
 
@@ -353,8 +337,8 @@ Partial Public Class clsSWFunc
         Dim ctr As Integer = 0
         Dim lastSegment As clsLineSegment = Nothing
         Dim bAdd As Boolean = False
-        Dim newX1 As Double
-        Dim newY1 As Double
+        Dim yBound As Double
+        Dim xBound As Double
         ' Tolerance in the same units as the segment coordinates, used both for axis alignment and
         ' for endpoint proximity.
         Dim snapDist As Double = 0.005
@@ -379,31 +363,31 @@ Partial Public Class clsSWFunc
                             ' the last segment's x and stretching its y from the lowest to the
                             ' highest of the four y values. Example: y 0..2 followed by y 2..5
                             ' becomes one segment 0..5, now always running upward.
-                            newX1 = lastSegment.y1
-                            If newX1 > lastSegment.y2 Then newX1 = lastSegment.y2
-                            If newX1 > segment.y1 Then newX1 = segment.y1
-                            If newX1 > segment.y2 Then newX1 = segment.y2
-                            lastSegment.y1 = newX1
-                            newX1 = lastSegment.y1
-                            If newX1 < lastSegment.y2 Then newX1 = lastSegment.y2
-                            If newX1 < segment.y1 Then newX1 = segment.y1
-                            If newX1 < segment.y2 Then newX1 = segment.y2
-                            lastSegment.y2 = newX1
+                            yBound = lastSegment.y1
+                            If yBound > lastSegment.y2 Then yBound = lastSegment.y2
+                            If yBound > segment.y1 Then yBound = segment.y1
+                            If yBound > segment.y2 Then yBound = segment.y2
+                            lastSegment.y1 = yBound
+                            yBound = lastSegment.y1
+                            If yBound < lastSegment.y2 Then yBound = lastSegment.y2
+                            If yBound < segment.y1 Then yBound = segment.y1
+                            If yBound < segment.y2 Then yBound = segment.y2
+                            lastSegment.y2 = yBound
                             bAdd = False
                         ElseIf Math.Round(lastSegment.AbsAngle, 6) = Math.Round(segment.AbsAngle, 6) _
                         Or (Math.Abs(lastSegment.y1 - lastSegment.y2) < snapDist And Math.Abs(segment.y1 - segment.y2) < snapDist And Math.Abs(lastSegment.y2 - segment.y1) < snapDist) Then
                             ' Same as above with the axes swapped for near horizontal segments: y
                             ' is kept and x spans the minimum to the maximum of the four x values.
-                            newY1 = lastSegment.x1
-                            If newY1 > lastSegment.x2 Then newY1 = lastSegment.x2
-                            If newY1 > segment.x1 Then newY1 = segment.x1
-                            If newY1 > segment.x2 Then newY1 = segment.x2
-                            lastSegment.x1 = newY1
-                            newY1 = lastSegment.x1
-                            If newY1 < lastSegment.x2 Then newY1 = lastSegment.x2
-                            If newY1 < segment.x1 Then newY1 = segment.x1
-                            If newY1 < segment.x2 Then newY1 = segment.x2
-                            lastSegment.x2 = newY1
+                            xBound = lastSegment.x1
+                            If xBound > lastSegment.x2 Then xBound = lastSegment.x2
+                            If xBound > segment.x1 Then xBound = segment.x1
+                            If xBound > segment.x2 Then xBound = segment.x2
+                            lastSegment.x1 = xBound
+                            xBound = lastSegment.x1
+                            If xBound < lastSegment.x2 Then xBound = lastSegment.x2
+                            If xBound < segment.x1 Then xBound = segment.x1
+                            If xBound < segment.x2 Then xBound = segment.x2
+                            lastSegment.x2 = xBound
                             bAdd = False
                         ElseIf (Math.Abs(lastSegment.x1 - segment.x1) > snapDist Or Math.Abs(lastSegment.y1 - segment.y1) > snapDist) _
                         And (Math.Abs(lastSegment.x1 - segment.x2) > snapDist Or Math.Abs(lastSegment.y1 - segment.y2) > snapDist) _

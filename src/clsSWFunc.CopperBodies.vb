@@ -25,7 +25,7 @@ Partial Public Class clsSWFunc
                                     ByRef swMathUtility As SolidWorks.Interop.sldworks.MathUtility) _
         As Object
 
-        Dim testBody As Body2 = Nothing
+        Dim segmentSheet As Body2 = Nothing
         Dim traceBody As Body2 = Nothing
         Dim thickenedBody As Body2 = Nothing
         Dim extrusions As cwUDTDEF.clsExtrusion()
@@ -46,7 +46,7 @@ Partial Public Class clsSWFunc
 
         ' Top traces take the extrusions for the layer above layerNoMax, and bottom traces take
         ' the layer below layerNoMin.
-        If CType(trace.Shape, cwUDTDEF.clsLocation).OnTop Then
+        If trace.Shape.OnTop Then
             extrusions = GetExtrusionsByLayerNo(trace.Shape.Extrusions, layerNoMax + 1, True, False)
         Else
             extrusions = GetExtrusionsByLayerNo(trace.Shape.Extrusions, layerNoMin - 1, True, False)
@@ -64,7 +64,7 @@ Partial Public Class clsSWFunc
 
             ' The board offset shifts the sheet base only for top traces, but zHeight is reduced
             ' by it on both sides. Example: zMin 1.6, zMax 1.635, offset 0.005 gives height 0.03.
-            If CType(trace.Shape, cwUDTDEF.clsLocation).OnTop Then relativeZOffset += offsetFromBoard
+            If trace.Shape.OnTop Then relativeZOffset += offsetFromBoard
 
             zHeight = ext.zMax - ext.zMin - offsetFromBoard
 
@@ -87,17 +87,17 @@ Partial Public Class clsSWFunc
                 'this method works
                 Dim segIdx As Integer = 0
                 For Each seg In ext.LineSegments
-                    testBody = GetSurfaceSegment(seg, cwOPTDEF.clsOptions.Instance.Orientation, _
+                    segmentSheet = GetSurfaceSegment(seg, cwOPTDEF.clsOptions.Instance.Orientation, _
                                         relativeZOffset, zHeight, swModeler, swMathUtility)
 
 
-                    If Not testBody Is Nothing Then
+                    If Not segmentSheet Is Nothing Then
 
                         ' Copies of every segment sheet are kept apart from the merged traceBody,
                         ' so ThickenTrace can retry on the separate pieces if the merged sheet
                         ' will not thicken.
                         ReDim Preserve bodies(bodyCount)
-                        bodies(bodyCount) = testBody.Copy
+                        bodies(bodyCount) = segmentSheet.Copy
                         bodyCount += 1
 
                         If traceBody Is Nothing Then
@@ -108,14 +108,14 @@ Partial Public Class clsSWFunc
                                 If Not ext.variableLineWidth Then
                                     ' Thickness is half the line width scaled by 1/1000. For
                                     ' example, a width of 0.254 gives 0.000127.
-                                    thickenedBody = swModeler.ThickenSheet(testBody, _
-                                                                           ext.LineWidth/2000, 2)
+                                    thickenedBody = swModeler.ThickenSheet(segmentSheet, _
+                                                                           ext.LineWidth/2000, swThickenDirection_e.swThickenDirection_Both)
                                 Else
                                     ' LineWidths is indexed by segIdx in step with LineSegments,
                                     ' which is why segIdx advances for every segment, including
                                     ' ones that give no sheet.
-                                    thickenedBody = swModeler.ThickenSheet(testBody, _
-                                                                           ext.LineWidths(segIdx)/2000, 2)
+                                    thickenedBody = swModeler.ThickenSheet(segmentSheet, _
+                                                                           ext.LineWidths(segIdx)/2000, swThickenDirection_e.swThickenDirection_Both)
                                 End If
                                 If Not thickenedBody Is Nothing Then
                                     thickenedBody = AddViasToBody(thickenedBody, trace, layerNoMax, layerNoMin, _
@@ -136,13 +136,13 @@ Partial Public Class clsSWFunc
                             Else
                                 ' The first usable segment becomes the sheet that later segments
                                 ' are merged onto.
-                                traceBody = testBody
+                                traceBody = segmentSheet
                             End If
                         Else
                             ' A failed sheet merge is ignored, and that segment is left out of the
                             ' thickened trace.
                             Try
-                                Dim added As Object = traceBody.Operations2(swBodyOperationType_e.SWBODYADD, testBody, boolstatus)
+                                Dim added As Object = traceBody.Operations2(swBodyOperationType_e.SWBODYADD, segmentSheet, boolstatus)
                                 If Not added Is Nothing Then traceBody = added(0)
                             Catch ex As Exception
                             End Try
@@ -165,7 +165,7 @@ Partial Public Class clsSWFunc
 
                 ' The merged sheet is thickened with the single ext.LineWidth, so per-segment
                 ' widths are not used on this path.
-                thickenedBody = swModeler.ThickenSheet(traceBody, ext.LineWidth/2000, 2)
+                thickenedBody = swModeler.ThickenSheet(traceBody, ext.LineWidth/2000, swThickenDirection_e.swThickenDirection_Both)
                 If Not thickenedBody Is Nothing Then
                     thickenedBody = AddViasToBody(thickenedBody, trace, layerNoMax, layerNoMin, _
                                            offsetFromBoard, feedbackfunc, onlyTopAndBottom, swModeler, swMathUtility)
@@ -224,12 +224,12 @@ Partial Public Class clsSWFunc
         As Body2
 
         Dim idx As Integer
-        Dim traceBodyCount As Integer
+        Dim traceCount As Integer
         Dim addedTraceCount As Integer = 0
         Dim selectedPartNames() As String = Nothing
         ' This is a copy of the board before any traces, so a restart can begin again from the
         ' untouched body.
-        Dim testBody As Body2 = baseBody.Copy()
+        Dim untouchedBase As Body2 = baseBody.Copy()
         Dim traceAdded As Boolean = False
         Dim bSuccess As Boolean
         Dim bTraceAdded As Boolean
@@ -237,7 +237,7 @@ Partial Public Class clsSWFunc
         If Not traces Is Nothing Then
 RestartTraces:
             idx = 0
-            traceBodyCount = traces.Length
+            traceCount = traces.Length
 
 
             If useTracesDecal Then
@@ -258,7 +258,7 @@ RestartTraces:
                     End If
                 End If
 
-                If Not DirectCast(trace, cwUDTDEF.clsBaseComponent).IsFilteredOut Then
+                If Not trace.IsFilteredOut Then
 
                     ' GetBuildStage pumps UI messages, so a cancel is noticed before each trace.
                     iRet = GetBuildStage(objRevisions)
@@ -273,16 +273,16 @@ RestartTraces:
 
                     If Not bSuccess Then
                         feedbackfunc.Invoke(cwLanguage.clsLanguage.langStr(1544, _
-                            idx.ToString, DirectCast(trace, cwUDTDEF.clsBaseComponent).Name), 0)
+                            idx.ToString, trace.Name), 0)
                     End If
                     idx += 1
-                    progbarfunc.Invoke(idx, traceBodyCount)
+                    progbarfunc.Invoke(idx, traceCount)
                 End If
             Next
             'export to PCAD check
             If Not selectedPartNames Is Nothing And Not traceAdded Then
                 If Marshal.IsComObject(baseBody) Then Marshal.ReleaseComObject(baseBody)
-                baseBody = testBody
+                baseBody = untouchedBase
                 traceAdded = True
                 idx = 0
                 GoTo RestartTraces
@@ -396,7 +396,7 @@ RestartTraces:
                 'create a total body from every last added extrusion definition
                 For Each ext In extrusions
 
-                    If ext.ExtrudeType <> 0 And Not cutHoles Then Continue For 'only want add holes at this stage
+                    If ext.ExtrudeType <> cwUDTDEF.clsExtrusion.enmExtrudeType.enmAdd And Not cutHoles Then Continue For 'only want add holes at this stage
 
                     retObjs = Nothing
                     If Not lastExt Is Nothing Then
@@ -422,7 +422,7 @@ RestartTraces:
 
                     If Not totalAddBody Is Nothing And Not ProfileBody Is Nothing Then
 
-                        If modifiedExtrusion.ExtrudeType = 0 Then
+                        If modifiedExtrusion.ExtrudeType = cwUDTDEF.clsExtrusion.enmExtrudeType.enmAdd Then
                             retObjs = doBooleanOnBodies(swBodyOperationType_e.SWBODYADD, totalAddBody, ProfileBody, swBoolOperationErr)
                         Else
                             ' A failed or exception-raising cut leaves totalAddBody as it was,
@@ -451,7 +451,7 @@ RestartTraces:
             'and add it or cut from the totalBody
             If Not totalAddBody Is Nothing Then
                 If Not baseBody Is Nothing Then
-                    If extrusions.Length = 1 And extrusions(0).ExtrudeType <> 0 Then
+                    If extrusions.Length = 1 And extrusions(0).ExtrudeType <> cwUDTDEF.clsExtrusion.enmExtrudeType.enmAdd Then
                         retObjs = doBooleanOnBodies(swBodyOperationType_e.SWBODYCUT, baseBody, totalAddBody, swBoolOperationErr)
                     Else
                         retObjs = doBooleanOnBodies(swBodyOperationType_e.SWBODYADD, baseBody, totalAddBody, swBoolOperationErr)
@@ -483,14 +483,14 @@ RestartTraces:
                                        ByRef toolBody As Body, _
                                        ByRef iErr As Integer) As Object
 
-        Dim firstFace1 As Object 'sw sheet body already exists
-        Dim firstFace2 As Object 'current sw model body
+        Dim baseFace As Object 'sw sheet body already exists
+        Dim toolFace As Object 'current sw model body
 
-        firstFace1 = baseBody.GetFirstFace()
-        firstFace2 = toolBody.GetFirstFace()
+        baseFace = baseBody.GetFirstFace()
+        toolFace = toolBody.GetFirstFace()
 
-        If Not firstFace1 Is Nothing And Not firstFace2 Is Nothing Then
-            Return (baseBody.MatchedBoolean(operationType, toolBody, 0, firstFace1, firstFace2, iErr))
+        If Not baseFace Is Nothing And Not toolFace Is Nothing Then
+            Return (baseBody.MatchedBoolean(operationType, toolBody, 0, baseFace, toolFace, iErr))
         Else
             Return (baseBody.Operations2(operationType, toolBody, iErr))
         End If
