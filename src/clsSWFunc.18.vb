@@ -60,21 +60,21 @@ Partial Public Class clsSWFunc
         Dim BoardFound As Boolean
 
         ' Create Traverse Flag
-        Dim FlattenedListItem As TreeControlItem = objSWModel.FeatureManager.GetFeatureTreeRootItem()
+        Dim featureTreeRoot As TreeControlItem = objSWModel.FeatureManager.GetFeatureTreeRootItem()
         AssyAlignment = GetCurrentAssyAlignment()
 
-        ' Value 2 is swDocASSEMBLY. The first pass, with BoardOnly True, stops at the first part
+        ' The first pass, with BoardOnly True, stops at the first part
         ' whose geometry is added. The second pass collects all components. A lightweight export
         ' passes no tree item, so TraverseAssembly walks GetChildren recursively instead of the
         ' FeatureManager tree.
-        If objSWModel.GetType = 2 Then
+        If objSWModel.GetType = swDocumentTypes_e.swDocASSEMBLY Then
             ' Transfer summary of assembly components
             BoardFound = True
             RaiseEvent SendFeedback(langStr(1200, activeDocName), 14)
             If Lightweight Then
                 TraverseAssembly(ecadRevision.objECAD, CompHandle, True, Lightweight, Nothing)
             Else
-                TraverseAssembly(ecadRevision.objECAD, CompHandle, True, Lightweight, FlattenedListItem)
+                TraverseAssembly(ecadRevision.objECAD, CompHandle, True, Lightweight, featureTreeRoot)
             End If
             ' No board part was added in the first pass, so the component pass is not run and
             ' Nothing is returned.
@@ -91,7 +91,7 @@ Partial Public Class clsSWFunc
             If Lightweight Then
                 TraverseAssembly(ecadRevision.objECAD, CompHandle, False, Lightweight, Nothing)
             Else
-                TraverseAssembly(ecadRevision.objECAD, CompHandle, False, Lightweight, FlattenedListItem)
+                TraverseAssembly(ecadRevision.objECAD, CompHandle, False, Lightweight, featureTreeRoot)
             End If
 
             ' Execute refdes processing
@@ -117,10 +117,10 @@ Partial Public Class clsSWFunc
                         ccomp.Instances = New clsInstance(goodInstances.Count - 1) {}
                         ' nInstances is kept equal to the rebuilt array length.
                         ccomp.nInstances = goodInstances.Count
-                        Dim iii As Integer = 0
+                        Dim instIndex As Integer = 0
                         For Each goodinst As clsInstance In goodInstances
-                            ccomp.Instances(iii) = goodinst
-                            iii += 1
+                            ccomp.Instances(instIndex) = goodinst
+                            instIndex += 1
                         Next
 
                     Else
@@ -131,25 +131,25 @@ Partial Public Class clsSWFunc
 
                 ' 2) ... remove components with zero instances
                 If ComponentToBeRemoved.Count > 0 Then
-                    Dim remAll As Integer = 0
+                    Dim keptCount As Integer = 0
                     ' The upper bound is the kept count minus one. For example, 10 components with
                     ' 3 removed gives bounds 0 to 6, which is seven slots. Removal matches by
                     ' Name, so this sizing holds only while component names are unique.
                     Dim NewComponentList(ecadRevision.objECAD.Boards(0).Components.Count - ComponentToBeRemoved.Count - 1) As clsComponent
 
                     For i As Integer = 0 To ecadRevision.objECAD.Boards(0).Components.Count - 1
-                        Dim remOne As Boolean = False
+                        Dim isRemoved As Boolean = False
 
                         For c As Integer = 0 To ComponentToBeRemoved.Count - 1
                             If ComponentToBeRemoved(c).Name = ecadRevision.objECAD.Boards(0).Components(i).Name Then
-                                remOne = True
+                                isRemoved = True
                                 Exit For
                             End If
                         Next
-                        If remOne = False Then
+                        If isRemoved = False Then
                             ' component is still there, add it to the copy
-                            NewComponentList(remAll) = ecadRevision.objECAD.Boards(0).Components(i)
-                            remAll += 1
+                            NewComponentList(keptCount) = ecadRevision.objECAD.Boards(0).Components(i)
+                            keptCount += 1
                         End If
                     Next
 
@@ -170,7 +170,7 @@ Partial Public Class clsSWFunc
             ' add in component geometry and attributes
             Success = AddComponentsGeometryToObjECAD(ecadRevision.objECAD, CompHandle, True, Lightweight, cwOPTDEF.clsOptions.Instance.SilhouetteEdges)
             ' add in component geometry; the part fails only when neither pass transferred geometry
-            Success = AddComponentsGeometryToObjECAD(ecadRevision.objECAD, CompHandle, False, Lightweight, 1) Or Success
+            Success = AddComponentsGeometryToObjECAD(ecadRevision.objECAD, CompHandle, False, Lightweight, cwOPTDEF.clsOptions.eComponentSilhouetteEdges.AllComponents) Or Success
             If Not Success Then Return Nothing
 
         End If
@@ -249,7 +249,7 @@ Partial Public Class clsSWFunc
         Try
             objSWModel = GetActiveModelDoc2()
 
-            If objSWModel.GetType = 2 Then
+            If objSWModel.GetType = swDocumentTypes_e.swDocASSEMBLY Then
                 CompHandle = CType(objSWModel.GetActiveConfiguration, Configuration).GetRootComponent()
                 objBoardComponent = Nothing
                 ' Lightweight with no tree item, so the search uses the recursive GetChildren
@@ -335,12 +335,12 @@ Partial Public Class clsSWFunc
         If Not IsNothing(RootTreeItem) Then
 
 
-            Dim kount As Integer = 1
+            Dim progressCount As Integer = 1
             children = swComp.GetChildren
 
             If Not children Is Nothing Then
                 ' numChildComps is only the progress total. The tree walk can find a different
-                ' number of components, so kount may pass it.
+                ' number of components, so progressCount may pass it.
                 numChildComps = UBound(children) + 1
             End If
 
@@ -379,21 +379,21 @@ Partial Public Class clsSWFunc
                                 ' 1, and with no components it does not run.
                                 ReDim Preserve objChildComp(numTreeComps)
                                 objChildComp(numTreeComps - 1) = SwSubChildTreeItemChild.Object
-                                RaiseEvent SendProgress(kount, numChildComps)
-                                kount += 1
+                                RaiseEvent SendProgress(progressCount, numChildComps)
+                                progressCount += 1
                             End If
 
                             ' get next items...
-                            Dim SwSubGrandChildTreeItem As TreeControlItem = SwSubChildTreeItemChild.GetNext
+                            Dim SwNextSiblingItem As TreeControlItem = SwSubChildTreeItemChild.GetNext
                             ' A non-component with no next sibling is descended into. A
                             ' non-component that has a next sibling is passed over without
                             ' descending.
-                            If Not isComponent And IsNothing(SwSubGrandChildTreeItem) Then
+                            If Not isComponent And IsNothing(SwNextSiblingItem) Then
                                 ' dig down one level
                                 SwSubChildTreeItemChild = SwSubChildTreeItemChild.GetFirstChild
                             Else
                                 ' next item in the loop
-                                SwSubChildTreeItemChild = SwSubGrandChildTreeItem
+                                SwSubChildTreeItemChild = SwNextSiblingItem
                             End If
 
                         End While
@@ -404,8 +404,8 @@ Partial Public Class clsSWFunc
                         numTreeComps += 1
                         ReDim Preserve objChildComp(numTreeComps)
                         objChildComp(numTreeComps - 1) = SwSubChildTreeItem.Object
-                        RaiseEvent SendProgress(kount, numChildComps)
-                        kount += 1
+                        RaiseEvent SendProgress(progressCount, numChildComps)
+                        progressCount += 1
 
                 End Select
 
@@ -487,8 +487,8 @@ Partial Public Class clsSWFunc
 
             ' Does the heigth comp flag exist for the configuration?
             If Not IsNothing(vCustPropNames) Then
-                For Each folder As String In vCustPropNames
-                    If folder = cwOPTDEF.clsOptions.Instance.PropCompHeight Then
+                For Each propName As String In vCustPropNames
+                    If propName = cwOPTDEF.clsOptions.Instance.PropCompHeight Then
                         bringCompInstanceHeight = True
                         Exit For
                     End If
