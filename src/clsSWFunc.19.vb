@@ -26,21 +26,21 @@ Partial Public Class clsSWFunc
         Dim sComponentName As String = ""
         Dim nCurrentOrientation As Byte
         Dim IsComponent As Boolean
-        Dim HasCutExtrusions As Boolean = False
+        Dim FeatureAdded As Boolean = False
 
         Dim IsBoardComp As Boolean
-        Dim LightWeightStatus As Byte
-        Dim CurrentX As Double
-        Dim CurrentY As Double
-        Dim CurrentZ As Double
-        Dim CurrentRot As Double
-        Dim bHasZRuleDefinition As Boolean
-        Dim bBufferIsConsistent As Boolean
+        Dim UserDefinedOffset As Byte
+        Dim xOffset As Double
+        Dim yOffset As Double
+        Dim zValue As Double
+        Dim RotOffset As Double
+        Dim bUpsideDown As Boolean
+        Dim bApplyOffset As Boolean
         Dim aGeometries() As clsBaseComponent
         Try
 
             '----------------------
-            If objSWModel.GetType = 2 Then
+            If objSWModel.GetType = swDocumentTypes_e.swDocASSEMBLY Then
                 ' For an assembly the name comes from the component with its "-" instance suffix
                 ' removed. Lightweight components are resolved, and suppressed ones are skipped
                 ' with the return value still False.
@@ -78,9 +78,9 @@ Partial Public Class clsSWFunc
 
             'extract geometry from board geometry
             '-----------------------
-            aGeometries = GetGeometryFromComponentsFeatures(objCurrentComponent, nCurrentOrientation, IsComponent, BoardOnly, Lightweight, LightWeightStatus, CurrentX, CurrentY, CurrentZ, CurrentRot, bHasZRuleDefinition)
+            aGeometries = GetGeometryFromComponentsFeatures(objCurrentComponent, nCurrentOrientation, IsComponent, BoardOnly, Lightweight, UserDefinedOffset, xOffset, yOffset, zValue, RotOffset, bUpsideDown)
             '-----------------------
-            If LightWeightStatus = 2 Then Return False
+            If UserDefinedOffset = 2 Then Return False
 
             ' The board component is only recorded during the board-only pass. IsBoardComp is set
             ' in either pass and drives the silhouette fallback below.
@@ -130,7 +130,7 @@ Partial Public Class clsSWFunc
                             If BoardOnly Then
                                 objBoardComponent = objCurrentComponent
                                 AddBoardtoObjECAD(objECAD, ftr)
-                                HasCutExtrusions = True
+                                FeatureAdded = True
                             End If
                         Case clsBaseComponent.ComponentType.eComponent, clsBaseComponent.ComponentType.eMechanicalComponent
                             'the creation sequence is important
@@ -138,53 +138,53 @@ Partial Public Class clsSWFunc
                             If Not (BoardOnly) Then
                                 'switch to silhouette at user request only
                                 'handled features will appear regardless
-                                If LightWeightStatus = 1 And Not (Lightweight) Then
-                                    ' This branch runs only when the component came back
-                                    ' lightweight and lightweight export was not requested. The Z
-                                    ' offset must then come from user rules, and an inconsistent
+                                If UserDefinedOffset = 1 And Not (Lightweight) Then
+                                    ' This branch runs only when the user coordinate system gave
+                                    ' offsets and lightweight export was not requested. The Z
+                                    ' offset then comes from that system, and an inconsistent
                                     ' result drops this feature.
                                     RaiseEvent SendFeedback(langStr(1207, sComponentName), 0)
                                     'if no z-rules are defined, do not use LW
-                                    bBufferIsConsistent = ApplyUserDefinedOffsetZ(ftr, CurrentZ, bHasZRuleDefinition)
+                                    bApplyOffset = ApplyUserDefinedOffsetZ(ftr, zValue, bUpsideDown)
 
-                                    If Not (bBufferIsConsistent) Then
+                                    If Not (bApplyOffset) Then
                                         RaiseEvent SendFeedback(langStr(1208, sComponentName), 7)
-                                        HasCutExtrusions = False
+                                        FeatureAdded = False
                                         Continue For
                                     End If
                                 End If
-                                ' bBufferIsConsistent is only assigned in the branch above.
+                                ' bApplyOffset is only assigned in the branch above.
                                 ' Otherwise it keeps the value from an earlier feature, or False
                                 ' for the first one.
                                 ftr.Orientation = nCurrentOrientation
-                                AddComponenttoObjECAD(objECAD, objCurrentComponent, ftr, IsComponent, bBufferIsConsistent, CurrentX, CurrentY, CurrentRot, bHasZRuleDefinition)
-                                HasCutExtrusions = True
+                                AddComponenttoObjECAD(objECAD, objCurrentComponent, ftr, IsComponent, bApplyOffset, xOffset, yOffset, RotOffset, bUpsideDown)
+                                FeatureAdded = True
                             End If
                         Case clsBaseComponent.ComponentType.eHolesNonPlated
                             If Not (BoardOnly) Then
                                 AddHolestoObjECAD(objECAD, ftr, objModifiedHolesList.listNonPlatedHoles, False)
-                                HasCutExtrusions = True
+                                FeatureAdded = True
                             End If
                         Case clsBaseComponent.ComponentType.eHolesPlated
                             If Not (BoardOnly) Then
                                 AddHolestoObjECAD(objECAD, ftr, objModifiedHolesList.listPlatedHoles, True)
-                                HasCutExtrusions = True
+                                FeatureAdded = True
                             End If
                         Case clsBaseComponent.ComponentType.eLayerTop, clsBaseComponent.ComponentType.eLayerBottom
                             If BoardOnly Then
                                 AddLayertoObjECAD(objECAD, ftr)
-                                HasCutExtrusions = True
+                                FeatureAdded = True
                             End If
                         Case Else
                             If Not (BoardOnly) Then
                                 AddOutlinetoObjECAD(objECAD, ftr, ftr.Name)
-                                HasCutExtrusions = True
+                                FeatureAdded = True
                             End If
                     End Select
                 Next ftr 'end of component(s) loop
             End If
             ' True when at least one feature was written to objECAD in this pass.
-            Return HasCutExtrusions
+            Return FeatureAdded
 
         Catch ex As Exception
             ' Any exception ends the component with False. Features already added to objECAD
@@ -212,7 +212,6 @@ Partial Public Class clsSWFunc
                         Dim nSegmentNum As Integer = 0
 
                         nSegmentNum = ftr.Shape.Extrusions(eIdx).nLineSegments
-                        Dim LineSegments = ftr.Shape.Extrusions(eIdx).LineSegments
                         If nSegmentNum = 1 Then
                             ftr.Shape.Extrusions(eIdx).LineSegments(0).exportedName = langStr(1571) + " " + CStr(nNonPlated)
                             nNonPlated += 1
@@ -227,11 +226,9 @@ Partial Public Class clsSWFunc
                 End If
                 If ftr.Type = clsBaseComponent.ComponentType.eHolesPlated Then
                     For eIdx As Integer = 0 To ftr.Shape.nExtrusions - 1
-                        Dim LineSegments = ftr.Shape.Extrusions(eIdx).LineSegments
                         Dim nSegmentNum As Integer = 0
 
                         nSegmentNum = ftr.Shape.Extrusions(eIdx).nLineSegments
-                        LineSegments = ftr.Shape.Extrusions(eIdx).LineSegments
                         If nSegmentNum = 1 Then
                             ftr.Shape.Extrusions(eIdx).LineSegments(0).exportedName = langStr(1571) + " " + CStr(nPlated)
                             nPlated += 1
@@ -273,21 +270,21 @@ Partial Public Class clsSWFunc
                 Dim swFeatMgr As FeatureManager = CType(GetActiveModelDoc2(), IModelDoc2).FeatureManager
             End If
 
-            Dim sLargestExtrusionName As String = ""
+            Dim sPartName As String = ""
             ' Assemblies start the walk at the component's own features, parts at the model's
             ' features. The name source differs in the same way.
             If IsAssy Then
                 swFeat = objCurrentComponent.FirstFeature()
                 Dim sTmp As String = ""
-                sLargestExtrusionName = StripSuffix(objCurrentComponent.Name, "-", sTmp)
+                sPartName = StripSuffix(objCurrentComponent.Name, "-", sTmp)
             Else
                 swFeat = objSWModel.FirstFeature
-                sLargestExtrusionName = objSWModel.GetTitle
+                sPartName = objSWModel.GetTitle
             End If
             'checking whether name contains <part name>/Extrusion_number
             'if it does, set it for eliminating slash
-            If sLargestExtrusionName.Contains("/") Then
-                StripSuffix(sLargestExtrusionName, "/", sLargestExtrusionName)
+            If sPartName.Contains("/") Then
+                StripSuffix(sPartName, "/", sPartName)
             End If
             ' The walk ends at the last feature or at the first chamfer or fillet joining board
             ' extrusions. swFeat is ByRef, so the caller receives that feature, or Nothing when
@@ -300,7 +297,7 @@ Partial Public Class clsSWFunc
                 'eliminating these add fillets and chamfers an operations order is needed
                 '190828 - fix for stackup 4 (problem in batchwriter)
                 If Not swFeat.IsSuppressed Then
-                    Select Case swFeat.GetTypeName()
+                    Select Case sFeatType
                         ' A chamfer or fillet whose parents include more than one board extrusion
                         ' means the board was built from combined extrusions. Suppressed features
                         ' are not inspected.
