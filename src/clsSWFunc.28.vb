@@ -22,8 +22,8 @@ Partial Public Class clsSWFunc
         ' The transform is taken before selection access is released, and it is read from this
         ' object afterwards.
         Dim cSys As MathTransform = cSysData.Transform
-        Dim t1 As Double
-        Dim p1, p2, p3 As Double
+        Dim axisCos As Double
+        Dim originX, originY, originZ As Double
 
         cSysData.ReleaseSelectionAccess()
 
@@ -31,30 +31,30 @@ Partial Public Class clsSWFunc
         ' tilted part, matches no case. Only zValue is then set, and the function still returns
         ' True.
         Select Case CptOrientation
-            Case 1, 4 ' X-Y plane
+            Case swCompOrientation.swComp_X_Y_N, swCompOrientation.swComp_X_N_Y ' X-Y plane
                 ' ArrayData holds the 3x3 rotation in 0 to 8 and the translation in 9 to 11,
                 ' scaled by 1000 here. Rounding to 4 places lets a nearly aligned axis count as
                 ' exactly 1 or -1.
-                t1 = Math.Round(CDbl(cSys.ArrayData(8)), 4)
-                If t1 = 1 Then
+                axisCos = Math.Round(CDbl(cSys.ArrayData(8)), 4)
+                If axisCos = 1 Then
                     xOffset = cSys.ArrayData(9) * 1000
                     yOffset = cSys.ArrayData(10) * 1000
                     zValue = cSys.ArrayData(11) * 1000
                     Rotation = ArcCos(cSys.ArrayData(0))
                     ' The arc cosine has no sign: a frame turned clockwise gives 360 less the angle.
                     If cSys.ArrayData(1) < 0 Then Rotation = 360 - Rotation
-                    If CptOrientation = 1 Then
+                    If CptOrientation = swCompOrientation.swComp_X_Y_N Then
                         Flipped = False
                     Else
                         Flipped = True
                     End If
-                ElseIf t1 = -1 Then
+                ElseIf axisCos = -1 Then
                     xOffset = -cSys.ArrayData(9) * 1000
                     yOffset = cSys.ArrayData(10) * 1000
                     zValue = -cSys.ArrayData(11) * 1000
                     Rotation = ArcCos(cSys.ArrayData(4))
                     If cSys.ArrayData(1) < 0 Then Rotation = 360 - Rotation
-                    If CptOrientation = 1 Then
+                    If CptOrientation = swCompOrientation.swComp_X_Y_N Then
                         Flipped = True
                     Else
                         Flipped = False
@@ -65,26 +65,26 @@ Partial Public Class clsSWFunc
                     Return False
                 End If
 
-            Case 2, 5 ' Y-Z plane
-                t1 = Math.Round(CDbl(cSys.ArrayData(7)), 4)
-                If t1 = 1 Then
+            Case swCompOrientation.swComp_X_Z_N, swCompOrientation.swComp_X_N_Z ' Y-Z plane
+                axisCos = Math.Round(CDbl(cSys.ArrayData(7)), 4)
+                If axisCos = 1 Then
                     xOffset = cSys.ArrayData(9) * 1000
                     yOffset = -cSys.ArrayData(11) * 1000
                     zValue = cSys.ArrayData(10) * 1000
                     Rotation = ArcCos(cSys.ArrayData(0))
                     If cSys.ArrayData(2) > 0 Then Rotation = 360 - Rotation
-                    If CptOrientation = 2 Then
+                    If CptOrientation = swCompOrientation.swComp_X_Z_N Then
                         Flipped = False
                     Else
                         Flipped = True
                     End If
-                ElseIf t1 = -1 Then
+                ElseIf axisCos = -1 Then
                     xOffset = -cSys.ArrayData(9) * 1000
                     yOffset = -cSys.ArrayData(11) * 1000
                     zValue = -cSys.ArrayData(10) * 1000
                     Rotation = 180 + ArcCos(cSys.ArrayData(0))
                     If cSys.ArrayData(2) < 0 Then Rotation = 360 - Rotation
-                    If CptOrientation = 2 Then
+                    If CptOrientation = swCompOrientation.swComp_X_Z_N Then
                         Flipped = True
                     Else
                         Flipped = False
@@ -93,26 +93,26 @@ Partial Public Class clsSWFunc
                     Return False
                 End If
 
-            Case 3, 6 ' Z-X plane
-                t1 = Math.Round(CDbl(cSys.ArrayData(6)), 4)
-                If t1 = 1 Then
+            Case swCompOrientation.swComp_Y_Z_N, swCompOrientation.swComp_Y_N_Z ' Z-X plane
+                axisCos = Math.Round(CDbl(cSys.ArrayData(6)), 4)
+                If axisCos = 1 Then
                     xOffset = -cSys.ArrayData(11) * 1000
                     yOffset = cSys.ArrayData(10) * 1000
                     zValue = cSys.ArrayData(9) * 1000
                     Rotation = ArcCos(cSys.ArrayData(4))
                     If cSys.ArrayData(1) < 0 Then Rotation = 360 - Rotation
-                    If CptOrientation = 3 Then
+                    If CptOrientation = swCompOrientation.swComp_Y_Z_N Then
                         Flipped = False
                     Else
                         Flipped = True
                     End If
-                ElseIf t1 = -1 Then
+                ElseIf axisCos = -1 Then
                     xOffset = cSys.ArrayData(11) * 1000
                     yOffset = cSys.ArrayData(10) * 1000
                     zValue = -cSys.ArrayData(9) * 1000
                     Rotation = ArcCos(cSys.ArrayData(2))
                     If cSys.ArrayData(1) < 0 Then Rotation = 360 - Rotation
-                    If CptOrientation = 3 Then
+                    If CptOrientation = swCompOrientation.swComp_Y_Z_N Then
                         Flipped = True
                     Else
                         Flipped = False
@@ -123,13 +123,13 @@ Partial Public Class clsSWFunc
         End Select
 
         ' Get the actual component coordinates
-        p1 = cSys.ArrayData(9)
-        p2 = cSys.ArrayData(10)
-        p3 = cSys.ArrayData(11)
-        ModeltoGlobalCoords2(objComponent, p1, p2, p3, True)
+        originX = cSys.ArrayData(9)
+        originY = cSys.ArrayData(10)
+        originZ = cSys.ArrayData(11)
+        ModeltoGlobalCoords2(objComponent, originX, originY, originZ, True)
         ' The Z worked out in the branches above is always replaced here by the assembly Z of the
         ' frame origin, so only the X and Y offsets, Rotation and Flipped come from the branch.
-        zValue = p3
+        zValue = originZ
         Return True
     End Function
 
@@ -174,13 +174,13 @@ Partial Public Class clsSWFunc
 
             ' The points are turned for every orientation, but Rotation changes only for
             ' orientations 1 to 6. It gains the offset for 1 to 3 and loses it for 4 to 6.
-            If (objGeometry.parentComponent.Orientation = 1 Or _
-                    objGeometry.parentComponent.Orientation = 2 Or _
-                    objGeometry.parentComponent.Orientation = 3) Then
+            If (objGeometry.parentComponent.Orientation = swCompOrientation.swComp_X_Y_N Or _
+                    objGeometry.parentComponent.Orientation = swCompOrientation.swComp_X_Z_N Or _
+                    objGeometry.parentComponent.Orientation = swCompOrientation.swComp_Y_Z_N) Then
                 objGeometry.Rotation += RotOffset
-            ElseIf (objGeometry.parentComponent.Orientation = 4 Or _
-                    objGeometry.parentComponent.Orientation = 5 Or _
-                    objGeometry.parentComponent.Orientation = 6) Then
+            ElseIf (objGeometry.parentComponent.Orientation = swCompOrientation.swComp_X_N_Y Or _
+                    objGeometry.parentComponent.Orientation = swCompOrientation.swComp_X_N_Z Or _
+                    objGeometry.parentComponent.Orientation = swCompOrientation.swComp_Y_N_Z) Then
                 objGeometry.Rotation -= RotOffset
             End If
         End If
