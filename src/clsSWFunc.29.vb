@@ -46,17 +46,16 @@ Partial Public Class clsSWFunc
             nPt(0) = vPt(0)
             nPt(1) = vPt(1)
             nPt(2) = vPt(2)
-            Dim vData As Object = nPt
-            swGlobalPt = swMathUtil.CreatePoint(vData)
+            swGlobalPt = swMathUtil.CreatePoint(nPt)
             swGlobalPt = swGlobalPt.MultiplyTransform(swXform)
             ' Example: a point at (0.1, 0.2, 0.3) m gives (100, 200, 300) for 1, (100, -300, 200)
             ' for 2 and (-300, 200, 100) otherwise.
             Select Case AssyAlignment
-                Case 1
+                Case eASSYAlignment.eA90DegreeRotation
                     XVal = swGlobalPt.ArrayData(0) * 1000
                     YVal = swGlobalPt.ArrayData(1) * 1000
                     ZVal = swGlobalPt.ArrayData(2) * 1000
-                Case 2
+                Case eASSYAlignment.eBOARDALIGNY
                     XVal = swGlobalPt.ArrayData(0) * 1000
                     YVal = -(swGlobalPt.ArrayData(2) * 1000)
                     ZVal = swGlobalPt.ArrayData(1) * 1000
@@ -68,11 +67,11 @@ Partial Public Class clsSWFunc
             End Select
         Else
             Select Case AssyAlignment
-                Case 1
+                Case eASSYAlignment.eA90DegreeRotation
                     XVal = vPt(0) * 1000
                     YVal = vPt(1) * 1000
                     ZVal = vPt(2) * 1000
-                Case 2
+                Case eASSYAlignment.eBOARDALIGNY
                     XVal = vPt(0) * 1000
                     YVal = -(vPt(2) * 1000)
                     ZVal = vPt(1) * 1000
@@ -93,7 +92,6 @@ Partial Public Class clsSWFunc
         Dim swXform As MathTransform
         Dim swPt As MathPoint
         Dim nPt(2) As Double
-        Dim vData As Object
         Dim bytAlignment As Byte = AssyAlignment
         If objSWModel.GetType = swDocumentTypes_e.swDocASSEMBLY Then
             Dim swMathUtil As MathUtility = objSWApp.GetMathUtility
@@ -101,38 +99,37 @@ Partial Public Class clsSWFunc
             nPt(0) = XVal
             nPt(1) = YVal
             nPt(2) = ZVal
-            vData = nPt
-            swPt = swMathUtil.CreatePoint(vData)
+            swPt = swMathUtil.CreatePoint(nPt)
             swPt = swPt.MultiplyTransform(swXform)
             If CptOrientation <> 0 Then
                 bytAlignment = CptOrientation
             End If
             ' 4, 5 and 6 map like 1, 2 and 3. Any other value leaves the outputs at 0.
             Select Case bytAlignment
-                Case 1, 4
+                Case eASSYAlignment.eA90DegreeRotation, eASSYAlignment.eA90DegreeRotationFLIPPED
                     dblX = swPt.ArrayData(0) * 1000
                     dblY = swPt.ArrayData(1) * 1000
                     dblZ = swPt.ArrayData(2) * 1000
-                Case 2, 5
+                Case eASSYAlignment.eBOARDALIGNY, eASSYAlignment.eBOARDALIGNYFLIPPED
                     dblX = swPt.ArrayData(0) * 1000
                     dblY = -(swPt.ArrayData(2) * 1000)
                     dblZ = swPt.ArrayData(1) * 1000
-                Case 3, 6
+                Case eASSYAlignment.eBOARDALIGNX, eASSYAlignment.eBOARDALIGNXFLIPPED
                     dblX = -(swPt.ArrayData(2) * 1000)
                     dblY = swPt.ArrayData(1) * 1000
                     dblZ = swPt.ArrayData(0) * 1000
             End Select
         Else
             Select Case AssyAlignment
-                Case 1, 4
+                Case eASSYAlignment.eA90DegreeRotation, eASSYAlignment.eA90DegreeRotationFLIPPED
                     dblX = XVal * 1000
                     dblY = YVal * 1000
                     dblZ = ZVal * 1000
-                Case 2, 5
+                Case eASSYAlignment.eBOARDALIGNY, eASSYAlignment.eBOARDALIGNYFLIPPED
                     dblX = XVal * 1000
                     dblY = -(ZVal * 1000)
                     dblZ = YVal * 1000
-                Case 3, 6
+                Case eASSYAlignment.eBOARDALIGNX, eASSYAlignment.eBOARDALIGNXFLIPPED
                     dblX = -(ZVal * 1000)
                     dblY = YVal * 1000
                     dblZ = XVal * 1000
@@ -158,21 +155,20 @@ Partial Public Class clsSWFunc
             nPt(0) = XVal
             nPt(1) = YVal
             nPt(2) = ZVal
-            Dim vData As Object = nPt
-            swPt = swMathUtil.CreatePoint(vData)
+            swPt = swMathUtil.CreatePoint(nPt)
             ' Placement is applied before the axis swap so the swap acts on assembly coordinates.
             swPt = swPt.MultiplyTransform(swXform)
             If InCWCoords Then
                 Select Case AssyAlignment
-                    Case 1, 4
+                    Case eASSYAlignment.eA90DegreeRotation, eASSYAlignment.eA90DegreeRotationFLIPPED
                         dblX = swPt.ArrayData(0) * 1000
                         dblY = swPt.ArrayData(1) * 1000
                         dblZ = swPt.ArrayData(2) * 1000
-                    Case 2, 5
+                    Case eASSYAlignment.eBOARDALIGNY, eASSYAlignment.eBOARDALIGNYFLIPPED
                         dblX = swPt.ArrayData(0) * 1000
                         dblY = -(swPt.ArrayData(2) * 1000)
                         dblZ = swPt.ArrayData(1) * 1000
-                    Case 3, 6
+                    Case eASSYAlignment.eBOARDALIGNX, eASSYAlignment.eBOARDALIGNXFLIPPED
                         dblX = -(swPt.ArrayData(2) * 1000)
                         dblY = swPt.ArrayData(1) * 1000
                         dblZ = swPt.ArrayData(0) * 1000
@@ -212,11 +208,11 @@ Partial Public Class clsSWFunc
         ' alignment.
         AssyAlignment = GetCurrentAssyAlignment()
         Select Case AssyAlignment
-            Case 1
+            Case eASSYAlignment.eA90DegreeRotation
                 HighlightPoint(0) = vPt(0)
                 HighlightPoint(1) = vPt(1)
                 HighlightPoint(2) = vPt(2)
-            Case 2
+            Case eASSYAlignment.eBOARDALIGNY
                 HighlightPoint(0) = vPt(0)
                 HighlightPoint(1) = -vPt(2)
                 HighlightPoint(2) = vPt(1)
