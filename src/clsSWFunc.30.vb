@@ -32,7 +32,7 @@ Partial Public Class clsSWFunc
                             Optional ByVal CptOrientation As Byte = 0, _
                             Optional ByVal BoardOrientation As Byte = 0) As Boolean
 
-        Dim Extrusions2 As Object = Nothing
+        Dim boxValues As Object = Nothing
         Dim xMaxVal As Double
         Dim xMinVal As Double
         Dim yMaxVal As Double
@@ -40,13 +40,13 @@ Partial Public Class clsSWFunc
         Dim zMaxCoord As Double
         Dim zMinCoord As Double
         Dim numRound As Integer = 6
-        Dim FeatBody As Feature
+        Dim ownerFeature As Feature
 
         If IsAssy = True And (GeometryType = clsBaseComponent.ComponentType.Connector Or GeometryType = clsBaseComponent.ComponentType.Component Or GeometryType = clsBaseComponent.ComponentType.Mechanical Or GeometryType = clsBaseComponent.ComponentType.Outline) Then
-            Extrusions2 = objCurrentComponent.GetBox(False, True)
+            boxValues = objCurrentComponent.GetBox(False, True)
             ' With no box (Nothing or DBNull) there is nothing to index, so stop before reading the
             ' six coordinates.
-            If Extrusions2 Is Nothing OrElse Extrusions2 Is DBNull.Value Then
+            If boxValues Is Nothing OrElse boxValues Is DBNull.Value Then
                 Return False
             End If
 
@@ -55,14 +55,14 @@ Partial Public Class clsSWFunc
             ' -> 1.6 mm. Any other alignment leaves both values at 0.
             Select Case AssyAlignment
                 Case eASSYAlignment.eBOARDALIGNY, eASSYAlignment.eBOARDALIGNYFLIPPED
-                    zMinCoord = Extrusions2(1) * 1000
-                    zMaxCoord = Extrusions2(4) * 1000
+                    zMinCoord = boxValues(1) * 1000
+                    zMaxCoord = boxValues(4) * 1000
                 Case eASSYAlignment.eBOARDALIGNX, eASSYAlignment.eBOARDALIGNXFLIPPED
-                    zMinCoord = Extrusions2(0) * 1000
-                    zMaxCoord = Extrusions2(3) * 1000
+                    zMinCoord = boxValues(0) * 1000
+                    zMaxCoord = boxValues(3) * 1000
                 Case eASSYAlignment.eA90DegreeRotation, eASSYAlignment.eA90DegreeRotationFLIPPED
-                    zMinCoord = Extrusions2(2) * 1000
-                    zMaxCoord = Extrusions2(5) * 1000
+                    zMinCoord = boxValues(2) * 1000
+                    zMaxCoord = boxValues(5) * 1000
             End Select
             If zMaxCoord < zMinCoord Then
                 Dim tmpVal As Double = zMaxCoord
@@ -74,32 +74,32 @@ Partial Public Class clsSWFunc
             ' when that is an extrusion, cut, boss or base flange. Otherwise the profile's own box
             ' is used.
             If swFeature.GetTypeName = "ProfileFeature" Then
-                FeatBody = swFeature.GetOwnerFeature
-                If FeatBody IsNot Nothing Then
-                    If FeatBody.GetTypeName = "ProfileFeature" = True Then
-                        FeatBody = swFeature.GetParents()(0)
+                ownerFeature = swFeature.GetOwnerFeature
+                If ownerFeature IsNot Nothing Then
+                    If ownerFeature.GetTypeName = "ProfileFeature" = True Then
+                        ownerFeature = swFeature.GetParents()(0)
                     End If
                 End If
-                If FeatBody Is Nothing Then
-                    swFeature.GetBox(Extrusions2)
+                If ownerFeature Is Nothing Then
+                    swFeature.GetBox(boxValues)
                 Else
-                    If FeatBody.GetTypeName = "Extrusion" Or FeatBody.GetTypeName = "Cut" Or FeatBody.GetTypeName = "Boss" Or FeatBody.GetTypeName = "SMBaseFlange" = True Then
-                        FeatBody.GetBox(Extrusions2)
+                    If ownerFeature.GetTypeName = "Extrusion" Or ownerFeature.GetTypeName = "Cut" Or ownerFeature.GetTypeName = "Boss" Or ownerFeature.GetTypeName = "SMBaseFlange" = True Then
+                        ownerFeature.GetBox(boxValues)
                     Else
-                        swFeature.GetBox(Extrusions2)
+                        swFeature.GetBox(boxValues)
                     End If
                 End If
-                FeatBody = Nothing
+                ownerFeature = Nothing
             Else
-                swFeature.GetBox(Extrusions2)
+                swFeature.GetBox(boxValues)
             End If 'end check on swFeature being a profile
-            If Extrusions2 Is Nothing Then : Return False : End If
-            xMinVal = Extrusions2(0)
-            yMinVal = Extrusions2(1)
-            zMinCoord = Extrusions2(2)
-            xMaxVal = Extrusions2(3)
-            yMaxVal = Extrusions2(4)
-            zMaxCoord = Extrusions2(5)
+            If boxValues Is Nothing Then : Return False : End If
+            xMinVal = boxValues(0)
+            yMinVal = boxValues(1)
+            zMinCoord = boxValues(2)
+            xMaxVal = boxValues(3)
+            yMaxVal = boxValues(4)
+            zMaxCoord = boxValues(5)
             If CptOrientation <> 0 Then
                 ' Change the x, y based on CptOrientation 
                 ModeltoGlobalCoords(objCurrentComponent, xMinVal, yMinVal, zMinCoord, CptOrientation)
@@ -242,21 +242,21 @@ Partial Public Class clsSWFunc
         On Error GoTo MORErr
 
         Select Case rOrientation  'SWV coords
-            Case 1 ' this is Ok to stay constant even when flipping from top to bottom
+            Case swCompOrientation.swComp_X_Y_N ' this is Ok to stay constant even when flipping from top to bottom
                 Xpos1 = 0
                 Ypos1 = 0
                 Zpos1 = 0
                 Xpos2 = 0
                 Ypos2 = 1
                 Zpos2 = 0
-            Case 2
+            Case swCompOrientation.swComp_X_Z_N
                 Xpos1 = 0
                 Ypos1 = 0
                 Zpos1 = 0
                 Xpos2 = 0
                 Ypos2 = 0
                 Zpos2 = -1
-            Case 3
+            Case swCompOrientation.swComp_Y_Z_N
                 Xpos1 = 0
                 Ypos1 = 0
                 Zpos1 = 0
@@ -331,9 +331,9 @@ MORErr:
         Else
             tmpBoard = objECAD.Boards(0)
             Dim tmpInst As clsInstance = tmpBoard.Instances(0)
-            Dim numExtrusions As Integer
-            numExtrusions = objGeometryIn.Shape.nExtrusions - 1
-            For k As Integer = 0 To numExtrusions
+            Dim lastExtrusion As Integer
+            lastExtrusion = objGeometryIn.Shape.nExtrusions - 1
+            For k As Integer = 0 To lastExtrusion
                 tmpBoard.Shape.AddExistingExtrusion(objGeometryIn.Shape.Extrusions(k))
             Next k
         End If
@@ -428,8 +428,8 @@ MORErr:
         Dim numRound As Integer = 4
 
         Dim isCptFound As Boolean
-        Dim numComps As Integer
-        Dim numInsts As Integer
+        Dim cptIndex As Integer
+        Dim instIndex As Integer
         Dim cptName As String = ""
         Dim cptPartNumber As String = ""
         Dim cptRefDes As String = ""
@@ -450,13 +450,13 @@ MORErr:
                 cptPartNumber = objCurrentComponent.ReferencedConfiguration
             End If
             'Find out if the component is already there... if not, add a new component
-            tmpComponent = objECAD.Boards(0).GetComponentByName(cptName, cptPartNumber, True, isCptFound, numComps)
+            tmpComponent = objECAD.Boards(0).GetComponentByName(cptName, cptPartNumber, True, isCptFound, cptIndex)
 
             ' Type, orientation and thermal properties are set only when the component is first
             ' created, not for each instance.
             If isCptFound = False Then
                 tmpComponent = objECAD.Boards(0).AddComponent
-                numComps = objECAD.Boards(0).nComponents - 1
+                cptIndex = objECAD.Boards(0).nComponents - 1
                 tmpComponent.Name = cptName
                 tmpComponent.PartNumber = cptPartNumber
                 tmpComponent.CADPath = objGeometryIn.ID
@@ -469,8 +469,8 @@ MORErr:
 
             'Create a new instance of the component
             tmpInstance = tmpComponent.AddInstance
-            numInsts = tmpComponent.nInstances - 1
-            tmpInstance.ID = numInsts
+            instIndex = tmpComponent.nInstances - 1
+            tmpInstance.ID = instIndex
 
             Call SetZHeightAndLayer(objECAD, objGeometryIn, tmpInstance, zMax, zMin, IsAssy)
             ' The offset is applied to the shape before its position is copied, so the instance
@@ -510,21 +510,19 @@ MORErr:
                 compRef.RefDes1 = cptRefDes
                 compRef.RefDes2 = cptRefDes
                 compRef.CompName = tmpComponent.Name
-                compRef.InstanceNum = numInsts
+                compRef.InstanceNum = instIndex
                 RefDesList.Add(compRef)
 
                 tmpInstance.RefDes = cptRefDes 'This has not been added properly: only works if the design only has altium names. Otherwise: KA01 vs KA2 conflicts!!!!!
                 ' The first character is the refdes letter and the rest is parsed as its index,
                 ' e.g. "R12" -> "R" and 12.
                 Dim cptRefDesLetter As String = cptRefDes(0)
-                Dim isNewRefDesLetter As Boolean = False
+                Dim isKnownRefDesLetter As Boolean = False
                 'set indexer list for explicit refDes for specific letter
                 If IsNothing(IndexerList) = False Then
                     For Each testIndex As RefDesIndexer In IndexerList
                         If testIndex.RefDesLetter = cptRefDesLetter Then
-                            ' Despite its name, isNewRefDesLetter is True when the letter is
-                            ' already tracked.
-                            isNewRefDesLetter = True
+                            isKnownRefDesLetter = True
                             Dim indexerVal As String = cptRefDes.Substring(1)
                             Dim intIndexerVal As Integer = 0
                             Integer.TryParse(indexerVal, intIndexerVal)
@@ -541,7 +539,7 @@ MORErr:
                             End If
                         End If
                     Next
-                    If Not isNewRefDesLetter Then
+                    If Not isKnownRefDesLetter Then
                         Dim newSearchIndex As New RefDesIndexer
                         Dim indexerVal As String = cptRefDes.Substring(1)
 
@@ -574,39 +572,39 @@ MORErr:
                 compRef.RefDes1 = "UK"
                 compRef.RefDes2 = "UK"
                 compRef.CompName = tmpComponent.Name
-                compRef.InstanceNum = numInsts
+                compRef.InstanceNum = instIndex
                 RefDesList.Add(compRef)
 
                 Dim ukRef As New RefDesData
                 ukRef.RefDes1 = "UK"
                 ukRef.RefDes2 = "UK"
                 ukRef.CompName = tmpComponent.Name
-                ukRef.InstanceNum = numInsts
+                ukRef.InstanceNum = instIndex
                 RefDesList.Add(ukRef)
             Else
                 Dim curCompRef As New RefDesData
                 curCompRef.RefDes1 = tmpInstance.RefDes
                 curCompRef.RefDes2 = tmpInstance.RefDes
                 curCompRef.CompName = tmpComponent.Name
-                curCompRef.InstanceNum = numInsts
+                curCompRef.InstanceNum = instIndex
                 ' Entries are unique by component name and refdes. The entry added above for a
                 ' non-empty cptRefDes matches here, so it is not added twice.
-                Dim isNewRefDesItem As Boolean = False
+                Dim isKnownRefDesItem As Boolean = False
                 For Each testRefDesData As RefDesData In RefDesList
                     If testRefDesData.CompName = curCompRef.CompName And testRefDesData.RefDes1 = curCompRef.RefDes1 _
                     And testRefDesData.RefDes2 = curCompRef.RefDes2 Then
-                        isNewRefDesItem = True
+                        isKnownRefDesItem = True
                         Exit For
                     End If
                 Next
-                If Not isNewRefDesItem Then
+                If Not isKnownRefDesItem Then
                     RefDesList.Add(curCompRef)
                 End If
             End If
             If IsAssy = True Then
                 ' The component and instance indices are stored on the model, e.g. "CO,2,0" for
                 ' the first instance of the third component.
-                sAttrib = "CO," & numComps & "," & numInsts
+                sAttrib = "CO," & cptIndex & "," & instIndex
                 Call SetComponentProperties(objSWModel, objCurrentComponent, cptName, cptPartNumber, cptRefDes, sAttrib)
                 ' Lets the UI repaint between components during long assemblies.
                 System.Windows.Forms.Application.DoEvents()
