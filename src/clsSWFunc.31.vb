@@ -23,13 +23,12 @@ Partial Public Class clsSWFunc
                 ' changed.
                 If objInstance.RefDes = "UK" Then
                     'generate ref des
-                    Dim aPrefix As String
                     If objComponent.RefDesPrefix = "" Then
                         'need a prefix
                         Dim anInstanceRefDes As String = ""
-                        For Each objeInstance In objComponent.Instances
-                            If objeInstance.RefDes <> "UK" Then
-                                anInstanceRefDes = objeInstance.RefDes
+                        For Each otherInstance In objComponent.Instances
+                            If otherInstance.RefDes <> "UK" Then
+                                anInstanceRefDes = otherInstance.RefDes
                                 Exit For
                             End If
                         Next
@@ -42,9 +41,9 @@ Partial Public Class clsSWFunc
                             If objComponent.PartNumber = "" Then
                                 objComponent.RefDesPrefix = "R"
                             Else
-                                Dim aString As String = Regex.Match(objComponent.PartNumber, "[A-Z].*").Value
-                                If aString <> "" And aString.Length = 1 Then
-                                    objComponent.RefDesPrefix = aString
+                                Dim prefixMatch As String = Regex.Match(objComponent.PartNumber, "[A-Z].*").Value
+                                If prefixMatch <> "" And prefixMatch.Length = 1 Then
+                                    objComponent.RefDesPrefix = prefixMatch
                                 Else
                                     objComponent.RefDesPrefix = "R"
                                 End If
@@ -88,8 +87,8 @@ Partial Public Class clsSWFunc
                     ' + binds tighter than &, so the number is added before joining: prefix "R"
                     ' with a highest number of 12 gives "R13"; with no matching entry the result
                     ' is "R1".
-                    Dim aRefDes As String = objComponent.RefDesPrefix & RefNumMax + 1
-                    objInstance.RefDes = aRefDes
+                    Dim newRefDes As String = objComponent.RefDesPrefix & RefNumMax + 1
+                    objInstance.RefDes = newRefDes
                     'Also need to make a change to the refDes list for the board
                     For N = 0 To RefDesList.Count - 1
                         ' Board entries for a component come in pairs: the first "UK" entry for
@@ -97,10 +96,10 @@ Partial Public Class clsSWFunc
                         ' following entry must exist. Once replaced, the designator counts toward
                         ' the maximum for the next unknown instance with this prefix.
                         If RefDesList(N).RefDes1 = "UK" And objComponent.Name = RefDesList(N).CompName Then
-                            RefDesList(N).RefDes1 = aRefDes
-                            RefDesList(N).RefDes2 = aRefDes
-                            RefDesList(N + 1).RefDes1 = aRefDes
-                            RefDesList(N + 1).RefDes2 = aRefDes
+                            RefDesList(N).RefDes1 = newRefDes
+                            RefDesList(N).RefDes2 = newRefDes
+                            RefDesList(N + 1).RefDes1 = newRefDes
+                            RefDesList(N + 1).RefDes2 = newRefDes
                             Exit For
                         End If
                     Next
@@ -111,7 +110,7 @@ Partial Public Class clsSWFunc
 
     Private Sub SetZHeightAndLayer(ByRef objECAD As clsUDTDEF, ByRef objGeometryIn As clsBaseComponent, ByRef objInstance As clsInstance, ByRef zMax As Double, ByRef zMin As Double, IsAssy As Boolean)
         'Sets zPositionvparameter of the Instance based on what CircuitWorks equivalent Layer it should be on for non-bottom components.
-        Dim thickness As Double
+        Dim midZ As Double
         Dim minDistance As Double
         Dim minLayer As Integer
         ' With no extrusion the instance is marked top side with Layer 0 and Zpos 0, and the ByRef
@@ -121,13 +120,13 @@ Partial Public Class clsSWFunc
             zMax = objGeometryIn.Shape.Extrusions(0).zMax
             zMin = objGeometryIn.Shape.Extrusions(0).zMin
 
-            ' This is the midpoint of the extrusion, not its thickness: zMin 1.6 and zMax 3.0 give
+            ' midZ is the midpoint of the extrusion: zMin 1.6 and zMax 3.0 give
             ' 2.3. The side test compares it with BoardZCtr, and when BoardZCtr is negative the
             ' sense flips, so a midpoint below the centre counts as top.
-            thickness = ((zMax - zMin) / 2) + zMin   'Use half way z point of component
+            midZ = ((zMax - zMin) / 2) + zMin   'Use half way z point of component
 
             'Determine if bottom side first this is the dividing line on the board
-            If (BoardZCtr >= 0 And thickness > BoardZCtr) Or (BoardZCtr < 0 And thickness < BoardZCtr) Then
+            If (BoardZCtr >= 0 And midZ > BoardZCtr) Or (BoardZCtr < 0 And midZ < BoardZCtr) Then
                 'top side
                 objInstance.OnTop = True
                 Dim zCompare As Double
@@ -254,7 +253,7 @@ Partial Public Class clsSWFunc
             'What we are really testing is if zmax found above is above the PCB or not.
 
             'Determine if bottom side first this is the dividing line on the board
-            If zMax >= DirectCast(objECAD.Boards(0), clsBaseComponent).Shape.Extrusions(0).zMax Or Math.Abs(zMax - DirectCast(objECAD.Boards(0), clsBaseComponent).Shape.Extrusions(0).zMax) < Threshold Then
+            If zMax >= objECAD.Boards(0).Shape.Extrusions(0).zMax Or Math.Abs(zMax - objECAD.Boards(0).Shape.Extrusions(0).zMax) < Threshold Then
                 'example traces (board 1 layer instead of board 2 layers).
 
                 'top side: component is always at or above the board
@@ -291,7 +290,7 @@ Partial Public Class clsSWFunc
                         End If
                     End If
                 Next
-            ElseIf zMax <= DirectCast(objECAD.Boards(0), clsBaseComponent).Shape.Extrusions(0).zMin Or Math.Abs(DirectCast(objECAD.Boards(0), clsBaseComponent).Shape.Extrusions(0).zMin - zMax) < Threshold Then
+            ElseIf zMax <= objECAD.Boards(0).Shape.Extrusions(0).zMin Or Math.Abs(objECAD.Boards(0).Shape.Extrusions(0).zMin - zMax) < Threshold Then
                 'Bottom side
                 objInstance.OnTop = False
                 If objGeometryIn.Type = clsBaseComponent.ComponentType.cwPad Or objGeometryIn.Type = clsBaseComponent.ComponentType.cwSolder Then
@@ -369,9 +368,9 @@ Partial Public Class clsSWFunc
                 Prefix = "R"
             End If
             'Need to calculate refdes
-            For Each RefDesData As RefDesData In RefDesList
-                If RefDesData.RefDes1.StartsWith(Prefix) Then
-                    RefDesNumStr = Regex.Match(RefDesData.RefDes1, "[0-9].*").Value
+            For Each refDesEntry As RefDesData In RefDesList
+                If refDesEntry.RefDes1.StartsWith(Prefix) Then
+                    RefDesNumStr = Regex.Match(refDesEntry.RefDes1, "[0-9].*").Value
                     ' An entry with the prefix but no digit counts as 1 here, not 0 as in
                     ' GenerateNewRefDesForUnknownComponentInstances, so with only "R" in the list
                     ' the next designator is "R2".
@@ -388,14 +387,14 @@ Partial Public Class clsSWFunc
             Next
 
             RefDesignator = Prefix & RefDesNum + 1
-            Dim refdesdata1 As New RefDesData
-            refdesdata1.RefDes1 = RefDesignator
-            refdesdata1.RefDes2 = RefDesignator
-            refdesdata1.InstanceNum = RefDesNum + 1
-            refdesdata1.CompName = ComponentIn.Name
+            Dim newRefDesData As New RefDesData
+            newRefDesData.RefDes1 = RefDesignator
+            newRefDesData.RefDes2 = RefDesignator
+            newRefDesData.InstanceNum = RefDesNum + 1
+            newRefDesData.CompName = ComponentIn.Name
             ' Appending the new entry is what makes the next call with the same prefix get a
             ' higher number: "R3" and "R10" in the list give "R11" with InstanceNum 11.
-            RefDesList.Add(refdesdata1)
+            RefDesList.Add(newRefDesData)
 
 
             ComponentInLibrary = InLibrary
@@ -409,8 +408,8 @@ Partial Public Class clsSWFunc
         'NOTE: a hole can be a grouping of cylinders if a simple tolerancing feature (STF) is added
         Dim objExtrusion As clsExtrusion
         Dim objHole As clsHole
-        Dim CurrentBoardHoleEndNotches As Double
-        Dim CurrentBoardBoardHoleStartNotches As Double
+        Dim throughHoleZMax As Double
+        Dim throughHoleZMin As Double
 
         Dim NameCount As Integer = 1
         Dim platedBoardSketchId As String = ""
@@ -442,11 +441,11 @@ Partial Public Class clsSWFunc
         ' layer nLayers - 2, leaving out the first and last layers. A single-layer board uses
         ' BoardZMin and BoardZMax.
         If objECAD.nLayers > 1 Then
-            CurrentBoardBoardHoleStartNotches = objECAD.LayerZmin(1)
-            CurrentBoardHoleEndNotches = objECAD.LayerZmax(objECAD.nLayers - 2)
+            throughHoleZMin = objECAD.LayerZmin(1)
+            throughHoleZMax = objECAD.LayerZmax(objECAD.nLayers - 2)
         Else
-            CurrentBoardBoardHoleStartNotches = BoardZMin
-            CurrentBoardHoleEndNotches = BoardZMax
+            throughHoleZMin = BoardZMin
+            throughHoleZMax = BoardZMax
         End If
 
         For extrusionindex As Integer = 0 To objGeometryIn.Shape.nExtrusions - 1 'Each Hole is a set of one or more extrusions (hole + one or more cylinders)
@@ -454,20 +453,20 @@ Partial Public Class clsSWFunc
             ' by the exportedName of the first segment.
             If (objGeometryIn.Shape.Extrusions(extrusionindex).nLineSegments > 0) Then
                 'Create a hole for each extrusion if hole does not exist
-                Dim boolFound As Boolean = False
-                Dim existHoleName As Boolean = False
+                Dim isExcluded As Boolean = False
+                Dim hasCustomName As Boolean = False
                 ' Any entry with this name and include set to False excludes the extrusion, even
                 ' if another entry with the same name includes it.
                 For j As Integer = 0 To objHolesList.Count - 1
                     If (objHolesList(j).CircuitWorksFeatureName = objGeometryIn.Shape.Extrusions(extrusionindex).LineSegments(0).exportedName) Then
                         If (objHolesList(j).include = False) Then
                             'If from GUI, ignore!
-                            boolFound = True
+                            isExcluded = True
                         End If
                     End If
                 Next
 
-                If (boolFound = False) Then
+                If (isExcluded = False) Then
                     'Only add if item not from GUI! 
                     objHole = objECAD.Boards(0).AddHole(Plated)
                     ' The first entry with this name decides the custom name; if its
@@ -477,7 +476,7 @@ Partial Public Class clsSWFunc
                         If objHolesList(i).CircuitWorksFeatureName = objGeometryIn.Shape.Extrusions(extrusionindex).LineSegments(0).exportedName Then
                             If objHolesList(i).userDefinedName IsNot Nothing Then
                                 objHole.customName = objHolesList(i).userDefinedName
-                                existHoleName = True
+                                hasCustomName = True
                                 Exit For
                             Else
                                 'object does not exist just name
@@ -485,7 +484,7 @@ Partial Public Class clsSWFunc
                             End If
                         End If
                     Next
-                    If existHoleName = False Then
+                    If hasCustomName = False Then
                         objHole.customName = ""
                     End If
 
@@ -520,8 +519,8 @@ Partial Public Class clsSWFunc
                     'do some rounding of zmax and zmin to compare
                     Dim accuracy As Double = 0.00001
                     Dim deltaZ As Double
-                    Dim deltaMax As Double = Abs(objGeometryIn.Shape.Extrusions(extrusionindex).zMax - CurrentBoardHoleEndNotches)
-                    Dim deltaMin As Double = Abs(objGeometryIn.Shape.Extrusions(extrusionindex).zMin - CurrentBoardBoardHoleStartNotches)
+                    Dim deltaMax As Double = Abs(objGeometryIn.Shape.Extrusions(extrusionindex).zMax - throughHoleZMax)
+                    Dim deltaMin As Double = Abs(objGeometryIn.Shape.Extrusions(extrusionindex).zMin - throughHoleZMin)
                     deltaZ = Math.Round(deltaMax, 4)
                     deltaMin = Math.Round(deltaMin, 4)
                     ' Both gaps are rounded to 4 decimals before the test, so any gap under
@@ -605,7 +604,7 @@ Partial Public Class clsSWFunc
                             objGeometryIn.Shape.Extrusions(extrusionindex).LineSegments(i).y2 = objGeometryIn.Shape.Extrusions(extrusionindex).LineSegments(i).y2 - ycen
                             objGeometryIn.Shape.Extrusions(extrusionindex).LineSegments(i).CenterX = objGeometryIn.Shape.Extrusions(extrusionindex).LineSegments(i).CenterX - xcen
                             objGeometryIn.Shape.Extrusions(extrusionindex).LineSegments(i).CenterY = objGeometryIn.Shape.Extrusions(extrusionindex).LineSegments(i).CenterY - ycen
-                            Dim NewLine As clsLineSegment = objExtrusion.AddExistingLineSegment(objGeometryIn.Shape.Extrusions(extrusionindex).LineSegments(i))
+                            objExtrusion.AddExistingLineSegment(objGeometryIn.Shape.Extrusions(extrusionindex).LineSegments(i))
                         Next
                     End If
                     NameCount = NameCount + 1
@@ -648,10 +647,10 @@ Partial Public Class clsSWFunc
                 newkeepout.RoutingLayerType = clsKeepout.RoutingLayers.BOTH
             ElseIf FeatureName.ToUpper.Contains("INNER") Then
                 newkeepout.RoutingLayerType = clsKeepout.RoutingLayers.INNER
-            ElseIf objGeometryIn.Shape.Extrusions(0).zMax >= CType(objECAD.Boards(0), cwUDTDEF.clsBaseComponent).Shape.Extrusions(0).zMax Then
+            ElseIf objGeometryIn.Shape.Extrusions(0).zMax >= objECAD.Boards(0).Shape.Extrusions(0).zMax Then
                 newkeepout.RoutingLayerType = clsKeepout.RoutingLayers.TOP
                 objGeometryIn.Shape.OnTop = True
-            ElseIf objGeometryIn.Shape.Extrusions(0).zMax <= CType(objECAD.Boards(0), cwUDTDEF.clsBaseComponent).Shape.Extrusions(0).zMin Then
+            ElseIf objGeometryIn.Shape.Extrusions(0).zMax <= objECAD.Boards(0).Shape.Extrusions(0).zMin Then
                 newkeepout.RoutingLayerType = clsKeepout.RoutingLayers.BOTTOM
                 objGeometryIn.Shape.OnTop = False
             Else
