@@ -301,40 +301,40 @@ MORErr:
         objGeometryIn.parentobjECAD = objECAD
         'add board layer if necessary     
         If objECAD.nLayers = 0 Then
-            Dim tmpLayer As clsLayer = objECAD.AddLayer
-            tmpLayer.type = clsLayer.layerType.eMASK
-            tmpLayer.name = clsLanguage.langStr(1501) & " " & objECAD.nLayers
-            tmpLayer.number = objECAD.nLayers
+            Dim boardLayer As clsLayer = objECAD.AddLayer
+            boardLayer.type = clsLayer.layerType.eMASK
+            boardLayer.name = clsLanguage.langStr(1501) & " " & objECAD.nLayers
+            boardLayer.number = objECAD.nLayers
             ' The board layer thickness is the board's Z span, e.g. 1.6 - 0 = 1.6. When both
             ' limits are still 0, the shape height is used instead.
-            tmpLayer.height = Math.Round(BoardZMax - BoardZMin, numRound)
+            boardLayer.height = Math.Round(BoardZMax - BoardZMin, numRound)
             If BoardZMax = 0 And BoardZMin = 0 Then
                 If IsNothing(objGeometryIn.Shape) = False Then
-                    tmpLayer.height = objGeometryIn.Shape.Height
+                    boardLayer.height = objGeometryIn.Shape.Height
                 End If
             End If
         End If
-        Dim tmpBoard As clsBoard
+        Dim ecadBoard As clsBoard
         'add the board/caseoutline if it doesn't exist
         If objECAD.nBoards = 0 Then
-            tmpBoard = objECAD.AddBoard
+            ecadBoard = objECAD.AddBoard
             ' The last 7 characters are stripped as the file extension, e.g. "PCB.SLDPRT" (10
             ' chars) -> "PCB".
             If objGeometryIn.ID.ToLower.Contains(".sld") And Len(objGeometryIn.ID) > 7 Then
                 objGeometryIn.ID = Left(objGeometryIn.ID, Len(objGeometryIn.ID) - 7)
             End If
-            tmpBoard.Name = objGeometryIn.ID
-            tmpBoard.AddInstance()
-            tmpBoard.Shape = objGeometryIn.Shape
-            tmpBoard.Shape.Zpos = 0
-            tmpBoard.Shape.OnTop = True
+            ecadBoard.Name = objGeometryIn.ID
+            ecadBoard.AddInstance()
+            ecadBoard.Shape = objGeometryIn.Shape
+            ecadBoard.Shape.Zpos = 0
+            ecadBoard.Shape.OnTop = True
         Else
-            tmpBoard = objECAD.Boards(0)
-            Dim tmpInst As clsInstance = tmpBoard.Instances(0)
+            ecadBoard = objECAD.Boards(0)
+            Dim boardInstance As clsInstance = ecadBoard.Instances(0)
             Dim lastExtrusion As Integer
             lastExtrusion = objGeometryIn.Shape.nExtrusions - 1
             For k As Integer = 0 To lastExtrusion
-                tmpBoard.Shape.AddExistingExtrusion(objGeometryIn.Shape.Extrusions(k))
+                ecadBoard.Shape.AddExistingExtrusion(objGeometryIn.Shape.Extrusions(k))
             Next k
         End If
 
@@ -357,28 +357,28 @@ MORErr:
     'Function to add a new ECAD layer to the output file
     Private Sub AddLayertoObjECAD(ByRef objECAD As clsUDTDEF, ByRef objGeometryIn As clsBaseComponent)
 
-        Dim tmpLayer As New clsLayer
-        Dim tmpLayerName As String
+        Dim newLayer As New clsLayer
+        Dim layerName As String
         'discard the layerIndex information, and add the rest
-        tmpLayerName = Replace(objGeometryIn.Name, cwOPTDEF.clsOptions.Instance.GetCADFeatureName(objGeometryIn.Type), "")
-        tmpLayerName = tmpLayerName.TrimStart(" ")
+        layerName = Replace(objGeometryIn.Name, cwOPTDEF.clsOptions.Instance.GetCADFeatureName(objGeometryIn.Type), "")
+        layerName = layerName.TrimStart(" ")
         ' + binds before &, so with 2 layers the fallback name ends in " 3".
-        If tmpLayerName = "" Then tmpLayerName = cwOPTDEF.clsOptions.Instance.GetCADFeatureName(objGeometryIn.Type) & " " & objECAD.nLayers + 1
+        If layerName = "" Then layerName = cwOPTDEF.clsOptions.Instance.GetCADFeatureName(objGeometryIn.Type) & " " & objECAD.nLayers + 1
         ' This requires at least one extrusion on the shape.
-        tmpLayer.height = Math.Round(objGeometryIn.Shape.Extrusions(0).zMax, 6)
+        newLayer.height = Math.Round(objGeometryIn.Shape.Extrusions(0).zMax, 6)
 
         Select Case objGeometryIn.Type
             Case cwUDTDEF.clsBaseComponent.ComponentType.SolderPaste
-                tmpLayer.type = cwUDTDEF.clsLayer.layerType.ePASTE
-                tmpLayer.name = tmpLayerName
+                newLayer.type = cwUDTDEF.clsLayer.layerType.ePASTE
+                newLayer.name = layerName
             Case cwUDTDEF.clsBaseComponent.ComponentType.SolderMask
-                tmpLayer.type = cwUDTDEF.clsLayer.layerType.eMASK
-                tmpLayer.name = tmpLayerName
+                newLayer.type = cwUDTDEF.clsLayer.layerType.eMASK
+                newLayer.name = layerName
             Case Else
-                tmpLayer.type = cwUDTDEF.clsLayer.layerType.eALL
-                tmpLayer.name = tmpLayerName
+                newLayer.type = cwUDTDEF.clsLayer.layerType.eALL
+                newLayer.name = layerName
         End Select
-        objECAD.AddLayerAtHeight(tmpLayer)
+        objECAD.AddLayerAtHeight(newLayer)
     End Sub
     
     Private Function IsPADSProperty(ByVal ECADPropName As String) As Boolean
@@ -394,7 +394,7 @@ MORErr:
         Dim eCADUnits() As String = Nothing
         Dim SWPropNames() As String = Nothing
         Dim SWSwitchNames() As String = Nothing
-        Dim tmpValue As String = ""
+        Dim propValue As String = ""
         Dim curSWMdl As ModelDoc2 = Nothing
 
         Call cwOPTDEF.clsOptions.Instance.GetThermalPropertyOptions(objComponent.Type = clsBaseComponent.ComponentType.Hole, eCADPropNames, SWPropNames, SWSwitchNames, eCADDefaultValues, eCADUnits)
@@ -403,18 +403,18 @@ MORErr:
             ' property name and a switch name, and not a PADS property, are copied.
             For k As Integer = 0 To eCADPropNames.Length - 1
                 If SWPropNames(k) <> "" And SWSwitchNames(k) <> "" And IsPADSProperty(SWPropNames(k)) = False Then
-                    tmpValue = ""
+                    propValue = ""
                     ' A part's own component (no assembly component) takes the defaults.
                     If swComp IsNot Nothing Then curSWMdl = swComp.GetModelDoc2
                     If curSWMdl Is Nothing = False Then
-                        tmpValue = curSWMdl.CustomInfo2("", SWSwitchNames(k))
+                        propValue = curSWMdl.CustomInfo2("", SWSwitchNames(k))
                     End If
-                    If tmpValue = "" Then
-                        tmpValue = eCADDefaultValues(k)
+                    If propValue = "" Then
+                        propValue = eCADDefaultValues(k)
                     End If
                     ' Units are appended only to a non-empty value, e.g. "2.5" & "mm" -> "2.5mm".
-                    If tmpValue <> "" Then tmpValue = tmpValue & eCADUnits(k)
-                    objComponent.AddProperty(SWPropNames(k), tmpValue)
+                    If propValue <> "" Then propValue = propValue & eCADUnits(k)
+                    objComponent.AddProperty(SWPropNames(k), propValue)
                 End If
             Next
         End If
@@ -423,8 +423,8 @@ MORErr:
     Private Sub AddComponenttoObjECAD(ByRef objECAD As clsUDTDEF, ByRef objCurrentComponent As Component2, ByRef objGeometryIn As clsBaseComponent, _
                                    ByVal IsAssy As Boolean, ByVal ApplyOffset As Boolean, ByVal xOffset As Double, ByVal yOffset As Double, ByVal RotOffset As Double, ByVal UpsideDown As Boolean)
 
-        Dim tmpComponent As clsComponent
-        Dim tmpInstance As clsInstance
+        Dim ecadComponent As clsComponent
+        Dim ecadInstance As clsInstance
         Dim numRound As Integer = 4
 
         Dim isCptFound As Boolean
@@ -450,70 +450,70 @@ MORErr:
                 cptPartNumber = objCurrentComponent.ReferencedConfiguration
             End If
             'Find out if the component is already there... if not, add a new component
-            tmpComponent = objECAD.Boards(0).GetComponentByName(cptName, cptPartNumber, True, isCptFound, cptIndex)
+            ecadComponent = objECAD.Boards(0).GetComponentByName(cptName, cptPartNumber, True, isCptFound, cptIndex)
 
             ' Type, orientation and thermal properties are set only when the component is first
             ' created, not for each instance.
             If isCptFound = False Then
-                tmpComponent = objECAD.Boards(0).AddComponent
+                ecadComponent = objECAD.Boards(0).AddComponent
                 cptIndex = objECAD.Boards(0).nComponents - 1
-                tmpComponent.Name = cptName
-                tmpComponent.PartNumber = cptPartNumber
-                tmpComponent.CADPath = objGeometryIn.ID
-                tmpComponent.Type = objGeometryIn.Type
-                tmpComponent.Orientation = objGeometryIn.Orientation
+                ecadComponent.Name = cptName
+                ecadComponent.PartNumber = cptPartNumber
+                ecadComponent.CADPath = objGeometryIn.ID
+                ecadComponent.Type = objGeometryIn.Type
+                ecadComponent.Orientation = objGeometryIn.Orientation
 
                 'Added to pick-up eCAD properties from the Thermal model properties (Ex: Height).
-                Call SetUDTPropertiesFromThermalOptions(tmpComponent, objCurrentComponent)
+                Call SetUDTPropertiesFromThermalOptions(ecadComponent, objCurrentComponent)
             End If
 
             'Create a new instance of the component
-            tmpInstance = tmpComponent.AddInstance
-            instIndex = tmpComponent.nInstances - 1
-            tmpInstance.ID = instIndex
+            ecadInstance = ecadComponent.AddInstance
+            instIndex = ecadComponent.nInstances - 1
+            ecadInstance.ID = instIndex
 
-            Call SetZHeightAndLayer(objECAD, objGeometryIn, tmpInstance, zMax, zMin, IsAssy)
+            Call SetZHeightAndLayer(objECAD, objGeometryIn, ecadInstance, zMax, zMin, IsAssy)
             ' The offset is applied to the shape before its position is copied, so the instance
             ' gets the shifted coordinates.
             If ApplyOffset Then Call ApplyUserDefinedOffsetXY(objGeometryIn.Shape, xOffset, yOffset, RotOffset, UpsideDown)
-            tmpInstance.Xpos = objGeometryIn.Shape.Xpos
-            tmpInstance.Ypos = objGeometryIn.Shape.Ypos
-            tmpInstance.Rotation = objGeometryIn.Shape.Rotation
+            ecadInstance.Xpos = objGeometryIn.Shape.Xpos
+            ecadInstance.Ypos = objGeometryIn.Shape.Ypos
+            ecadInstance.Rotation = objGeometryIn.Shape.Rotation
             'set the height of the instance For EMN use
             'can be changed in the future to cover other designs based on a flag
             'This intend to set the instance height only if the shape height is defined in the SW model configuration
             If IsAssy And bringCompInstanceHeight = True And objGeometryIn.Shape.Height > 0 AndAlso (objCurrentComponent.ReferencedConfiguration.Length <> 0) Then
-                tmpInstance.InstanceHeight = Math.Round(objGeometryIn.Shape.Height, 2)
+                ecadInstance.InstanceHeight = Math.Round(objGeometryIn.Shape.Height, 2)
             End If
-            tmpComponent.Shape = objGeometryIn.Shape
+            ecadComponent.Shape = objGeometryIn.Shape
 
             'Reset instance location information in the cpt shape
-            tmpComponent.Shape.Rotation = 0
-            tmpComponent.Shape.Xpos = 0
-            tmpComponent.Shape.Ypos = 0
+            ecadComponent.Shape.Rotation = 0
+            ecadComponent.Shape.Xpos = 0
+            ecadComponent.Shape.Ypos = 0
             If objGeometryIn.Shape.nExtrusions > 0 Then
                 ' The first extrusion is rebased to start at 0, e.g. zMax 3.2 and zMin 1.6 give 0
                 ' to 1.6.
-                tmpComponent.Shape.Extrusions(0).zMax = Math.Round(Math.Abs(zMax - zMin), numRound)
-                tmpComponent.Shape.Extrusions(0).zMin = 0
+                ecadComponent.Shape.Extrusions(0).zMax = Math.Round(Math.Abs(zMax - zMin), numRound)
+                ecadComponent.Shape.Extrusions(0).zMin = 0
             End If
             ' A single subtraction handles values in the 360 to 719 range.
-            If tmpInstance.Rotation >= 360 Then : tmpInstance.Rotation = tmpInstance.Rotation - 360 : End If
+            If ecadInstance.Rotation >= 360 Then : ecadInstance.Rotation = ecadInstance.Rotation - 360 : End If
 
-            tmpInstance.PartNumber = cptPartNumber
+            ecadInstance.PartNumber = cptPartNumber
 
-            If IsAssy Then tmpInstance.AssociatedCADFeature = objCurrentComponent.Name
+            If IsAssy Then ecadInstance.AssociatedCADFeature = objCurrentComponent.Name
 
             Dim objLib As clsLibrary = clsLibrary.Instance
             If cptRefDes <> "" Then
                 Dim compRef As New RefDesData
                 compRef.RefDes1 = cptRefDes
                 compRef.RefDes2 = cptRefDes
-                compRef.CompName = tmpComponent.Name
+                compRef.CompName = ecadComponent.Name
                 compRef.InstanceNum = instIndex
                 RefDesList.Add(compRef)
 
-                tmpInstance.RefDes = cptRefDes 'This has not been added properly: only works if the design only has altium names. Otherwise: KA01 vs KA2 conflicts!!!!!
+                ecadInstance.RefDes = cptRefDes 'This has not been added properly: only works if the design only has altium names. Otherwise: KA01 vs KA2 conflicts!!!!!
                 ' The first character is the refdes letter and the rest is parsed as its index,
                 ' e.g. "R12" -> "R" and 12.
                 Dim cptRefDesLetter As String = cptRefDes(0)
@@ -557,35 +557,35 @@ MORErr:
             Dim hasDefaultGeom As Boolean = False
             ' For a library component, the instance is made relative to the library shape's offset
             ' and rotation, and its ID becomes "<componentID>::<instance count>".
-            If objLib.IsComponentInLibrary(tmpComponent, cwOPTDEF.clsOptions.Instance.AddOnExport, True, False, hasDefaultGeom) = True Then
-                tmpInstance.Xpos = tmpInstance.Xpos - tmpComponent.Shape.Xpos
-                tmpInstance.Ypos = tmpInstance.Ypos - tmpComponent.Shape.Ypos
-                tmpInstance.Rotation = tmpInstance.Rotation - tmpComponent.Shape.Rotation
-                tmpInstance.ID = tmpComponent.ID & "::" & tmpComponent.Instances.Count.ToString
+            If objLib.IsComponentInLibrary(ecadComponent, cwOPTDEF.clsOptions.Instance.AddOnExport, True, False, hasDefaultGeom) = True Then
+                ecadInstance.Xpos = ecadInstance.Xpos - ecadComponent.Shape.Xpos
+                ecadInstance.Ypos = ecadInstance.Ypos - ecadComponent.Shape.Ypos
+                ecadInstance.Rotation = ecadInstance.Rotation - ecadComponent.Shape.Rotation
+                ecadInstance.ID = ecadComponent.ID & "::" & ecadComponent.Instances.Count.ToString
             End If
             'Added a default refdes for UK
-            If tmpInstance.RefDes = "" Then
-                tmpInstance.RefDes = "UK"
+            If ecadInstance.RefDes = "" Then
+                ecadInstance.RefDes = "UK"
 
                 'Add UK to refDesList
                 Dim compRef As New RefDesData
                 compRef.RefDes1 = "UK"
                 compRef.RefDes2 = "UK"
-                compRef.CompName = tmpComponent.Name
+                compRef.CompName = ecadComponent.Name
                 compRef.InstanceNum = instIndex
                 RefDesList.Add(compRef)
 
                 Dim ukRef As New RefDesData
                 ukRef.RefDes1 = "UK"
                 ukRef.RefDes2 = "UK"
-                ukRef.CompName = tmpComponent.Name
+                ukRef.CompName = ecadComponent.Name
                 ukRef.InstanceNum = instIndex
                 RefDesList.Add(ukRef)
             Else
                 Dim curCompRef As New RefDesData
-                curCompRef.RefDes1 = tmpInstance.RefDes
-                curCompRef.RefDes2 = tmpInstance.RefDes
-                curCompRef.CompName = tmpComponent.Name
+                curCompRef.RefDes1 = ecadInstance.RefDes
+                curCompRef.RefDes2 = ecadInstance.RefDes
+                curCompRef.CompName = ecadComponent.Name
                 curCompRef.InstanceNum = instIndex
                 ' Entries are unique by component name and refdes. The entry added above for a
                 ' non-empty cptRefDes matches here, so it is not added twice.
