@@ -13,25 +13,25 @@ Partial Public Class clsSWFunc
             If objExpWizard Is Nothing Then Exit Function
             Select Case selObjType
                 Case swSelectType_e.swSelFACES
-                    objExpWizard.AddFeatureToList(SWFeature, "Face", CType(0, cwUDTDEF.clsBaseComponent.ComponentType))
+                    objExpWizard.AddFeatureToList(SWFeature, "Face", clsBaseComponent.ComponentType.None)
                     bAddedToList = True
 
                 Case swSelectType_e.swSelSKETCHES
-                    objExpWizard.AddFeatureToList(SWFeature, "ProfileFeature", CType(0, cwUDTDEF.clsBaseComponent.ComponentType))
+                    objExpWizard.AddFeatureToList(SWFeature, "ProfileFeature", clsBaseComponent.ComponentType.None)
                     bAddedToList = True
 
                 Case swSelectType_e.swSelBODYFEATURES
                     ' Extrusion and Boss features share the "Extrusion" label. Any other body
                     ' feature is listed under its own type name.
                     If SWFeature.GetTypeName() = "Extrusion" Or SWFeature.GetTypeName() = "Boss" Then
-                        objExpWizard.AddFeatureToList(SWFeature, "Extrusion", CType(0, cwUDTDEF.clsBaseComponent.ComponentType))
+                        objExpWizard.AddFeatureToList(SWFeature, "Extrusion", clsBaseComponent.ComponentType.None)
                     Else
-                        objExpWizard.AddFeatureToList(SWFeature, CStr(SWFeature.GetTypeName()), CType(0, cwUDTDEF.clsBaseComponent.ComponentType))
+                        objExpWizard.AddFeatureToList(SWFeature, CStr(SWFeature.GetTypeName()), clsBaseComponent.ComponentType.None)
                     End If
                     bAddedToList = True
 
                 Case swSelectType_e.swSelCOORDSYS
-                    objExpWizard.AddFeatureToList(SWFeature, "CoordSys", CType(0, cwUDTDEF.clsBaseComponent.ComponentType))
+                    objExpWizard.AddFeatureToList(SWFeature, "CoordSys", clsBaseComponent.ComponentType.None)
                     bAddedToList = True
             End Select
         End If
