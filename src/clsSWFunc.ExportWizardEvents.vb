@@ -104,16 +104,16 @@ Partial Public Class clsSWFunc
     Private Sub objExpWizard_GetBoardSideofCurrKeepout(ByRef curKeepoutName As String, ByRef curBoardIndex As Integer) Handles objExpWizard.GetBoardSideofCurrKeepout
 
         Dim swSubComponent As Component2 = Nothing
-        Dim swChildComponent As Object
+        Dim swChildComponents As Object
 
         objSWModel = objSWApp.ActiveDoc
 
         If objSWModel.GetType = swDocumentTypes_e.swDocASSEMBLY Then
-            swChildComponent = objSWModel.GetActiveConfiguration.GetRootComponent.GetChildren
+            swChildComponents = objSWModel.GetActiveConfiguration.GetRootComponent.GetChildren
             ' GetChildren returns a zero-based array, so the 1-based counter is shifted by one.
             ' The search stops at the first child that reports a nonzero board index.
-            For iComCount = 1 To UBound(swChildComponent) + 1
-                swSubComponent = swChildComponent(iComCount - 1)
+            For iComCount = 1 To UBound(swChildComponents) + 1
+                swSubComponent = swChildComponents(iComCount - 1)
                 GetCurrentKeepoutSide(swSubComponent, curKeepoutName, curBoardIndex)
                 If curBoardIndex <> 0 Then Exit Sub
             Next
@@ -167,18 +167,18 @@ Partial Public Class clsSWFunc
 
     Private Sub AddCustomNamesAndCBStateToFile()
 
-        Dim CWExportedName As String
+        Dim holeKey As String
 
         For i = 0 To objModifiedHolesList.listNonPlatedHoles.Count - 1
             ' Hole keys get a plating suffix before the property suffix, so feature "Hole 3" is
             ' stored as "Hole 3_NPTH_ExportedName" and "Hole 3_NPTH_CBState".
-            CWExportedName = objModifiedHolesList.listNonPlatedHoles(i).CircuitWorksFeatureName & "_NPTH"
-            AddCustomHoleInfoToFile(CWExportedName, objModifiedHolesList.listNonPlatedHoles(i).userDefinedName, objModifiedHolesList.listNonPlatedHoles(i).include)
+            holeKey = objModifiedHolesList.listNonPlatedHoles(i).CircuitWorksFeatureName & "_NPTH"
+            AddCustomHoleInfoToFile(holeKey, objModifiedHolesList.listNonPlatedHoles(i).userDefinedName, objModifiedHolesList.listNonPlatedHoles(i).include)
         Next
 
         For i = 0 To objModifiedHolesList.listPlatedHoles.Count - 1
-            CWExportedName = objModifiedHolesList.listPlatedHoles(i).CircuitWorksFeatureName & "_PTH"
-            AddCustomHoleInfoToFile(CWExportedName, objModifiedHolesList.listPlatedHoles(i).userDefinedName, objModifiedHolesList.listPlatedHoles(i).include)
+            holeKey = objModifiedHolesList.listPlatedHoles(i).CircuitWorksFeatureName & "_PTH"
+            AddCustomHoleInfoToFile(holeKey, objModifiedHolesList.listPlatedHoles(i).userDefinedName, objModifiedHolesList.listPlatedHoles(i).include)
         Next
 
     End Sub
@@ -215,7 +215,7 @@ Partial Public Class clsSWFunc
         Dim swSubComponent As Component2 = Nothing
         Dim swCompGeomArray() As clsBaseComponent = Nothing
         Dim objHolesInfo As clsHolesInfo
-        Dim swChildComponent As Object
+        Dim swChildComponents As Object
         Dim nModHoleCounter As Integer = 0
         ' nHoleCounter numbers names from 1, while nModHoleCounter is the zero-based insert
         ' position.
@@ -224,9 +224,9 @@ Partial Public Class clsSWFunc
         objSWModel = objSWApp.ActiveDoc
 
         If objSWModel.GetType = swDocumentTypes_e.swDocASSEMBLY Then
-            swChildComponent = objSWModel.GetActiveConfiguration.GetRootComponent.GetChildren
-            For iComCount = 1 To UBound(swChildComponent) + 1
-                swSubComponent = swChildComponent(iComCount - 1)
+            swChildComponents = objSWModel.GetActiveConfiguration.GetRootComponent.GetChildren
+            For iComCount = 1 To UBound(swChildComponents) + 1
+                swSubComponent = swChildComponents(iComCount - 1)
                 swCompGeomArray = GetGeometryForNameGeneration(swSubComponent, ObjDictionary)
                 ' Components with no geometry are skipped. The loop stops at the first component
                 ' with a non-empty array, so holes are named from that one component only.
@@ -304,12 +304,12 @@ Partial Public Class clsSWFunc
 
     End Sub
 
-    Private Sub GetCustomValueFromFile(ByRef swmodelDoc As ModelDoc2, ByRef CWExportedName As String, ByRef CustomName As String, ByRef readFromFile As String)
+    Private Sub GetCustomValueFromFile(ByRef swmodelDoc As ModelDoc2, ByRef propertyName As String, ByRef CustomName As String, ByRef readFromFile As String)
 
         Try
             ' Lookup errors are swallowed, so CustomName keeps whatever value the caller passed
             ' in. An empty result reports readFromFile as not read.
-            CustomName = swmodelDoc.GetCustomInfoValue("", CWExportedName)
+            CustomName = swmodelDoc.GetCustomInfoValue("", propertyName)
         Catch
         End Try
 
@@ -331,9 +331,9 @@ Partial Public Class clsSWFunc
 
         If objSWModel.GetType = swDocumentTypes_e.swDocASSEMBLY Then
             Dim swSubComponent As Component2 = Nothing
-            Dim swSubComp As Object = objSWModel.GetActiveConfiguration.GetRootComponent.GetChildren
-            For iCount = 1 To UBound(swSubComp) + 1
-                swSubComponent = swSubComp(iCount - 1)
+            Dim swChildComponents As Object = objSWModel.GetActiveConfiguration.GetRootComponent.GetChildren
+            For iCount = 1 To UBound(swChildComponents) + 1
+                swSubComponent = swChildComponents(iCount - 1)
                 swSubCompModelDoc = swSubComponent.GetModelDoc2
                 GetCustomValueFromFile(swSubCompModelDoc, CWExportedName, CustomName, readFromFile)
                 ' The first child document holding a non-empty value wins; later children are not
@@ -356,9 +356,9 @@ Partial Public Class clsSWFunc
 
         If objSWModel.GetType = swDocumentTypes_e.swDocASSEMBLY Then
             Dim swSubComponent As Component2 = Nothing
-            Dim swSubComp As Object = objSWModel.GetActiveConfiguration.GetRootComponent.GetChildren
-            For iCount = 1 To UBound(swSubComp) + 1
-                swSubComponent = swSubComp(iCount - 1)
+            Dim swChildComponents As Object = objSWModel.GetActiveConfiguration.GetRootComponent.GetChildren
+            For iCount = 1 To UBound(swChildComponents) + 1
+                swSubComponent = swChildComponents(iCount - 1)
                 swSubCompModelDoc = swSubComponent.GetModelDoc2
                 GetCustomValueFromFile(swSubCompModelDoc, CWExportedCheckBoxName, CustomName, readFromFile)
                 If Not String.IsNullOrEmpty(CustomName) Then Exit For
