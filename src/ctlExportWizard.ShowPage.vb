@@ -522,12 +522,12 @@ Partial Public Class ctlExportWizard
                 lblSWFeatureTable.Visible = False
                 lblFinish1.Visible = True : picFinish1.Visible = True
 
-                Dim ConfigTitle As String
+                Dim modelPath As String
                 Try
-                    ' A failure to read the path leaves ConfigTitle empty.
-                    ConfigTitle = objSWModel.GetPathName
+                    ' A failure to read the path leaves modelPath empty.
+                    modelPath = objSWModel.GetPathName
                 Catch
-                    ConfigTitle = ""
+                    modelPath = ""
                 End Try
 
 
@@ -554,8 +554,8 @@ Partial Public Class ctlExportWizard
                         .PartNumber = txtPartNumber.Text
                     End With
 
-                    Dim libcomp As cwDatabase.clsLibrary = cwDatabase.clsLibrary.Instance()
-                    If libcomp.IsComponentInLibrary(drivingComponent, False, True, False, False) Then
+                    Dim componentLibrary As cwDatabase.clsLibrary = cwDatabase.clsLibrary.Instance()
+                    If componentLibrary.IsComponentInLibrary(drivingComponent, False, True, False, False) Then
                         ' Heights are compared rounded to 4 decimals, so 2.54 and 2.5400001
                         ' count as equal and do not offer an overwrite.
                         Dim checkcompheight As Double
@@ -570,7 +570,7 @@ Partial Public Class ctlExportWizard
                         End If
                         ' An empty path (a document never saved, a library entry without a model) is
                         ' compared as it stands, since it has no full path.
-                        Dim samePath As Boolean = If(ConfigTitle = "" Or drivingComponent.CADPath = "", ConfigTitle = drivingComponent.CADPath, Path.GetFullPath(drivingComponent.CADPath) = Path.GetFullPath(ConfigTitle))
+                        Dim samePath As Boolean = If(modelPath = "" Or drivingComponent.CADPath = "", modelPath = drivingComponent.CADPath, Path.GetFullPath(drivingComponent.CADPath) = Path.GetFullPath(modelPath))
                         'compare the properties of the library component with this component
                         If Not samePath _
                                 Or Math.Round(checkcompheight, 4) <> Math.Round(drivingComponent.Height, 4) _
@@ -583,7 +583,7 @@ Partial Public Class ctlExportWizard
                             chkAddtoLibrary.Visible = True : chkAddtoLibrary.Checked = False
                             ' The copy option appears only when the library entry points at a
                             ' different file and the document has one. It starts disabled and unchecked.
-                            If Not samePath And ConfigTitle <> "" Then
+                            If Not samePath And modelPath <> "" Then
                                 chkCopyFile.Visible = True : chkCopyFile.Enabled = False
                                 chkCopyFile.Checked = False
                             Else
@@ -603,12 +603,12 @@ Partial Public Class ctlExportWizard
                         chkCopyFile.Checked = False
                         lblLibrary.Text = clsLanguage.langStr(1767)
                         chkAddtoLibrary.Text = clsLanguage.langStr(1768)
-                        If ConfigTitle <> "" Then
+                        If modelPath <> "" Then
                             ' GetDirectoryName drops the last path segment when there is no
                             ' trailing separator. "C:\Lib\Parts" gives "C:\Lib", while
                             ' "C:\Lib\Parts\" gives "C:\Lib\Parts". The document's folder is
                             ' compared against that result.
-                            If Path.GetDirectoryName(ConfigTitle) = Path.GetDirectoryName(clsOptions.Instance.ComponentPath) Then
+                            If Path.GetDirectoryName(modelPath) = Path.GetDirectoryName(clsOptions.Instance.ComponentPath) Then
                                 chkCopyFile.Visible = False
                             End If
                         Else
@@ -627,9 +627,9 @@ Partial Public Class ctlExportWizard
                     pic6.Visible = False
                     ' A document without a path, or one already in that folder, needs no copy
                     ' step, so this page is skipped.
-                    If ConfigTitle = "" Then
+                    If modelPath = "" Then
                         NextPage()
-                    ElseIf Path.GetDirectoryName(ConfigTitle) = Path.GetDirectoryName(clsOptions.Instance.ComponentPath) Then
+                    ElseIf Path.GetDirectoryName(modelPath) = Path.GetDirectoryName(clsOptions.Instance.ComponentPath) Then
                         NextPage() 'no need to show the copy file page if the doc path is the same as the component path
                     Else
                         chkCopyFile.Text = clsLanguage.langStr(1777, clsOptions.Instance.BoardPath)
