@@ -145,8 +145,8 @@ Partial Class ctlExportWizard
         Dim tX4 As Double = 0
         Dim tY4 As Double = 0
         Dim tZ4 As Double = 1
-        Dim rV As Byte
-        Dim retByte As Byte
+        Dim boardAlignment As Byte
+        Dim faceAxis As Byte
 
         If Not objFace Is Nothing Then
             ' A normal counts as axis-aligned when its other two components round to zero at four
@@ -154,28 +154,28 @@ Partial Class ctlExportWizard
             ' Y gives 2 and along Z gives 1. ReverseOrientation records whether the remaining
             ' component is negative.
             If Math.Round(objFace.Normal(1), 4) = 0 And Math.Round(objFace.Normal(2), 4) = 0 Then
-                retByte = 3
+                faceAxis = 3
                 If objFace.Normal(0) < 0 Then
                     ReverseOrientation = True
                 Else
                     ReverseOrientation = False
                 End If
             ElseIf Math.Round(objFace.Normal(0), 4) = 0 And Math.Round(objFace.Normal(2), 4) = 0 Then
-                retByte = 2
+                faceAxis = 2
                 If objFace.Normal(1) < 0 Then
                     ReverseOrientation = True
                 Else
                     ReverseOrientation = False
                 End If
             ElseIf Math.Round(objFace.Normal(0), 4) = 0 And Math.Round(objFace.Normal(1), 4) = 0 Then
-                retByte = 1
+                faceAxis = 1
                 If objFace.Normal(2) < 0 Then
                     ReverseOrientation = True
                 Else
                     ReverseOrientation = False
                 End If
             Else
-                retByte = 0
+                faceAxis = 0
                 Return False
             End If
         End If
@@ -183,8 +183,8 @@ Partial Class ctlExportWizard
         ' Without a component, such as a face picked directly in a part, the face axis code is
         ' returned as it is.
         If objComponent Is Nothing Then
-            retOrientation = retByte
-            If retByte = 0 Then
+            retOrientation = faceAxis
+            If faceAxis = 0 Then
                 Return False
             Else
                 Return True
@@ -217,77 +217,77 @@ Partial Class ctlExportWizard
             ' If those three points share a global Z, the board lies flat in assembly Z (1).
             ' Sharing Y gives 2 and sharing X gives 3. In the unrotated example all three have Z =
             ' 0, so the result is 1.
-            If retByte = 1 Then
+            If faceAxis = 1 Then
                 If tZ1 = tZ2 And tZ1 = tZ3 Then
                     ' With Use6Axis False the sign test is ignored and only 1 to 3 can come out.
                     ' With it True, a non-positive coordinate of the fourth point gives 4 to 6
                     ' instead.
                     If tZ4 > 0 Or Use6Axis = False Then
-                        rV = 1
+                        boardAlignment = 1
                     Else
-                        rV = 4
+                        boardAlignment = 4
                     End If
                 ElseIf tY1 = tY2 And tY1 = tY3 Then
                     If tY4 > 0 Or Use6Axis = False Then
-                        rV = 2
+                        boardAlignment = 2
                     Else
-                        rV = 5
+                        boardAlignment = 5
                     End If
                 ElseIf tX1 = tX2 And tX1 = tX3 Then
                     If tX4 > 0 Or Use6Axis = False Then
-                        rV = 3
+                        boardAlignment = 3
                     Else
-                        rV = 6
+                        boardAlignment = 6
                     End If
                 End If
 
-            ElseIf retByte = 2 Then
+            ElseIf faceAxis = 2 Then
                 If tZ1 = tZ2 And tZ1 = tZ4 Then
                     If tZ3 > 0 Or Use6Axis = False Then
-                        rV = 1
+                        boardAlignment = 1
                     Else
-                        rV = 4
+                        boardAlignment = 4
                     End If
                 ElseIf tY1 = tY2 And tY1 = tY4 Then
                     If tY3 > 0 Or Use6Axis = False Then
-                        rV = 2
+                        boardAlignment = 2
                     Else
-                        rV = 5
+                        boardAlignment = 5
                     End If
                 ElseIf tX1 = tX2 And tX1 = tX4 Then
                     If tX3 > 0 Or Use6Axis = False Then
-                        rV = 3
+                        boardAlignment = 3
                     Else
-                        rV = 6
+                        boardAlignment = 6
                     End If
                 End If
 
             Else
                 If tZ1 = tZ3 And tZ1 = tZ4 Then
                     If tZ2 > 0 Or Use6Axis = False Then
-                        rV = 1
+                        boardAlignment = 1
                     Else
-                        rV = 4
+                        boardAlignment = 4
                     End If
                 ElseIf tY1 = tY3 And tY1 = tY4 Then
                     If tY2 > 0 Or Use6Axis = False Then
-                        rV = 2
+                        boardAlignment = 2
                     Else
-                        rV = 5
+                        boardAlignment = 5
                     End If
                 ElseIf tX1 = tX3 And tX1 = tX4 Then
                     If tX2 > 0 Or Use6Axis = False Then
-                        rV = 3
+                        boardAlignment = 3
                     Else
-                        rV = 6
+                        boardAlignment = 6
                     End If
                 End If
             End If
-            ' A component rotated off the principal axes matches no branch, so rV stays 0 and the
+            ' A component rotated off the principal axes matches no branch, so boardAlignment stays 0 and the
             ' call reports failure.
-            retOrientation = rV
+            retOrientation = boardAlignment
 
-            If rV = 0 Then
+            If boardAlignment = 0 Then
                 Return False
             Else
                 Return True
@@ -361,11 +361,11 @@ Partial Class ctlExportWizard
     End Sub
 
     Private Function FindCircuitWorksFeaturesInComponent(objSWModelIn As ModelDoc2, geometryTypeToFind As clsBaseComponent.ComponentType, findCWX As Boolean, addToList As Boolean) As Boolean
-        Dim objSWCompLocal As Component2
+        Dim swRootComponent As Component2
 
         If objSWModelIn.GetType = CInt(swDocumentTypes_e.swDocASSEMBLY) Then
-            objSWCompLocal = CType(objSWModelIn.GetActiveConfiguration(), Configuration).GetRootComponent()
-            Return TraverseAssembly(objSWCompLocal, geometryTypeToFind, findCWX, addToList)
+            swRootComponent = CType(objSWModelIn.GetActiveConfiguration(), Configuration).GetRootComponent()
+            Return TraverseAssembly(swRootComponent, geometryTypeToFind, findCWX, addToList)
         Else
             Return FindFeaturesInModelDoc2(objSWModelIn, geometryTypeToFind, findCWX, addToList)
         End If
