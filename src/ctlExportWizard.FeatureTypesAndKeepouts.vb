@@ -10,15 +10,15 @@ Partial Public Class ctlExportWizard
         Try
             Dim swfeat As SolidWorks.Interop.sldworks.Feature
             swfeat = objSWModelIn.FirstFeature
-            Dim ObjName As String
+            Dim featureTypeName As String
             Dim geomType As cwUDTDEF.clsBaseComponent.ComponentType
 
             While Not swfeat Is Nothing
                 ' Suppressed features are skipped entirely, including their type check.
                 If swfeat.IsSuppressed = False Then
                     'only get parts that are not suppressed or components that are not suppressed or subassemblies that are not suppressed
-                    ObjName = swfeat.GetTypeName()
-                    Select Case ObjName
+                    featureTypeName = swfeat.GetTypeName()
+                    Select Case featureTypeName
                         Case "ProfileFeature", "Extrusion", "Cut", "Boss", "SMBaseFlange", "HoleWzd", "SketchHole", "LPattern", "CirPattern", "SketchPattern", "CurvePattern", "TablePattern", "MirrorPattern", "Fillet", "Chamfer"
                             ' With findCWX set, shape features are skipped and only CoordSys
                             ' features can match.
@@ -50,8 +50,8 @@ Partial Public Class ctlExportWizard
                                         If geometryTypeToFind = geomType Then
                                             If addtoList = True Then
                                                 'add the feature defined by swfeat to the aperture list
-                                                'to add it to the aperture list is required that the ObjName is the name of the component
-                                                AddFeatureToList(swfeat, ObjName, geomType)
+                                                'to add it to the aperture list is required that the featureTypeName is the name of the component
+                                                AddFeatureToList(swfeat, featureTypeName, geomType)
                                             End If
                                             boolstatus = True
 
@@ -85,8 +85,8 @@ Partial Public Class ctlExportWizard
                                     geomType = cwUDTDEF.clsBaseComponent.ComponentType.CoordinateSystem
                                     If addtoList = True Then
                                         'add the feature defined by swfeat to the aperture list
-                                        'to add it to the aperture list is required that the ObjName is the name of the component
-                                        AddFeatureToList(swfeat, ObjName, geomType)
+                                        'to add it to the aperture list is required that the featureTypeName is the name of the component
+                                        AddFeatureToList(swfeat, featureTypeName, geomType)
                                     End If
                                     boolstatus = True
                                 End If
@@ -223,19 +223,19 @@ Partial Public Class ctlExportWizard
         If currentPage = 6 And atFeatures.SelectedNodes.Count = 1 Then
             Dim CurrentKeepoutName As String = atFeatures.SelectedNodes(0).Cells(1).Text
             Dim KeepoutTypeName As String
-            Dim CurrentKeeoutType As cwUDTDEF.clsBaseComponent.ComponentType
+            Dim CurrentKeepoutType As cwUDTDEF.clsBaseComponent.ComponentType
             Dim CurrentKeepoutTypeName As String
 
             Dim oldKeepoutName As String = ""
 
             If Not cboKeepoutType.SelectedIndex = -1 Then
-                CurrentKeeoutType = FeatureTypeFromName(CurrentKeepoutName)
-                CurrentKeepoutTypeName = cwOPTDEF.clsOptions.Instance.GetCADFeatureName(CurrentKeeoutType)
+                CurrentKeepoutType = FeatureTypeFromName(CurrentKeepoutName)
+                CurrentKeepoutTypeName = cwOPTDEF.clsOptions.Instance.GetCADFeatureName(CurrentKeepoutType)
 
                 Dim newKeepoutType As cwUDTDEF.clsBaseComponent.ComponentType = KeepoutTypeFromComboBox()
                 KeepoutTypeName = cwOPTDEF.clsOptions.Instance.GetCADFeatureName(newKeepoutType)
 
-                If CurrentKeeoutType = cwUDTDEF.clsBaseComponent.ComponentType.None Then
+                If CurrentKeepoutType = cwUDTDEF.clsBaseComponent.ComponentType.None Then
                     'it was not a keepout: the type name goes before its name, as for a picked feature,
                     'so two such keepouts keep apart
                     CurrentKeepoutName = KeepoutTypeName & " " & CurrentKeepoutName
@@ -272,8 +272,8 @@ Partial Public Class ctlExportWizard
                     cboBoardSide.Visible = True
 
 
-                    'the first time the cboKeepoutType is trigger the CurrentKeeoutType and the newKeepoutType are equal
-                    If Not CurrentKeeoutType.Equals(newKeepoutType) Then
+                    'the first time the cboKeepoutType is trigger the CurrentKeepoutType and the newKeepoutType are equal
+                    If Not CurrentKeepoutType.Equals(newKeepoutType) Then
                         Dim CurrentComponentName As String
                         CurrentComponentName = atFeatures.SelectedNodes(0).Cells(0).Text & "_ExportedName"
 
@@ -324,7 +324,7 @@ Partial Public Class ctlExportWizard
 
                 End If
                 KeepoutTypeName = cwOPTDEF.clsOptions.Instance.GetCADFeatureName(newKeepoutType)
-                If CurrentKeeoutType = cwUDTDEF.clsBaseComponent.ComponentType.None Then
+                If CurrentKeepoutType = cwUDTDEF.clsBaseComponent.ComponentType.None Then
                     CurrentKeepoutName = KeepoutTypeName
                 Else
                     CurrentKeepoutName = Replace(CurrentKeepoutName, CurrentKeepoutTypeName, KeepoutTypeName)
@@ -426,14 +426,14 @@ Partial Public Class ctlExportWizard
     ''' a new one is appended. Index 1 means the top side.
     ''' </summary>
     Private Sub AddKeepoutToList(ByVal currentIndex As Integer, ByVal currentKeepoutName As String)
-        Dim ObjmodifedKeepoutInfo As New cwUDTDEF.clsModifedKeepoutInfo
+        Dim modifiedKeepoutInfo As New cwUDTDEF.clsModifedKeepoutInfo
         Dim match As Boolean = False
         Dim KeepoutSide As String = GetStringFromCurrentIndex(currentIndex)
-        ObjmodifedKeepoutInfo.KeepoutName = currentKeepoutName
-        ObjmodifedKeepoutInfo.OnTop = False
-        ObjmodifedKeepoutInfo.BoardSide = KeepoutSide
+        modifiedKeepoutInfo.KeepoutName = currentKeepoutName
+        modifiedKeepoutInfo.OnTop = False
+        modifiedKeepoutInfo.BoardSide = KeepoutSide
         If currentIndex = 1 Then
-            ObjmodifedKeepoutInfo.OnTop = True
+            modifiedKeepoutInfo.OnTop = True
         End If
 
         For ixkeepout As Integer = 0 To ObjModifiedKeepoutsList.listModifedKeepouts.Count - 1
@@ -451,7 +451,7 @@ Partial Public Class ctlExportWizard
             End If
         Next
 
-        If match = False Then ObjModifiedKeepoutsList.listModifedKeepouts.Add(ObjmodifedKeepoutInfo)
+        If match = False Then ObjModifiedKeepoutsList.listModifedKeepouts.Add(modifiedKeepoutInfo)
 
     End Sub
     Private Sub DeleteKeepoutFromList(ByVal oldKeepoutName As String)
@@ -470,26 +470,26 @@ Partial Public Class ctlExportWizard
 
             Dim bdSide As Boolean = False
             Dim CurrentKeepoutName As String = atFeatures.SelectedNodes(0).Cells(1).Text
-            Dim Idxsel = cboBoardSide.SelectedIndex
+            Dim sideIndex = cboBoardSide.SelectedIndex
             Dim TypeofModif As Boolean = False
             Dim BoardSide As String = ""
             ' -1 is the reset value the other handlers use, so it must change nothing.
-            If Idxsel = -1 Then
+            If sideIndex = -1 Then
                 'do nothing
                 Exit Sub
             Else
-                BoardSide = GetStringFromCurrentIndex(Idxsel)
+                BoardSide = GetStringFromCurrentIndex(sideIndex)
                 ' The map is updated only for names it already holds, and the list only for an
                 ' existing entry; nothing is added here.
                 If objKeepoutMap.ContainsKey(CurrentKeepoutName) Then
-                    objKeepoutMap.Item(CurrentKeepoutName) = Idxsel
+                    objKeepoutMap.Item(CurrentKeepoutName) = sideIndex
                 End If
 
                 For ixkeepout As Integer = 0 To ObjModifiedKeepoutsList.listModifedKeepouts.Count - 1
                     'if the keepout bottom values are changed to 0 will not be applied in code, so onlythe top side will be modified
                     If ObjModifiedKeepoutsList.listModifedKeepouts(ixkeepout).KeepoutName = CurrentKeepoutName Then
                         ObjModifiedKeepoutsList.listModifedKeepouts(ixkeepout).BoardSide = BoardSide
-                        If Idxsel = 1 Then
+                        If sideIndex = 1 Then
                             ObjModifiedKeepoutsList.listModifedKeepouts(ixkeepout).OnTop = True
                         Else
                             'the keepout for the bottom has to be offset to a positive value
