@@ -8,27 +8,27 @@ Partial Public Class ctlExportWizard
     ''' This runs on MouseDown and acts only on the right button, so the menu items are set before
     ''' the context menu opens.
     ''' </summary>
-    Private Sub atFeatures_MouseClciked(sender As Object, e As System.Windows.Forms.MouseEventArgs) Handles atFeatures.MouseDown
+    Private Sub atFeatures_MouseDown(sender As Object, e As System.Windows.Forms.MouseEventArgs) Handles atFeatures.MouseDown
         If (e.Button = System.Windows.Forms.MouseButtons.Right And atFeatures.SelectedNodes IsNot Nothing) Then
-            For Each nodes As DevComponents.AdvTree.Node In atFeatures.SelectedNodes
-                Dim colDTsFeaturesinOneNode As Integer = 0
-                Dim colNTsFeaturesinOneNode As Integer = 0
-                Dim currentNodeName As String = nodes.Cells(1).Text
+            For Each node As DevComponents.AdvTree.Node In atFeatures.SelectedNodes
+                Dim includedRowCount As Integer = 0
+                Dim excludedRowCount As Integer = 0
+                Dim currentNodeName As String = node.Cells(1).Text
 
-                For iGridIterationInd = 0 To grdEditFeatureInstances.Rows.Count - 1
+                For rowIndex = 0 To grdEditFeatureInstances.Rows.Count - 1
                     ' Grid rows are matched to the node by the CircuitWorks name in column 1.
                     ' Column 0 holds the include flag.
-                    If grdEditFeatureInstances.Rows(iGridIterationInd).Cells(1).Value = currentNodeName Then
-                        If grdEditFeatureInstances.Rows(iGridIterationInd).Cells(0).Value = True Then
-                            colDTsFeaturesinOneNode = colDTsFeaturesinOneNode + 1
-                        ElseIf grdEditFeatureInstances.Rows(iGridIterationInd).Cells(0).Value = False Then
-                            colNTsFeaturesinOneNode = colNTsFeaturesinOneNode + 1
+                    If grdEditFeatureInstances.Rows(rowIndex).Cells(1).Value = currentNodeName Then
+                        If grdEditFeatureInstances.Rows(rowIndex).Cells(0).Value = True Then
+                            includedRowCount = includedRowCount + 1
+                        ElseIf grdEditFeatureInstances.Rows(rowIndex).Cells(0).Value = False Then
+                            excludedRowCount = excludedRowCount + 1
                         End If
                     End If
                 Next
 
                 'this can have meaning when we have selected only ONE node
-                If colNTsFeaturesinOneNode > 0 And colDTsFeaturesinOneNode = 0 Then
+                If excludedRowCount > 0 And includedRowCount = 0 Then
                     mnuRemoveFeature.Enabled = False
                     mnuAddFeature.Enabled = True
                 End If
@@ -37,11 +37,11 @@ Partial Public Class ctlExportWizard
                 ' it also has excluded rows. Across several selected nodes, the last node that
                 ' meets either condition sets the menus. A node with no matching rows leaves them
                 ' as they were.
-                If colDTsFeaturesinOneNode > 0 Then
+                If includedRowCount > 0 Then
                     mnuRemoveFeature.Enabled = True
                     mnuAddFeature.Enabled = False
                 End If
-            Next 'nodes
+            Next 'node
         End If
     End Sub
     ''' <summary>
@@ -61,52 +61,52 @@ Partial Public Class ctlExportWizard
 
 
         If bNonPlated Then
-            Dim thereIsCustomization As Integer = 0
+            Dim appliedCount As Integer = 0
 
             For index As Integer = 0 To ObjHolesList.listNonPlatedHoles.Count - 1
                 ' The counter counts matches, not distinct entries. An empty CustomHolesList exits
                 ' at once because 0 equals 0. Once every custom entry has been applied, the
                 ' remaining holes are skipped.
-                If thereIsCustomization = CustomHolesList.Count Then Exit For
+                If appliedCount = CustomHolesList.Count Then Exit For
 
                 For iListItemInd As Integer = 0 To CustomHolesList.Count - 1
-                    Dim bNamedEdited As String = ""
+                    Dim editedName As String = ""
                     ' A Nothing name is written to the hole as an empty string.
-                    If CustomHolesList(iListItemInd).userDefinedName IsNot Nothing Then bNamedEdited = CustomHolesList(iListItemInd).userDefinedName
+                    If CustomHolesList(iListItemInd).userDefinedName IsNot Nothing Then editedName = CustomHolesList(iListItemInd).userDefinedName
                     Dim bIncludeEdited As Boolean = CustomHolesList(iListItemInd).include
                     If ObjHolesList.listNonPlatedHoles(index).CircuitWorksFeatureName = CustomHolesList(iListItemInd).CircuitWorksFeatureName Then
-                        ObjHolesList.listNonPlatedHoles(index).userDefinedName = bNamedEdited
+                        ObjHolesList.listNonPlatedHoles(index).userDefinedName = editedName
                         ObjHolesList.listNonPlatedHoles(index).include = bIncludeEdited
-                        thereIsCustomization += 1
+                        appliedCount += 1
                     End If
 
                 Next
 
-                If thereIsCustomization = CustomHolesList.Count Then Exit For
+                If appliedCount = CustomHolesList.Count Then Exit For
             Next
 
 
         Else
-            Dim thereIsCustom As Integer = 0
+            Dim appliedCount As Integer = 0
 
 
             For index As Integer = 0 To ObjHolesList.listPlatedHoles.Count - 1
 
                 For iListItemInd As Integer = 0 To CustomHolesList.Count - 1
-                    Dim bNamedEdited As String = ""
-                    If CustomHolesList(iListItemInd).userDefinedName IsNot Nothing Then bNamedEdited = CustomHolesList(iListItemInd).userDefinedName
+                    Dim editedName As String = ""
+                    If CustomHolesList(iListItemInd).userDefinedName IsNot Nothing Then editedName = CustomHolesList(iListItemInd).userDefinedName
                     Dim bIncludeEdited As Boolean = CustomHolesList(iListItemInd).include
                     If ObjHolesList.listPlatedHoles(index).CircuitWorksFeatureName = CustomHolesList(iListItemInd).CircuitWorksFeatureName Then
-                        ObjHolesList.listPlatedHoles(index).userDefinedName = bNamedEdited
+                        ObjHolesList.listPlatedHoles(index).userDefinedName = editedName
                         ObjHolesList.listPlatedHoles(index).include = bIncludeEdited
-                        thereIsCustom += 1
+                        appliedCount += 1
                     End If
 
                 Next
 
                 ' This exit is checked only after each hole, so at least the first plated hole is
                 ' always scanned, even when CustomHolesList is empty.
-                If thereIsCustom = CustomHolesList.Count Then Exit For
+                If appliedCount = CustomHolesList.Count Then Exit For
             Next
 
         End If
@@ -274,22 +274,22 @@ Partial Public Class ctlExportWizard
                     Dim bHoleAlreadyModified As Boolean = False
                     Dim bNameIsEdited As Boolean = False
                     Dim bIncludeEdited As Boolean = False
-                    Dim ObjNonPTHNew = New cwUDTDEF.clsHolesInfo()
-                    ObjNonPTHNew.SWFeatureName = ObjHolesList.listPlatedHoles(index).SWFeatureName
-                    ObjNonPTHNew.CircuitWorksFeatureName = ObjHolesList.listPlatedHoles(index).CircuitWorksFeatureName
-                    RaiseEvent GetCustomNameFromStorage(ObjNonPTHNew.CircuitWorksFeatureName & "_PTH", ObjNonPTHNew.userDefinedName, bNameIsEdited)
-                    RaiseEvent GetCheckBoxFromStorage(ObjNonPTHNew.CircuitWorksFeatureName & "_PTH", ObjNonPTHNew.include, bIncludeEdited)
-                    AssignCustomChangesToHolesItem(ObjModifiedHolesList.listPlatedHoles, ObjNonPTHNew)
-                    ObjHolesList.listPlatedHoles(index).include = ObjNonPTHNew.include
-                    ObjHolesList.listPlatedHoles(index).userDefinedName = ObjNonPTHNew.userDefinedName
+                    Dim ObjPTHNew = New cwUDTDEF.clsHolesInfo()
+                    ObjPTHNew.SWFeatureName = ObjHolesList.listPlatedHoles(index).SWFeatureName
+                    ObjPTHNew.CircuitWorksFeatureName = ObjHolesList.listPlatedHoles(index).CircuitWorksFeatureName
+                    RaiseEvent GetCustomNameFromStorage(ObjPTHNew.CircuitWorksFeatureName & "_PTH", ObjPTHNew.userDefinedName, bNameIsEdited)
+                    RaiseEvent GetCheckBoxFromStorage(ObjPTHNew.CircuitWorksFeatureName & "_PTH", ObjPTHNew.include, bIncludeEdited)
+                    AssignCustomChangesToHolesItem(ObjModifiedHolesList.listPlatedHoles, ObjPTHNew)
+                    ObjHolesList.listPlatedHoles(index).include = ObjPTHNew.include
+                    ObjHolesList.listPlatedHoles(index).userDefinedName = ObjPTHNew.userDefinedName
                     For pthHoleIndex = 0 To ObjModifiedHolesList.listPlatedHoles.Count - 1
-                        If ObjModifiedHolesList.listPlatedHoles.Item(pthHoleIndex).CircuitWorksFeatureName = ObjNonPTHNew.CircuitWorksFeatureName Then
+                        If ObjModifiedHolesList.listPlatedHoles.Item(pthHoleIndex).CircuitWorksFeatureName = ObjPTHNew.CircuitWorksFeatureName Then
                             bHoleAlreadyModified = True
                             Exit For
                         End If
                     Next
                     If (bNameIsEdited Or bIncludeEdited) And Not bHoleAlreadyModified Then
-                        ObjModifiedHolesList.listPlatedHoles.Insert(ObjModifiedHolesList.listPlatedHoles.Count, ObjNonPTHNew)
+                        ObjModifiedHolesList.listPlatedHoles.Insert(ObjModifiedHolesList.listPlatedHoles.Count, ObjPTHNew)
                     End If
                     ' Plated rows are inserted from index 0, so they land ahead of the non-plated
                     ' rows added above. For example, non-plated A, B and then plated C give the
@@ -348,27 +348,27 @@ Partial Public Class ctlExportWizard
             ' Any failure here, including a feature that is not a SolidWorks Feature, ends the
             ' loop silently and the remaining parents are not added.
             Dim iParentCount As Integer = DirectCast(SWParentFeature, SolidWorks.Interop.sldworks.Feature).IGetParentCount
-            Dim ParentFeature As Object = SWParentFeature.GetParents
-            For iSubFeatCount = 0 To iParentCount - 1
-                Dim ObSWFeature As Object = ParentFeature(iSubFeatCount)
-                Dim sDriverType As String = ObSWFeature.GetTypeName2
+            Dim parentFeatures As Object = SWParentFeature.GetParents
+            For parentIndex = 0 To iParentCount - 1
+                Dim parentFeature As Object = parentFeatures(parentIndex)
+                Dim sDriverType As String = parentFeature.GetTypeName2
                 ' Boss and Extrusion parents keep the type from GetTypeName2. Cut, Chamfer and
                 ' Fillet parents take it from GetTypeName instead.
                 Dim parentCompType As cwUDTDEF.clsBaseComponent.ComponentType = FeatureTypeFromName(sDriverType)
-                Select Case ObSWFeature.GetTypeName
+                Select Case parentFeature.GetTypeName
                     Case "Boss", "Extrusion"
-                        AddFeatureToList(ObSWFeature, ObSWFeature.GetTypeName, parentCompType)
+                        AddFeatureToList(parentFeature, parentFeature.GetTypeName, parentCompType)
                     Case "Cut", "Chamfer", "Fillet"
                         ' This inner Try keeps a failure on one cut, chamfer or fillet parent from
                         ' stopping the rest of the parents.
                         Try
-                            Dim currFeat As SolidWorks.Interop.sldworks.Feature = DirectCast(ObSWFeature, SolidWorks.Interop.sldworks.Feature)
+                            Dim currFeat As SolidWorks.Interop.sldworks.Feature = DirectCast(parentFeature, SolidWorks.Interop.sldworks.Feature)
                             Dim swFeatureData As Object = currFeat.GetDefinition
                             parentCompType = FeatureTypeFromName(currFeat.GetTypeName)
                             ' Only simple fillet, chamfer and extrude definitions are added. Other
                             ' fillet or cut definitions are skipped without error.
                             If TypeOf (swFeatureData) Is SolidWorks.Interop.sldworks.SimpleFilletFeatureData2 Or TypeOf (swFeatureData) Is SolidWorks.Interop.sldworks.ChamferFeatureData2 Or TypeOf (swFeatureData) Is SolidWorks.Interop.sldworks.IExtrudeFeatureData2 Then
-                                AddFeatureToList(ObSWFeature, ObSWFeature.GetTypeName, parentCompType)
+                                AddFeatureToList(parentFeature, parentFeature.GetTypeName, parentCompType)
                             End If
 
                         Catch
