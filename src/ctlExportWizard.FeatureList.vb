@@ -192,9 +192,9 @@ Partial Public Class ctlExportWizard
                     ' IsSlot is read back after the event is raised, so it stays False unless a
                     ' handler sets it.
                     RaiseEvent IsSelectedObjectIsSlot(SWFeature, IsSlot)
-                    Dim oldPrompt As Boolean = FindCircuitWorksFeaturesInComponent(objSWModel, clsBaseComponent.ComponentType.ePWB, False, False)
-                    'If a slot was selected but the model has no slot features, show an error
-                    If IsSlot = True And Not oldPrompt = True Then
+                    Dim boardFeatureFound As Boolean = FindCircuitWorksFeaturesInComponent(objSWModel, clsBaseComponent.ComponentType.ePWB, False, False)
+                    'If a slot was selected but the model has no board feature, show an error
+                    If IsSlot = True And Not boardFeatureFound = True Then
 
                         objSWApp.ShowBubbleTooltipAt2(mouseXPoint, mouseYPoint, _
                                                0, "CircuitWorks", cwLanguage.clsLanguage.langStr(2407), 2, 0, _
