@@ -394,10 +394,10 @@ Partial Public Class ctlExportWizard
                             If Not String.IsNullOrEmpty(sPLMID) Then objComponent.swDocID = sPLMID
                         End If
 
-                        Dim clslib As clsLibrary = clsLibrary.Instance
+                        Dim componentLibrary As clsLibrary = clsLibrary.Instance
                         ' This lookup runs before the copy below, so it sees the model's own path,
                         ' not the copied one.
-                        Dim bInLibrary As Boolean = clslib.IsComponentInLibrary(objComponent, False, True, False, False)
+                        Dim bInLibrary As Boolean = componentLibrary.IsComponentInLibrary(objComponent, False, True, False, False)
 
                         If Me.chkCopyFile.Checked Then
                             ' Only the directory part of ComponentPath is used, and the file keeps
