@@ -27,13 +27,13 @@ Partial Public Class ctlExportWizard
             Return False
         End If
 
-        Dim myConfigNames() As String = If(objModelDocIn.GetCustomInfoNames2(""), New String() {})
+        Dim propertyNames() As String = If(objModelDocIn.GetCustomInfoNames2(""), New String() {})
         Dim retVal As Boolean
 
         ' A document without properties gives Nothing for the names, read as an empty list.
-        If Not myConfigNames Is Nothing Then
+        If Not propertyNames Is Nothing Then
             ' Contains on the name array compares case-sensitively.
-            If Not myConfigNames.Contains("CW_Orientation") Then
+            If Not propertyNames.Contains("CW_Orientation") Then
                 retVal = objModelDocIn.AddCustomInfo3("", "CW_Orientation", swCustomInfoType_e.swCustomInfoText, AlignmentIn.ToString)
 
             Else
@@ -303,18 +303,18 @@ Partial Public Class ctlExportWizard
     End Sub
 
     Private Sub RemoveItemsFromList(ByVal selectedOnly As Boolean)
-        Dim temp As New NodeCollection
+        Dim nodesToRemove As New NodeCollection
 
         If selectedOnly Then
             If Not Me.atFeatures.SelectedNodes Is Nothing Then
                 For Each node As Node In atFeatures.SelectedNodes
-                    temp.Add(node)
+                    nodesToRemove.Add(node)
                 Next
-                If temp.Count > 0 Then
+                If nodesToRemove.Count > 0 Then
 
                     ' Selected nodes are copied out first, because removing nodes while
                     ' enumerating SelectedNodes would change the collection being walked.
-                    For Each node As Node In temp
+                    For Each node As Node In nodesToRemove
 
                         atFeatures.Nodes.Remove(node)
 
@@ -489,14 +489,14 @@ Partial Public Class ctlExportWizard
             Dim j As Integer = Me.grdEditFeatureInstances.CurrentRow.Index
             If -1 <> j Then
 
-                Dim z As Integer = 0
+                Dim partIndex As Integer = 0
                 If currentPage = 4 Then
 
                     ' FindStringExact returns the first item equal to the text, ignoring case,
                     ' or -1. The -1 case clears the combo selection.
-                    z = Me.cboHoleAssociatedPart.FindStringExact(Me.ObjModifiedHoleParameterList.listNonPlatedHoles(j).AssociatedPart)
+                    partIndex = Me.cboHoleAssociatedPart.FindStringExact(Me.ObjModifiedHoleParameterList.listNonPlatedHoles(j).AssociatedPart)
 
-                    Me.cboHoleAssociatedPart.SelectedIndex = z
+                    Me.cboHoleAssociatedPart.SelectedIndex = partIndex
                     If Me.ObjModifiedHoleParameterList.listNonPlatedHoles(j).HoleOwner = cwHole.enmHoleOwner.NONE Then
                         Me.cboHoleOwner.SelectedIndex = 0
                     ElseIf Me.ObjModifiedHoleParameterList.listNonPlatedHoles(j).HoleOwner = cwHole.enmHoleOwner.Circuit Then
@@ -518,8 +518,8 @@ Partial Public Class ctlExportWizard
                         Me.cboHoleType.SelectedIndex = 4
                     End If
                 ElseIf currentPage = 5 Then
-                    z = Me.cboHoleAssociatedPart.FindStringExact(Me.ObjModifiedHoleParameterList.listPlatedHoles(j).AssociatedPart)
-                    Me.cboHoleAssociatedPart.SelectedIndex = z
+                    partIndex = Me.cboHoleAssociatedPart.FindStringExact(Me.ObjModifiedHoleParameterList.listPlatedHoles(j).AssociatedPart)
+                    Me.cboHoleAssociatedPart.SelectedIndex = partIndex
                     If Me.ObjModifiedHoleParameterList.listPlatedHoles(j).HoleOwner = cwHole.enmHoleOwner.NONE Then
                         Me.cboHoleOwner.SelectedIndex = 0
                     ElseIf Me.ObjModifiedHoleParameterList.listPlatedHoles(j).HoleOwner = cwHole.enmHoleOwner.Circuit Then
@@ -557,32 +557,32 @@ Partial Public Class ctlExportWizard
             ' Only the row whose column 0 or column 3 is in edit mode is acted on; every other row
             ' passes through unchanged.
             For x As Integer = 0 To Me.grdEditFeatureInstances.Rows.Count - 1
-                Dim outerIsInEditing As Boolean = False
-                Dim alIsInEditing As Boolean = False
-                outerIsInEditing = Me.grdEditFeatureInstances.Rows(x).Cells(0).IsInEditMode()
-                alIsInEditing = Me.grdEditFeatureInstances.Rows(x).Cells(3).IsInEditMode()
+                Dim includeIsInEditing As Boolean = False
+                Dim newNameIsInEditing As Boolean = False
+                includeIsInEditing = Me.grdEditFeatureInstances.Rows(x).Cells(0).IsInEditMode()
+                newNameIsInEditing = Me.grdEditFeatureInstances.Rows(x).Cells(3).IsInEditMode()
 
 
-                If outerIsInEditing Then
+                If includeIsInEditing Then
 
                     ' Bulk toggle: the edited checkbox value is copied into every selected
                     ' checkbox cell, and each of those rows is recorded as modified.
-                    For Each outerCell As DataGridViewCell In Me.grdEditFeatureInstances.SelectedCells
+                    For Each selectedCell As DataGridViewCell In Me.grdEditFeatureInstances.SelectedCells
 
-                        Dim outerColIndex As Integer = outerCell.ColumnIndex
-                        If Me.grdEditFeatureInstances.Columns(outerColIndex).GetType Is GetType(DataGridViewCheckBoxColumn) Then
-                            Dim outerRowIndex As Integer = outerCell.RowIndex
+                        Dim selectedColIndex As Integer = selectedCell.ColumnIndex
+                        If Me.grdEditFeatureInstances.Columns(selectedColIndex).GetType Is GetType(DataGridViewCheckBoxColumn) Then
+                            Dim selectedRowIndex As Integer = selectedCell.RowIndex
 
-                            outerCell.Value = (Me.grdEditFeatureInstances.Rows(x).Cells(0).Value)
+                            selectedCell.Value = (Me.grdEditFeatureInstances.Rows(x).Cells(0).Value)
 
-                            featureName = CStr(Me.grdEditFeatureInstances.Rows(outerRowIndex).Cells(1).Value())
+                            featureName = CStr(Me.grdEditFeatureInstances.Rows(selectedRowIndex).Cells(1).Value())
                             ' The feature name's kind picks the non-plated or the plated list.
                             If FeatureTypeFromName(featureName) = cwBaseComponent.ComponentType.NPTH Then
 
-                                AddToModifiedHolesList(ObjModifiedHolesList.listNonPlatedHoles, ObjHolesList.listNonPlatedHoles, outerRowIndex, False)
+                                AddToModifiedHolesList(ObjModifiedHolesList.listNonPlatedHoles, ObjHolesList.listNonPlatedHoles, selectedRowIndex, False)
                             ElseIf FeatureTypeFromName(featureName) = cwBaseComponent.ComponentType.PTH Then
 
-                                AddToModifiedHolesList(ObjModifiedHolesList.listPlatedHoles, ObjHolesList.listPlatedHoles, outerRowIndex, False)
+                                AddToModifiedHolesList(ObjModifiedHolesList.listPlatedHoles, ObjHolesList.listPlatedHoles, selectedRowIndex, False)
                             End If
 
                         End If
@@ -598,7 +598,7 @@ Partial Public Class ctlExportWizard
                     End If
 
                 End If
-                If alIsInEditing Then
+                If newNameIsInEditing Then
                     featureName = Me.grdEditFeatureInstances.Rows(x).Cells(1).Value()
                     If FeatureTypeFromName(featureName) = cwBaseComponent.ComponentType.NPTH Then
                         AddToModifiedHolesList(ObjModifiedHolesList.listNonPlatedHoles, ObjHolesList.listNonPlatedHoles, x, False)
