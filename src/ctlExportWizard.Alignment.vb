@@ -304,7 +304,7 @@ Partial Class ctlExportWizard
         Dim vPoint As Object
         Dim XOut As Double, YOut As Double, ZOut As Double
 
-        If (objSWModel.GetType = CInt(swDocumentTypes_e.swDocASSEMBLY)) Then
+        If (objSWModel.GetType = swDocumentTypes_e.swDocASSEMBLY) Then
             swMathUtility = objSWApp.GetMathUtility()
             mathTransformation = objComponent.Transform2
 
@@ -363,7 +363,7 @@ Partial Class ctlExportWizard
     Private Function FindCircuitWorksFeaturesInComponent(objSWModelIn As ModelDoc2, geometryTypeToFind As clsBaseComponent.ComponentType, findCWX As Boolean, addToList As Boolean) As Boolean
         Dim swRootComponent As Component2
 
-        If objSWModelIn.GetType = CInt(swDocumentTypes_e.swDocASSEMBLY) Then
+        If objSWModelIn.GetType = swDocumentTypes_e.swDocASSEMBLY Then
             swRootComponent = CType(objSWModelIn.GetActiveConfiguration(), Configuration).GetRootComponent()
             Return TraverseAssembly(swRootComponent, geometryTypeToFind, findCWX, addToList)
         Else
@@ -397,7 +397,7 @@ Partial Class ctlExportWizard
             swChildModel = swChildComp.GetModelDoc2()
 
             ' Only parts that are fully loaded are searched; view-only parts are skipped.
-            If Not swChildModel Is Nothing AndAlso (swChildModel.GetType = CInt(swDocumentTypes_e.swDocPART) And swChildModel.IsOpenedViewOnly = False) Then
+            If Not swChildModel Is Nothing AndAlso (swChildModel.GetType = swDocumentTypes_e.swDocPART And swChildModel.IsOpenedViewOnly = False) Then
                 status = FindFeaturesInModelDoc2(swChildModel, geometryTypeToFind, findCWX, addToList)
                 If status = True Then
                     Return True

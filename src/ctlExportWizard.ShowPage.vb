@@ -182,7 +182,7 @@ Partial Public Class ctlExportWizard
                         objSWModel.ShowNamedView2("*Isometric", -1)
                         objSWModel.ViewZoomtofit2()
                         objSWApp.SetSelectionFilters(curSelFilters, False)
-                        objSWApp.SetSelectionFilter(CInt(faceSelFilter), True)
+                        objSWApp.SetSelectionFilter(faceSelFilter, True)
                         NextButtonEnabled(False)
                     Else
                         'set a selected assembly face as a board
@@ -252,7 +252,7 @@ Partial Public Class ctlExportWizard
                 lblIndividualHolesTable.Visible = False : lblSWFeatureTable.Visible = False
                 ' Reverses the face-only filtering set on page 2: face filter off, saved
                 ' curSelFilters back on.
-                objSWApp.SetSelectionFilter(CInt(faceSelFilter), False)
+                objSWApp.SetSelectionFilter(faceSelFilter, False)
                 objSWApp.SetSelectionFilters(curSelFilters, True)
                 ctlTabControl.SelectedTabIndex = 1
                 NextButtonEnabled(True)
@@ -562,11 +562,9 @@ Partial Public Class ctlExportWizard
                         ' The library height is in mm: outside mm display the shown height is
                         ' multiplied by 25.4, so 0.1 becomes 2.54.
                         If clsOptions.Instance.DisplayUnits = clsOptions.swUnitsSystem.Millimeters Then
-                            Dim component As Double = numComponentHeight.Value
-                            checkcompheight = component
+                            checkcompheight = numComponentHeight.Value
                         Else
-                            Dim component As Double = numComponentHeight.Value
-                            checkcompheight = component * 25.4
+                            checkcompheight = numComponentHeight.Value * 25.4
                         End If
                         ' An empty path (a document never saved, a library entry without a model) is
                         ' compared as it stands, since it has no full path.
