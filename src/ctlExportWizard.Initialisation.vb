@@ -123,7 +123,7 @@ Partial Public Class ctlExportWizard
         lblPartNumber.Text = clsLanguage.langStr(1790) & ":"
         ' A DisplayUnits value of 0 labels the height in mm. Any other value uses the unit text
         ' from langStr(1015).
-        If clsOptions.Instance.DisplayUnits = 0 Then
+        If clsOptions.Instance.DisplayUnits = clsOptions.swUnitsSystem.Millimeters Then
             lblHeight.Text = clsLanguage.langStr(1670) & " (mm)"
         Else
             lblHeight.Text = clsLanguage.langStr(1670) & " (" & clsLanguage.langStr(1015) & ")"

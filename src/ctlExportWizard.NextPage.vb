@@ -303,7 +303,7 @@ Partial Public Class ctlExportWizard
                         ' Each property is deleted before it is added, so the add writes a fresh
                         ' entry rather than meeting one of the same name left from an earlier run.
                         objSWModel.DeleteCustomInfo2("", "CW_Name")
-                        objSWModel.AddCustomInfo3("", "CW_Name", 30, txtPackageName.Text)
+                        objSWModel.AddCustomInfo3("", "CW_Name", swCustomInfoType_e.swCustomInfoText, txtPackageName.Text)
                     End If
 
                     ' Repeat for the part number
@@ -314,11 +314,11 @@ Partial Public Class ctlExportWizard
                         Exit Sub
                     Else
                         objSWModel.DeleteCustomInfo2("", "CW_Number")
-                        objSWModel.AddCustomInfo3("", "CW_Number", 30, txtPartNumber.Text)
+                        objSWModel.AddCustomInfo3("", "CW_Number", swCustomInfoType_e.swCustomInfoText, txtPartNumber.Text)
                     End If
 
                     objSWModel.DeleteCustomInfo2("", cwOPTDEF.clsOptions.Instance.PropCompHeight)
-                    If cwOPTDEF.clsOptions.Instance.DisplayUnits = 0 Then
+                    If cwOPTDEF.clsOptions.Instance.DisplayUnits = cwOPTDEF.clsOptions.swUnitsSystem.Millimeters Then
                         objSWModel.AddCustomInfo3("", cwOPTDEF.clsOptions.Instance.PropCompHeight, 3, numComponentHeight.Value)
                     Else
                         objSWModel.AddCustomInfo3("", cwOPTDEF.clsOptions.Instance.PropCompHeight, 3, numComponentHeight.Value * 0.0254)
@@ -340,7 +340,7 @@ Partial Public Class ctlExportWizard
                         For j = 0 To UBound(thermalProp)
                             If Not thermalPropValue(j) = "" Then
                                 objSWModel.DeleteCustomInfo2("", thermalPropName(j))
-                                objSWModel.AddCustomInfo3("", thermalPropName(j), 30, thermalPropValue(j))
+                                objSWModel.AddCustomInfo3("", thermalPropName(j), swCustomInfoType_e.swCustomInfoText, thermalPropValue(j))
                             End If
                         Next
                     End If
@@ -356,7 +356,7 @@ Partial Public Class ctlExportWizard
                         objComponent.PartNumber = txtPartNumber.Text
                         objComponent.CADPath = objSWModel.GetPathName
                         objComponent.Type = currentModelType
-                        If cwOPTDEF.clsOptions.Instance.DisplayUnits = 0 Then
+                        If cwOPTDEF.clsOptions.Instance.DisplayUnits = cwOPTDEF.clsOptions.swUnitsSystem.Millimeters Then
                             objComponent.Height = numComponentHeight.Value
                         Else
                             objComponent.Height = numComponentHeight.Value * 25.4
@@ -416,7 +416,7 @@ Partial Public Class ctlExportWizard
                             objComponent.Name = txtPackageName.Text
                             objComponent.PartNumber = txtPartNumber.Text
                             objComponent.Type = currentModelType
-                            If cwOPTDEF.clsOptions.Instance.DisplayUnits = 0 Then
+                            If cwOPTDEF.clsOptions.Instance.DisplayUnits = cwOPTDEF.clsOptions.swUnitsSystem.Millimeters Then
                                 objComponent.Height = numComponentHeight.Value
                             Else
                                 objComponent.Height = numComponentHeight.Value * 25.4
