@@ -228,8 +228,7 @@ Partial Public Class ctlExportWizard
     End Sub
 
     Private Sub atFeatures_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles atFeatures.KeyDown
-        ' Key codes 8 and 46 are Keys.Back and Keys.Delete.
-        If (Convert.ToInt32(e.KeyCode) = 8 Or Convert.ToInt32(e.KeyCode) = 46) AndAlso Me.atFeaturesEnabled Then
+        If (e.KeyCode = Keys.Back Or e.KeyCode = Keys.Delete) AndAlso Me.atFeaturesEnabled Then
             RemoveItemsFromList(True)
         End If
     End Sub
