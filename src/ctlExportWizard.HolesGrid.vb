@@ -175,9 +175,9 @@ Partial Public Class ctlExportWizard
                 ' it is cleared and rebuilt from the current list, with every entry set to Board
                 ' ownership.
                 If ObjModifiedHoleParameterList.listNonPlatedHoles.Count >= ObjHolesList.listNonPlatedHoles.Count Then
-                    For Each tempHoleFromDataG As cwUDTDEF.clsHolesInfo In ObjHolesList.listNonPlatedHoles
-                        For Each tempHolefromUDTList As cwUDTDEF.clsHolesInfo In ObjModifiedHoleParameterList.listNonPlatedHoles
-                            If tempHoleFromDataG.CircuitWorksFeatureName = tempHolefromUDTList.CircuitWorksFeatureName Then
+                    For Each currentHole As cwUDTDEF.clsHolesInfo In ObjHolesList.listNonPlatedHoles
+                        For Each parameterHole As cwUDTDEF.clsHolesInfo In ObjModifiedHoleParameterList.listNonPlatedHoles
+                            If currentHole.CircuitWorksFeatureName = parameterHole.CircuitWorksFeatureName Then
                                 bNonHoleParamTableIsInvalidated = False
                                 Exit For
                             End If
@@ -245,9 +245,9 @@ Partial Public Class ctlExportWizard
                 'Check if hole parameters list is populated or is set with something?
                 Dim bPlatedHoleParamTableIsInvalidated As Boolean = True
                 If ObjModifiedHoleParameterList.listPlatedHoles.Count >= ObjHolesList.listPlatedHoles.Count Then
-                    For Each tempHoleFromDataG As cwUDTDEF.clsHolesInfo In ObjHolesList.listPlatedHoles
-                        For Each tempHolefromUDTList As cwUDTDEF.clsHolesInfo In ObjModifiedHoleParameterList.listPlatedHoles
-                            If tempHoleFromDataG.CircuitWorksFeatureName = tempHolefromUDTList.CircuitWorksFeatureName Then
+                    For Each currentHole As cwUDTDEF.clsHolesInfo In ObjHolesList.listPlatedHoles
+                        For Each parameterHole As cwUDTDEF.clsHolesInfo In ObjModifiedHoleParameterList.listPlatedHoles
+                            If currentHole.CircuitWorksFeatureName = parameterHole.CircuitWorksFeatureName Then
                                 bPlatedHoleParamTableIsInvalidated = False
                                 Exit For
                             End If
@@ -351,10 +351,10 @@ Partial Public Class ctlExportWizard
             Dim parentFeatures As Object = SWParentFeature.GetParents
             For parentIndex = 0 To iParentCount - 1
                 Dim parentFeature As Object = parentFeatures(parentIndex)
-                Dim sDriverType As String = parentFeature.GetTypeName2
+                Dim parentTypeName As String = parentFeature.GetTypeName2
                 ' Boss and Extrusion parents keep the type from GetTypeName2. Cut, Chamfer and
                 ' Fillet parents take it from GetTypeName instead.
-                Dim parentCompType As cwUDTDEF.clsBaseComponent.ComponentType = FeatureTypeFromName(sDriverType)
+                Dim parentCompType As cwUDTDEF.clsBaseComponent.ComponentType = FeatureTypeFromName(parentTypeName)
                 Select Case parentFeature.GetTypeName
                     Case "Boss", "Extrusion"
                         AddFeatureToList(parentFeature, parentFeature.GetTypeName, parentCompType)
