@@ -83,7 +83,7 @@ Partial Class ctlExportWizard
             If Not objSWModel Is Nothing Then
                 alignmentString = objSWModel.CustomInfo2("", "CW_Orientation")
                 If alignmentString = "" Then
-                    Return 0
+                    Return clsComponent.ComponentAlignment.NoAlignment
                 Else
                     ' A value that is not a number or exceeds 255 makes CByte throw, and the Catch
                     ' turns that into 0. If there is no model, the function falls through and
@@ -92,7 +92,7 @@ Partial Class ctlExportWizard
                 End If
             End If
         Catch ex As Exception
-            Return 0
+            Return clsComponent.ComponentAlignment.NoAlignment
         End Try
     End Function
 
