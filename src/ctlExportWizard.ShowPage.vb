@@ -182,7 +182,7 @@ Partial Public Class ctlExportWizard
                         objSWModel.ShowNamedView2("*Isometric", -1)
                         objSWModel.ViewZoomtofit2()
                         objSWApp.SetSelectionFilters(curSelFilters, False)
-                        objSWApp.SetSelectionFilter(CInt(faceSelFilter), True)
+                        objSWApp.SetSelectionFilter(faceSelFilter, True)
                         NextButtonEnabled(False)
                     Else
                         'set a selected assembly face as a board
@@ -252,7 +252,7 @@ Partial Public Class ctlExportWizard
                 lblIndividualHolesTable.Visible = False : lblSWFeatureTable.Visible = False
                 ' Reverses the face-only filtering set on page 2: face filter off, saved
                 ' curSelFilters back on.
-                objSWApp.SetSelectionFilter(CInt(faceSelFilter), False)
+                objSWApp.SetSelectionFilter(faceSelFilter, False)
                 objSWApp.SetSelectionFilters(curSelFilters, True)
                 ctlTabControl.SelectedTabIndex = 1
                 NextButtonEnabled(True)
@@ -522,12 +522,12 @@ Partial Public Class ctlExportWizard
                 lblSWFeatureTable.Visible = False
                 lblFinish1.Visible = True : picFinish1.Visible = True
 
-                Dim ConfigTitle As String
+                Dim modelPath As String
                 Try
-                    ' A failure to read the path leaves ConfigTitle empty.
-                    ConfigTitle = objSWModel.GetPathName
+                    ' A failure to read the path leaves modelPath empty.
+                    modelPath = objSWModel.GetPathName
                 Catch
-                    ConfigTitle = ""
+                    modelPath = ""
                 End Try
 
 
@@ -554,23 +554,21 @@ Partial Public Class ctlExportWizard
                         .PartNumber = txtPartNumber.Text
                     End With
 
-                    Dim libcomp As cwDatabase.clsLibrary = cwDatabase.clsLibrary.Instance()
-                    If libcomp.IsComponentInLibrary(drivingComponent, False, True, False, False) Then
+                    Dim componentLibrary As cwDatabase.clsLibrary = cwDatabase.clsLibrary.Instance()
+                    If componentLibrary.IsComponentInLibrary(drivingComponent, False, True, False, False) Then
                         ' Heights are compared rounded to 4 decimals, so 2.54 and 2.5400001
                         ' count as equal and do not offer an overwrite.
                         Dim checkcompheight As Double
                         ' The library height is in mm: outside mm display the shown height is
                         ' multiplied by 25.4, so 0.1 becomes 2.54.
                         If clsOptions.Instance.DisplayUnits = clsOptions.swUnitsSystem.Millimeters Then
-                            Dim component As Double = numComponentHeight.Value
-                            checkcompheight = component
+                            checkcompheight = numComponentHeight.Value
                         Else
-                            Dim component As Double = numComponentHeight.Value
-                            checkcompheight = component * 25.4
+                            checkcompheight = numComponentHeight.Value * 25.4
                         End If
                         ' An empty path (a document never saved, a library entry without a model) is
                         ' compared as it stands, since it has no full path.
-                        Dim samePath As Boolean = If(ConfigTitle = "" Or drivingComponent.CADPath = "", ConfigTitle = drivingComponent.CADPath, Path.GetFullPath(drivingComponent.CADPath) = Path.GetFullPath(ConfigTitle))
+                        Dim samePath As Boolean = If(modelPath = "" Or drivingComponent.CADPath = "", modelPath = drivingComponent.CADPath, Path.GetFullPath(drivingComponent.CADPath) = Path.GetFullPath(modelPath))
                         'compare the properties of the library component with this component
                         If Not samePath _
                                 Or Math.Round(checkcompheight, 4) <> Math.Round(drivingComponent.Height, 4) _
@@ -583,7 +581,7 @@ Partial Public Class ctlExportWizard
                             chkAddtoLibrary.Visible = True : chkAddtoLibrary.Checked = False
                             ' The copy option appears only when the library entry points at a
                             ' different file and the document has one. It starts disabled and unchecked.
-                            If Not samePath And ConfigTitle <> "" Then
+                            If Not samePath And modelPath <> "" Then
                                 chkCopyFile.Visible = True : chkCopyFile.Enabled = False
                                 chkCopyFile.Checked = False
                             Else
@@ -603,12 +601,12 @@ Partial Public Class ctlExportWizard
                         chkCopyFile.Checked = False
                         lblLibrary.Text = clsLanguage.langStr(1767)
                         chkAddtoLibrary.Text = clsLanguage.langStr(1768)
-                        If ConfigTitle <> "" Then
+                        If modelPath <> "" Then
                             ' GetDirectoryName drops the last path segment when there is no
                             ' trailing separator. "C:\Lib\Parts" gives "C:\Lib", while
                             ' "C:\Lib\Parts\" gives "C:\Lib\Parts". The document's folder is
                             ' compared against that result.
-                            If Path.GetDirectoryName(ConfigTitle) = Path.GetDirectoryName(clsOptions.Instance.ComponentPath) Then
+                            If Path.GetDirectoryName(modelPath) = Path.GetDirectoryName(clsOptions.Instance.ComponentPath) Then
                                 chkCopyFile.Visible = False
                             End If
                         Else
@@ -627,9 +625,9 @@ Partial Public Class ctlExportWizard
                     pic6.Visible = False
                     ' A document without a path, or one already in that folder, needs no copy
                     ' step, so this page is skipped.
-                    If ConfigTitle = "" Then
+                    If modelPath = "" Then
                         NextPage()
-                    ElseIf Path.GetDirectoryName(ConfigTitle) = Path.GetDirectoryName(clsOptions.Instance.ComponentPath) Then
+                    ElseIf Path.GetDirectoryName(modelPath) = Path.GetDirectoryName(clsOptions.Instance.ComponentPath) Then
                         NextPage() 'no need to show the copy file page if the doc path is the same as the component path
                     Else
                         chkCopyFile.Text = clsLanguage.langStr(1777, clsOptions.Instance.BoardPath)
