@@ -20,10 +20,10 @@ End Enum
 ''' same seen from the other side (4 to 6). 0 is not defined.
 ''' </summary>
 Public Enum eASSYAlignment As Byte
-    eA90DegreeRotation = 1
+    eBOARDALIGNZ = 1
     eBOARDALIGNY = 2
     eBOARDALIGNX = 3
-    eA90DegreeRotationFLIPPED = 4
+    eBOARDALIGNZFLIPPED = 4
     eBOARDALIGNYFLIPPED = 5
     eBOARDALIGNXFLIPPED = 6
 End Enum

@@ -60,7 +60,7 @@ Partial Public Class clsSWFunc
                 Case eASSYAlignment.eBOARDALIGNX, eASSYAlignment.eBOARDALIGNXFLIPPED
                     zMinCoord = boxValues(0) * 1000
                     zMaxCoord = boxValues(3) * 1000
-                Case eASSYAlignment.eA90DegreeRotation, eASSYAlignment.eA90DegreeRotationFLIPPED
+                Case eASSYAlignment.eBOARDALIGNZ, eASSYAlignment.eBOARDALIGNZFLIPPED
                     zMinCoord = boxValues(2) * 1000
                     zMaxCoord = boxValues(5) * 1000
             End Select
@@ -185,7 +185,7 @@ Partial Public Class clsSWFunc
                     Case eASSYAlignment.eBOARDALIGNX, eASSYAlignment.eBOARDALIGNXFLIPPED
                         zMinCoord = xMinVal * 1000
                         zMaxCoord = xMaxVal * 1000
-                    Case eASSYAlignment.eA90DegreeRotation, eASSYAlignment.eA90DegreeRotationFLIPPED
+                    Case eASSYAlignment.eBOARDALIGNZ, eASSYAlignment.eBOARDALIGNZFLIPPED
                         zMinCoord = zMinCoord * 1000
                         zMaxCoord = zMaxCoord * 1000
                 End Select
@@ -199,7 +199,7 @@ Partial Public Class clsSWFunc
                     Case eASSYAlignment.eBOARDALIGNX, eASSYAlignment.eBOARDALIGNXFLIPPED
                         zMinCoord = xMinVal
                         zMaxCoord = xMaxVal
-                    Case eASSYAlignment.eA90DegreeRotation, eASSYAlignment.eA90DegreeRotationFLIPPED
+                    Case eASSYAlignment.eBOARDALIGNZ, eASSYAlignment.eBOARDALIGNZFLIPPED
                         zMinCoord = zMinCoord
                         zMaxCoord = zMaxCoord
                 End Select

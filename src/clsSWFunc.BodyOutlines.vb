@@ -417,7 +417,7 @@ arcSeg:
             Case eASSYAlignment.eBOARDALIGNY, eASSYAlignment.eBOARDALIGNYFLIPPED
                 Return Math.Abs(boundingBox(0) - boundingBox(3)) * Math.Abs(boundingBox(2) - boundingBox(5))
 
-            Case eASSYAlignment.eA90DegreeRotation, eASSYAlignment.eA90DegreeRotationFLIPPED
+            Case eASSYAlignment.eBOARDALIGNZ, eASSYAlignment.eBOARDALIGNZFLIPPED
                 Return Math.Abs(boundingBox(0) - boundingBox(3)) * Math.Abs(boundingBox(1) - boundingBox(4))
 
             Case Else

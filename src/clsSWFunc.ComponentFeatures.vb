@@ -145,7 +145,7 @@ Partial Public Class clsSWFunc
 
                   GetZRange(objCurrentComponent, objFeature, cptType, IsAssy, zMax, zMin, 0, 0)
 
-                  LineSegs = GetLineSegmentsFromPattens(CptGeo, objFeature, objCurrentComponent, IsAssy, bPatternClosed)
+                  LineSegs = GetLineSegmentsFromPatterns(CptGeo, objFeature, objCurrentComponent, IsAssy, bPatternClosed)
                   If LineSegs Is Nothing Then Exit Select
 
                   If cptType = clsBaseComponent.ComponentType.Component Or cptType = clsBaseComponent.ComponentType.Mechanical Then
@@ -441,7 +441,7 @@ Partial Public Class clsSWFunc
                                 If dArea >= dMaxArea Then
                                     dMaxArea = dArea
                                     Select Case vOrientation
-                                        Case eASSYAlignment.eA90DegreeRotation, eASSYAlignment.eA90DegreeRotationFLIPPED
+                                        Case eASSYAlignment.eBOARDALIGNZ, eASSYAlignment.eBOARDALIGNZFLIPPED
                                             dBoardZStart = dBox(2)
                                             dBoardZ = dBox(5) * 1000
                                         Case eASSYAlignment.eBOARDALIGNY, eASSYAlignment.eBOARDALIGNYFLIPPED
@@ -456,7 +456,7 @@ Partial Public Class clsSWFunc
                                 If strFeatName = currKeepoutName Then
                                     bKeepoutFound = True
                                     Select Case vOrientation
-                                        Case eASSYAlignment.eA90DegreeRotation, eASSYAlignment.eA90DegreeRotationFLIPPED
+                                        Case eASSYAlignment.eBOARDALIGNZ, eASSYAlignment.eBOARDALIGNZFLIPPED
                                             dKeepoutZStart = dBox(2)
                                             dKeepoutZ = dBox(5) * 1000
                                         Case eASSYAlignment.eBOARDALIGNY, eASSYAlignment.eBOARDALIGNYFLIPPED

@@ -913,7 +913,7 @@ Partial Public Class clsSWFunc
             ' Alignments 1, 2 and 3 show Front, Top and Right. Any other value leaves the view
             ' unchanged but still zooms to fit.
             Select Case AssyAlignment
-                Case eASSYAlignment.eA90DegreeRotation
+                Case eASSYAlignment.eBOARDALIGNZ
                     objSWModel.ShowNamedView2("*Front", swStandardViews_e.swFrontView)
                 Case eASSYAlignment.eBOARDALIGNY
                     objSWModel.ShowNamedView2("*Top", swStandardViews_e.swTopView)
@@ -941,7 +941,7 @@ Partial Public Class clsSWFunc
 
             ' These are the opposite views to ZoomToFront for the same alignment values.
             Select Case AssyAlignment
-                Case eASSYAlignment.eA90DegreeRotation
+                Case eASSYAlignment.eBOARDALIGNZ
                     objSWModel.ShowNamedView2("*Back", swStandardViews_e.swBackView)
                 Case eASSYAlignment.eBOARDALIGNY
                     objSWModel.ShowNamedView2("*Bottom", swStandardViews_e.swBottomView)

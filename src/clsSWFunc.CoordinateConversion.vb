@@ -51,7 +51,7 @@ Partial Public Class clsSWFunc
             ' Example: a point at (0.1, 0.2, 0.3) m gives (100, 200, 300) for 1, (100, -300, 200)
             ' for 2 and (-300, 200, 100) otherwise.
             Select Case AssyAlignment
-                Case eASSYAlignment.eA90DegreeRotation
+                Case eASSYAlignment.eBOARDALIGNZ
                     XVal = swGlobalPt.ArrayData(0) * 1000
                     YVal = swGlobalPt.ArrayData(1) * 1000
                     ZVal = swGlobalPt.ArrayData(2) * 1000
@@ -67,7 +67,7 @@ Partial Public Class clsSWFunc
             End Select
         Else
             Select Case AssyAlignment
-                Case eASSYAlignment.eA90DegreeRotation
+                Case eASSYAlignment.eBOARDALIGNZ
                     XVal = vPt(0) * 1000
                     YVal = vPt(1) * 1000
                     ZVal = vPt(2) * 1000
@@ -106,7 +106,7 @@ Partial Public Class clsSWFunc
             End If
             ' 4, 5 and 6 map like 1, 2 and 3. Any other value leaves the outputs at 0.
             Select Case bytAlignment
-                Case eASSYAlignment.eA90DegreeRotation, eASSYAlignment.eA90DegreeRotationFLIPPED
+                Case eASSYAlignment.eBOARDALIGNZ, eASSYAlignment.eBOARDALIGNZFLIPPED
                     dblX = swPt.ArrayData(0) * 1000
                     dblY = swPt.ArrayData(1) * 1000
                     dblZ = swPt.ArrayData(2) * 1000
@@ -121,7 +121,7 @@ Partial Public Class clsSWFunc
             End Select
         Else
             Select Case AssyAlignment
-                Case eASSYAlignment.eA90DegreeRotation, eASSYAlignment.eA90DegreeRotationFLIPPED
+                Case eASSYAlignment.eBOARDALIGNZ, eASSYAlignment.eBOARDALIGNZFLIPPED
                     dblX = XVal * 1000
                     dblY = YVal * 1000
                     dblZ = ZVal * 1000
@@ -160,7 +160,7 @@ Partial Public Class clsSWFunc
             swPt = swPt.MultiplyTransform(swXform)
             If InCWCoords Then
                 Select Case AssyAlignment
-                    Case eASSYAlignment.eA90DegreeRotation, eASSYAlignment.eA90DegreeRotationFLIPPED
+                    Case eASSYAlignment.eBOARDALIGNZ, eASSYAlignment.eBOARDALIGNZFLIPPED
                         dblX = swPt.ArrayData(0) * 1000
                         dblY = swPt.ArrayData(1) * 1000
                         dblZ = swPt.ArrayData(2) * 1000
@@ -208,7 +208,7 @@ Partial Public Class clsSWFunc
         ' alignment.
         AssyAlignment = GetCurrentAssyAlignment()
         Select Case AssyAlignment
-            Case eASSYAlignment.eA90DegreeRotation
+            Case eASSYAlignment.eBOARDALIGNZ
                 HighlightPoint(0) = vPt(0)
                 HighlightPoint(1) = vPt(1)
                 HighlightPoint(2) = vPt(2)

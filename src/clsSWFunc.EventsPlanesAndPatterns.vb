@@ -178,7 +178,7 @@ Partial Public Class clsSWFunc
     ''' round seeds are carried through every instance transform (table patterns through their
     ''' points); mirror patterns, and patterns whose seeds give no circle, are read from their faces.
     ''' </summary>
-    Private Function GetLineSegmentsFromPattens(ByRef objGeometries() As clsBaseComponent, ByRef objFeature As Feature, ByRef objComponent As Component2, ByVal InAssy As Boolean, ByRef slotDirection As Boolean) As clsLineSegment()
+    Private Function GetLineSegmentsFromPatterns(ByRef objGeometries() As clsBaseComponent, ByRef objFeature As Feature, ByRef objComponent As Component2, ByVal InAssy As Boolean, ByRef slotDirection As Boolean) As clsLineSegment()
         Dim lineSegs As New List(Of clsLineSegment)
         Try
             If IsSeedSlotFeature(objFeature) Then Return GetLineSegmentsFromSlots(objFeature, slotDirection)

@@ -349,7 +349,7 @@ Partial Public Class clsSWFunc
 
                                 ' The array, including the new empty entry, is passed along with
                                 ' the feature.
-                                objSketchSegs = GetLineSegmentsFromPattens(objGeometries, objFeature, objCurrentComponent, isAssy, slotdirection)
+                                objSketchSegs = GetLineSegmentsFromPatterns(objGeometries, objFeature, objCurrentComponent, isAssy, slotdirection)
                                 If objSketchSegs Is Nothing Then
                                     Exit Select
                                 End If

@@ -52,7 +52,7 @@ Partial Public Class clsSWFunc
         Dim z As Double = CoordsStart(2)
 
         Select Case AssyAlignment
-            Case eASSYAlignment.eA90DegreeRotation 'Horizontal (top plane is feature plane and slot direction is defined with respect to this plane.d  SLot direction = postive entity angle
+            Case eASSYAlignment.eBOARDALIGNZ 'Horizontal (top plane is feature plane and slot direction is defined with respect to this plane.d  SLot direction = postive entity angle
 
                 CoordsStart(0) = x
                 CoordsStart(1) = y
@@ -390,7 +390,7 @@ Partial Public Class clsSWFunc
                         ' Direction comes from the sign of the axis component normal to the chosen
                         ' plane: Z for 1, Y for 2, X otherwise. A positive sign means
                         ' anticlockwise.
-                        If AssyAlignment = eASSYAlignment.eA90DegreeRotation Then
+                        If AssyAlignment = eASSYAlignment.eBOARDALIGNZ Then
                             If circPar(5) > 0 Then
                                 Anticlockwise = True
                             Else
